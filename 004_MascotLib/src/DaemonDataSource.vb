@@ -12,7 +12,7 @@ Public Class DaemonFileTable
     Private m_FileSet As DaemonFileMethods = Nothing
     Private m_iTaskID As Integer = 0
 
-    Private Const m_ksSource As String = "Table name"
+    Private Const m_ksSource As String = "Mascot_Daemon_Files"
 
     Public Sub New(ByRef conn As MascotDBConnection, ByVal iTaskID As Integer)
         m_iTaskID = iTaskID

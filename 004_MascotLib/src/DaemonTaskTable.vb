@@ -79,7 +79,7 @@ Public Class DaemonTaskTable
     ''' service, and scheduler ) update the task's action_request to tell the windows service what to do.
     ''' So, it's only certain combinations of request/response which can be handled.
     ''' </remarks>
-    Public Sub SetTaskStatus(ByVal iTaskID As Integer, ByVal sStatus As String, ByVal sActionRequest As String, ByVal sActionResponse As String)
+    Public Sub SetTaskStatus(ByVal iTaskID As Integer, ByVal sStatus As String, Optional ByVal sActionRequest As String = Nothing, Optional ByVal sActionResponse As String = Nothing)
         ' Unlike SetTaskActionRequest, this overwrites request and response without checking
         ' their current values.
         Dim dt As DaemonTaskRow = GetTask(iTaskID)

@@ -34,6 +34,27 @@ Public Class MascotLog
         eInformation = 0
         eWarning = 1
         eError = 2
+        ' The same three levels under the names the callers use.
+        Information = eInformation
+        Info = eInformation
+        INFO_MSG = eInformation
+        INF = eInformation
+        NORM = eInformation
+        Status = eInformation
+        evInfo = eInformation
+        MDSevInformational = eInformation
+        INFORMATIONLEVEL = eInformation
+        Warning = eWarning
+        WARNING_MSG = eWarning
+        RunWarning = eWarning
+        MDSevWarning = eWarning
+        WARNINGLEVEL = eWarning
+        [Error] = eError
+        ERR = eError
+        evError = eError
+        FatalError = eError
+        MDSevError = eError
+        ERRORLEVEL = eError
     End Enum
 
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -419,10 +440,12 @@ Public Class MascotLog
         Try
             Using Prefs As New PreferenceStore(PreferenceStore.eArea.eGlobal, "Preferences", False)
                 ' Append is True, so existing events are kept and new ones are added at the
-                ' end in UTF-16 (Encoding.Unicode).
-                m_twLogFile = New System.IO.StreamWriter( _
-                        System.IO.Path.Combine( _
-                        CStr(Prefs.GetValue("AppDataPath")), "Mascot_Daemon_Event_Log.csv"), True, System.Text.Encoding.Unicode)
+                ' end in UTF-16 (Encoding.Unicode). A new file starts with the header line that
+                ' OpenForReading skips.
+                Dim sLogFile As String = System.IO.Path.Combine(CStr(Prefs.GetValue("AppDataPath")), "Mascot_Daemon_Event_Log.csv")
+                Dim bNewFile As Boolean = Not File.Exists(sLogFile)
+                m_twLogFile = New System.IO.StreamWriter(sLogFile, True, System.Text.Encoding.Unicode)
+                If bNewFile Then m_twLogFile.WriteLine("Event,Time,Date,Task,Task Label,Data File,Message")
             End Using
         Catch ex As Exception
             AddEvent(eEventLevel.eError, 0, "", "", _

@@ -221,6 +221,21 @@ Public Module Utilities
 		End Try
 	End Function
 
+	''' <summary>
+	''' Runs _ExecCmd; a command that cannot be started is logged and gives exit code -1.
+	''' </summary>
+	Public Function ExecCmd(ByRef CmdLine As String, _
+							ByRef Args As String, _
+							ByRef WaitForFinish As Boolean, _
+							ByRef WindowType As ProcessWindowStyle) As Integer
+		Try
+			Return _ExecCmd(CmdLine, Args, WaitForFinish, WindowType)
+		Catch ex As MascotException
+			g_Log.AddEvent(ex.Category, 0, " ", " ", ex.Message, False)
+			Return -1
+		End Try
+	End Function
+
 	Public Function _tolVal(ByRef tolerance As Single, ByRef unit As String, ByRef mass As Single)
 		Try
 			If (unit = "PPM") Then
@@ -310,10 +325,10 @@ Public Module Utilities
 
 
 		If Items Is Nothing Then
-			Dim theScope As New ManagementScope(DirSepChar & DirSepChar & "." & DirSepChar & "root" & DirSepChar & "cimv2")
-			Dim theSearcher As New System.Management.ManagementObjectSearcher("select Name, Path, Type from win32_share WHERE Type='0'")
-			theSearcher.Scope = theScope
 			Try
+				Dim theScope As New ManagementScope(DirSepChar & DirSepChar & "." & DirSepChar & "root" & DirSepChar & "cimv2")
+				Dim theSearcher As New System.Management.ManagementObjectSearcher("select Name, Path, Type from win32_share WHERE Type='0'")
+				theSearcher.Scope = theScope
 				theScope.Connect()
 
 				Items = theSearcher.Get()
