@@ -61,9 +61,7 @@ namespace VistaDB.Provider
 
         protected override DbParameterCollection DbParameterCollection { get { return parameters; } }
 
-        public new VistaDBParameter CreateParameter() { return new VistaDBParameter(); }
-
-        protected override DbParameter CreateDbParameter() { return CreateParameter(); }
+        protected override DbParameter CreateDbParameter() { return new VistaDBParameter(); }
 
         public override void Cancel() { }
 
@@ -115,11 +113,6 @@ namespace VistaDB.Provider
         public new VistaDBDataReader ExecuteReader()
         {
             return (VistaDBDataReader)ExecuteDbDataReader(CommandBehavior.Default);
-        }
-
-        public new VistaDBDataReader ExecuteReader(CommandBehavior behavior)
-        {
-            return (VistaDBDataReader)ExecuteDbDataReader(behavior);
         }
 
         protected override DbDataReader ExecuteDbDataReader(CommandBehavior behavior)

@@ -93,11 +93,6 @@ namespace VistaDB.Provider
             throw new NotSupportedException("ChangeDatabase is not supported.");
         }
 
-        public new VistaDBTransaction BeginTransaction()
-        {
-            return (VistaDBTransaction)BeginDbTransaction(IsolationLevel.Unspecified);
-        }
-
         protected override DbTransaction BeginDbTransaction(IsolationLevel isolationLevel)
         {
             if (State != ConnectionState.Open)

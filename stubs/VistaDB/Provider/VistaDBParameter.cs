@@ -17,7 +17,7 @@ namespace VistaDB.Provider
             Value = value;
         }
 
-        // Set explicitly, or taken from the value the way ADO.NET providers do.
+        // Object (the default) lets SQLite take the type from the value.
         public override DbType DbType
         {
             get { return dbType; }

@@ -21,18 +21,6 @@ namespace VistaDB.Provider
             return Add(new VistaDBParameter(parameterName, value));
         }
 
-        public new VistaDBParameter this[int index]
-        {
-            get { return items[index]; }
-            set { items[index] = value; }
-        }
-
-        public new VistaDBParameter this[string parameterName]
-        {
-            get { return items[IndexOf(parameterName)]; }
-            set { items[IndexOf(parameterName)] = value; }
-        }
-
         public override int Add(object value)
         {
             items.Add((VistaDBParameter)value);
@@ -68,8 +56,8 @@ namespace VistaDB.Provider
         public override object SyncRoot { get { return ((ICollection)items).SyncRoot; } }
 
         protected override DbParameter GetParameter(int index) { return items[index]; }
-        protected override DbParameter GetParameter(string parameterName) { return this[parameterName]; }
+        protected override DbParameter GetParameter(string parameterName) { return items[IndexOf(parameterName)]; }
         protected override void SetParameter(int index, DbParameter value) { items[index] = (VistaDBParameter)value; }
-        protected override void SetParameter(string parameterName, DbParameter value) { this[parameterName] = (VistaDBParameter)value; }
+        protected override void SetParameter(string parameterName, DbParameter value) { items[IndexOf(parameterName)] = (VistaDBParameter)value; }
     }
 }

@@ -17,8 +17,6 @@ namespace VistaDB.Provider
             this.sqlite = sqlite;
         }
 
-        public new VistaDBConnection Connection { get { return connection; } }
-
         protected override DbConnection DbConnection { get { return connection; } }
 
         public override IsolationLevel IsolationLevel { get { return sqlite.IsolationLevel; } }
