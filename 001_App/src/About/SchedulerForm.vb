@@ -512,5 +512,68 @@ Partial Public Class SchedulerForm
     ''' or looping over it with For Each, before then throws a NullReferenceException.
     ''' </summary>
     Private _reminders As List(Of Telerik.WinControls.UI.IRemindObject)
+
+    Private Sub RadButtonElement5_Click(ByVal sender As Object, ByVal e As EventArgs) Handles RadButtonElement5.Click
+        ' The edit form has no end box (GetEventEnd gives Nothing): the appointment then lasts an hour.
+        Using editor As New AppointmentEditForm()
+            If editor.ShowDialog(Me) = DialogResult.OK Then
+                Dim appointment As New EventBase()
+                appointment.Text = editor.GetEventSubject()
+                appointment.Description = editor.GetEventDescription()
+                appointment.Location = editor.GetEventLocation()
+                Dim start, finish As Date
+                If Not Date.TryParse(editor.GetEventStart(), start) Then start = Date.Now
+                If Not Date.TryParse(editor.GetEventEnd(), finish) Then finish = start.AddHours(1)
+                appointment.BeginDate = start
+                appointment.EndDate = finish
+                RadScheduler1.Appointments.Add(appointment)
+                RadScheduler1.StartDate = start
+            End If
+        End Using
+    End Sub
+
+    Private Sub RadButtonElement6_Click(ByVal sender As Object, ByVal e As EventArgs) Handles RadButtonElement6.Click
+        Using dialog As New OpenFileDialog()
+            dialog.Filter = "iCalendar files (*.ics)|*.ics|All files (*.*)|*.*"
+            If dialog.ShowDialog(Me) = DialogResult.OK Then
+                Try
+                    ImportCalendar(dialog.FileName)
+                Catch ex As Exception
+                    MessageBox.Show(Me, ex.Message, "Import", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                End Try
+            End If
+        End Using
+    End Sub
+
+    Private Sub RadButtonElement7_Click(ByVal sender As Object, ByVal e As EventArgs) Handles RadButtonElement7.Click
+        Using dialog As New SaveFileDialog()
+            dialog.Filter = "iCalendar files (*.ics)|*.ics"
+            If dialog.ShowDialog(Me) = DialogResult.OK Then
+                ExportCalendar(dialog.FileName)
+            End If
+        End Using
+    End Sub
+
+    Private Sub RadButtonElement31_Click(ByVal sender As Object, ByVal e As EventArgs) Handles RadButtonElement31.Click
+        Using about As New AboutDialog()
+            about.ShowDialog(Me)
+        End Using
+    End Sub
+
+    ''' <summary>Adds the appointments of an iCalendar file; a file that fails to import adds none.</summary>
+    Friend Sub ImportCalendar(ByVal fileName As String)
+        Dim appointments As New List(Of IEvent)
+        Dim importer As New CalendarImporter()
+        importer.Import(System.IO.File.ReadAllText(fileName), appointments)
+        For Each appointment As IEvent In appointments
+            RadScheduler1.Appointments.Add(appointment)
+        Next
+    End Sub
+
+    ''' <summary>Writes the scheduler's appointments to an iCalendar file.</summary>
+    Friend Sub ExportCalendar(ByVal fileName As String)
+        Dim exporter As New CalendarExporter(RadScheduler1.Resources)
+        System.IO.File.WriteAllText(fileName, exporter.Export(RadScheduler1.Appointments))
+    End Sub
 End Class
 End Namespace

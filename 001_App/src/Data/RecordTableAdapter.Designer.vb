@@ -119,7 +119,7 @@ Public Class RecordTableAdapter
      Global.System.CodeDom.Compiler.GeneratedCodeAttribute("System.Data.Design.TypedDataSetGenerator", "4.0.0.0")>  _
     Private Sub InitConnection()
         Me._connection = New Global.VistaDB.Provider.VistaDBConnection
-        Me._connection.ConnectionString = Global.App.My.MySettings.Default.DatabaseConnectionString
+        Me._connection.ConnectionString = Global.App.My.MySettings.Default.ConnectionString3
     End Sub
     
     <Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
