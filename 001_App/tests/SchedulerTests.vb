@@ -5,8 +5,21 @@ Imports Telerik.WinControls.UI
 Imports Telerik.WinControls.UI.Scheduler.ICalendar
 Imports Xunit
 
+'' <summary>Gives each test its own copy of the calendar and contacts databases (|DataDirectory|).</summary>
+Public MustInherit Class DatabaseTest
+    Protected Sub New()
+        Dim folder As String = Path.Combine(Path.GetTempPath(), "app-tests-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(folder)
+        For Each name As String In New String() {"calendar.vdb5", "contacts.vdb5"}
+            IO.File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, name), Path.Combine(folder, name))
+        Next
+        AppDomain.CurrentDomain.SetData("DataDirectory", folder)
+    End Sub
+End Class
+
 ' The windows open under xvfb-run (.ci/test). Tests run one after the other.
 Public Class SchedulerTests
+    Inherits DatabaseTest
 
     Private Shared Function NewForm() As SchedulerForm
         Dim form As New SchedulerForm()
@@ -108,6 +121,7 @@ Public Class SchedulerTests
             Assert.Contains("ISALLDAYEVENT:True" & vbCrLf, text)
 
             Using form As SchedulerForm = NewForm()
+                form.RadScheduler1.Appointments.Clear()
                 form.ImportCalendar(file)
                 Dim read As List(Of IEvent) = form.RadScheduler1.Appointments.ToList()
                 Assert.Equal(written.Length, read.Count)

@@ -118,7 +118,6 @@ namespace Telerik.WinControls.UI
     public class RadPdfViewerNavigator : ToolStrip { }
     public class RadDesktopAlert : Component { }
     public class RadSchedulerReminder : Component { }
-    public class SchedulerBindingDataSource : Component { }
     public interface IRemindObject { }
     public class OfficeShape : Component { }
     public class TabVsShape : Component { }

@@ -513,6 +513,23 @@ Partial Public Class SchedulerForm
     ''' </summary>
     Private _reminders As List(Of Telerik.WinControls.UI.IRemindObject)
 
+    Private Sub SchedulerForm_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
+        Me.AppointmentsTableAdapter.Fill(Me.SchedulerDataSet.Appointments)
+        Me.Sheet1TableAdapter.Fill(Me.DataSet2.Sheet1)
+    End Sub
+
+    Private Sub RadScheduler1_AppointmentsChanged(ByVal sender As Object, ByVal e As EventArgs) Handles RadScheduler1.AppointmentsChanged
+        Me.AppointmentsTableAdapter.Update(Me.SchedulerDataSet.Appointments)
+    End Sub
+
+    Private Sub Sheet1BindingNavigatorSaveItem_Click(ByVal sender As Object, ByVal e As EventArgs) Handles Sheet1BindingNavigatorSaveItem.Click
+        Me.Validate()
+        ' Validate commits the grid's open cell edit on .NET; Mono's does not, so the grid ends it here.
+        Me.RadGridView1.EndEdit()
+        Me.Sheet1BindingSource.EndEdit()
+        Me.TableAdapterManager.UpdateAll(Me.DataSet2)
+    End Sub
+
     Private Sub RadButtonElement5_Click(ByVal sender As Object, ByVal e As EventArgs) Handles RadButtonElement5.Click
         ' The edit form has no end box (GetEventEnd gives Nothing): the appointment then lasts an hour.
         Using editor As New AppointmentEditForm()

@@ -113,6 +113,9 @@ Public Class RecordTableAdapter
         tableMapping.ColumnMappings.Add("FileName", "FileName")
         tableMapping.ColumnMappings.Add("AttachmentID", "AttachmentID")
         Me._adapter.TableMappings.Add(tableMapping)
+        Me._adapter.DeleteCommand = Me.CommandCollection(1)
+        Me._adapter.InsertCommand = Me.CommandCollection(2)
+        Me._adapter.UpdateCommand = Me.CommandCollection(3)
     End Sub
     
     <Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _

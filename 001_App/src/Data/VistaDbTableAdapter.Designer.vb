@@ -134,7 +134,7 @@ Public Class VistaDbTableAdapter
         Dim texts() As String = New String() { _
             "SELECT RecordNumber, FirstName, LastName, Title, DateOfBirth FROM Sheet1", _
             "DELETE FROM Sheet1 WHERE (RecordNumber = @Original_RecordNumber)", _
-            "INSERT INTO Sheet1 (FirstName, LastName, Title, DateOfBirth) VALUES (@FirstName, @LastName, @Title, @DateOfBirth)", _
+            "INSERT INTO Sheet1 (FirstName, LastName, Title, DateOfBirth) VALUES (@FirstName, @LastName, @Title, @DateOfBirth); SELECT RecordNumber, FirstName, LastName, Title, DateOfBirth FROM Sheet1 WHERE (RecordNumber = last_insert_rowid())", _
             "UPDATE Sheet1 SET FirstName = @FirstName, LastName = @LastName, Title = @Title, DateOfBirth = @DateOfBirth WHERE (RecordNumber = @Original_RecordNumber)"}
         Dim i As Integer
         For i = 0 To 3
@@ -143,6 +143,8 @@ Public Class VistaDbTableAdapter
             Me._commandCollection(i).CommandText = texts(i)
             Me._commandCollection(i).CommandType = Global.System.Data.CommandType.Text
         Next
+        ' a new row takes the record number the database gives it
+        Me._commandCollection(2).UpdatedRowSource = Global.System.Data.UpdateRowSource.FirstReturnedRecord
         For i = 2 To 3
             Me._commandCollection(i).Parameters.Add(Me.NewParameter("FirstName", Global.System.Data.DbType.String, current))
             Me._commandCollection(i).Parameters.Add(Me.NewParameter("LastName", Global.System.Data.DbType.String, current))
