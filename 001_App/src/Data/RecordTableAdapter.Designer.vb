@@ -113,13 +113,16 @@ Public Class RecordTableAdapter
         tableMapping.ColumnMappings.Add("FileName", "FileName")
         tableMapping.ColumnMappings.Add("AttachmentID", "AttachmentID")
         Me._adapter.TableMappings.Add(tableMapping)
+        Me._adapter.DeleteCommand = Me.CommandCollection(1)
+        Me._adapter.InsertCommand = Me.CommandCollection(2)
+        Me._adapter.UpdateCommand = Me.CommandCollection(3)
     End Sub
     
     <Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
      Global.System.CodeDom.Compiler.GeneratedCodeAttribute("System.Data.Design.TypedDataSetGenerator", "4.0.0.0")>  _
     Private Sub InitConnection()
         Me._connection = New Global.VistaDB.Provider.VistaDBConnection
-        Me._connection.ConnectionString = Global.App.My.MySettings.Default.DatabaseConnectionString
+        Me._connection.ConnectionString = Global.App.My.MySettings.Default.ConnectionString3
     End Sub
     
     <Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
