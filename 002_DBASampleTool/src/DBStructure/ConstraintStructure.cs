@@ -88,13 +88,13 @@ namespace DBStructure
 			set {constraintChecked = value;}
 		}
 		/// <summary>
-		/// The copy keeps the name (via ValidateObjectName), body and description, but not the
-		/// affect flags, and Checked resets to true.
+		/// The copy keeps the name (via ValidateObjectName), body, description and the affect
+		/// flags, and Checked resets to true.
 		/// </summary>
 		public ConstraintStructure Convert()
 		{
 			return new ConstraintStructure(TableStructure.ValidateObjectName(constraintName), 
-				body, description);
+				body, description, affectUpdate, affectDelete, affectInsert);
 		}
 		#endregion
 		#region Creation sql script generation members

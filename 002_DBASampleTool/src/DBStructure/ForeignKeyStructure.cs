@@ -56,13 +56,13 @@ namespace DBStructure
 		#endregion
 		#region Convert members
 		/// <summary>
-		/// Returns a copy with the name passed through ValidateObjectName and the table name
-		/// through ConvertTblName. It uses the shorter constructor, and Checked starts as true.
+		/// Returns a copy with the name passed through ValidateObjectName and the referenced table
+		/// name through ConvertTblName. Checked starts as true.
 		/// </summary>
 		public ForeignKeyStructure Convert()
 		{
 			return new ForeignKeyStructure(TableStructure.ValidateObjectName(foreignKeyName),
-				TableStructure.ConvertTblName(primaryTable),
+				TableStructure.ConvertTblName(primaryTable), foreignTable, primaryTableColumns,
 				foreignKeyColumns, description, updateRule, deleteRule);
 		}
 		#endregion

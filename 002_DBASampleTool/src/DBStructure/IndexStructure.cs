@@ -60,7 +60,7 @@ namespace DBStructure
 		public IndexStructure Convert()
 		{
 			return new IndexStructure(TableStructure.ValidateObjectName(indexName),
-									this.expression, unique, primaryKey, descending, fts);
+									this.expression, sqlCompatibleKeyExpr, unique, primaryKey, descending, fts, fkConstraint);
 		}
 		#endregion
 		#endregion

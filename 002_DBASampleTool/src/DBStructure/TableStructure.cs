@@ -402,10 +402,9 @@ namespace DBStructure {
 								val = SqlExpressions.ValidateNumericValue(val, cultureInfo);
 								break;
 							case (int)MigrationDataType.sqlBoolean:
-								// A boolean becomes 1 only when the value equals the text "True"
-								// under ordinal comparison. Any other value, including a boxed
-								// bool, becomes 0.
-								val = Boolean.TrueString.Equals(val) ? 1 : 0;
+								// A boolean becomes 1 when its text is "True" (a boxed true or the
+								// string); any other value becomes 0.
+								val = Boolean.TrueString.Equals(val.ToString()) ? 1 : 0;
 								break;
 							case (int)MigrationDataType.sqlDateTime:
 							case (int)MigrationDataType.sqlDBTimeStamp:

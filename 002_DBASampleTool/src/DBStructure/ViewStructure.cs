@@ -45,7 +45,7 @@ namespace DBStructure
         private string ParseToSqlSyntax()
         {
             StringBuilder sb = new StringBuilder("CREATE VIEW [");
-            sb.Append(viewName); sb.Append("] ");
+            sb.Append(TableStructure.ConvertTblName(viewName)); sb.Append("] ");
             if (!String.IsNullOrEmpty(description)){
                 sb.Append("DESCRIPTION ");
                 sb.Append('[');
