@@ -1,4 +1,4 @@
-using Extra;
+using DBASampleTool.Extra;
 using System;
 using System.Collections.Generic;
 using System.ComponentModel;

@@ -18,10 +18,8 @@ namespace DBASampleTool
     using VistaDB.DDA;
     using System.Text.RegularExpressions;
     using VistaDB.Provider;
-    using RegulatedObjects;
     using Microsoft.VisualBasic;
     using DBASampleTool.Extra;
-    using CLRDataBase;
     using System.IO.Compression;
 
     public partial class MainForm : System.Windows.Forms.Form
@@ -510,8 +508,9 @@ namespace DBASampleTool
             {
                 try
                 {
-                    // Only the button caption is refreshed, from selAccessItem. An index outside
-                    // the item list ends in a generic "Error" message.
+                    // The mode is kept as its item index and the button caption follows it. An
+                    // index outside the item list ends in a generic "Error" message.
+                    selAccessItem = (int)value;
                     if ((selAccessItem >= 0) && (selAccessItem < toolStripDropDownButtonAccessMode.DropDownItems.Count))
                         toolStripDropDownButtonAccessMode.Text = toolStripDropDownButtonAccessMode.DropDownItems[selAccessItem].Text;
 

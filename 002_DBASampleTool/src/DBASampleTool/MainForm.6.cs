@@ -8,7 +8,6 @@ using System.IO;
 using VistaDB.DDA;
 using VistaDB.Diagnostic;
 using System.Diagnostics;
-using DBASampleTool.ClrLanguage;
 using System.Diagnostics.CodeAnalysis;
 using DBASampleTool.Extra;
 using VistaDB;

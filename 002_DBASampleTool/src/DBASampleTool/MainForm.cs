@@ -348,6 +348,8 @@ namespace DBASampleTool
         public MainForm()
         {
 			InitializeComponent();
+			dataBAseToolStripMenuItem.DropDownItems.Add("&Pack Database", null, packDatabaseToolStripMenuItem_Click);
+			dataBAseToolStripMenuItem.DropDownItems.Add("&Repair Database", null, repairDatabaseToolStripMenuItem_Click);
 
 			// Init access mode items
 			ArrayList al					= new ArrayList();
