@@ -9,8 +9,6 @@ Imports MascotDataAccess
 
 Partial Class clsJob
 
-    Protected Const strContent As String = "Content-Disposition: form-data; name="
-
     'Create post method
     Protected Sub MakeUpload()
         Dim line1 As Text.StringBuilder = New Text.StringBuilder()

@@ -1,19 +1,12 @@
 Imports System.IO
 
-Imports MascotDaemonDataAccess
+Imports MascotDataAccess
 Imports MascotLib.Utilities
 Imports System.Configuration
 Imports System.Windows.Forms
 Imports System.Net
 
 Partial Class clsJob
-
-    ''' <summary>
-    ''' The boundary here must match strBoundary and the footer built in SubmitSearch, or the server
-    ''' cannot split the parts.
-    ''' </summary>
-    Protected Const strHeader As String = "multipart/form-data; boundary=---------------------------gc0p4Jq49782jU35Frq980" & vbNewLine
-    Protected Const strContent As String = "Content-Disposition: form-data; name="
 
 
     Protected Sub MakeMime()

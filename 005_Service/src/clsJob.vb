@@ -613,4 +613,104 @@ ErrorHandler:
 
 #End Region
 
+#Region "  Server permissions and import hooks "
+
+    ''' <summary>
+    ''' Asks the server (login.pl action ispermitted) whether this session may run the daemon client
+    ''' task. With security off every session may. A refusal is logged unless bSilent.
+    ''' </summary>
+    Protected Function isDaemonPermitted(ByVal sURL As String, ByVal bSilent As Boolean) As Boolean
+        Return isPermitted(sURL, SECTASK_DAEMONCLIENT, bSilent, "(MDS1187) The login used on the server is not permitted to run daemon tasks")
+    End Function
+
+    ''' <summary>
+    ''' Whether this session may upload quantitation results (SECTASK_UPLOAD_DISTILLER_XML).
+    ''' </summary>
+    Protected Function isInsightEnabled(ByVal sURL As String, ByVal bSilent As Boolean) As Boolean
+        Return isPermitted(sURL, SECTASK_UPLOAD_DISTILLER_XML, bSilent, "(MDS1188) The login used on the server is not permitted to upload quantitation results")
+    End Function
+
+    Private Function isPermitted(ByVal sURL As String, ByVal iSecTask As Integer, ByVal bSilent As Boolean, ByVal sRefusal As String) As Boolean
+        Dim RetStr As String = ""
+        If Not MascotSecurityEnabled Then Return True
+        If GetHttpDocWrapper(sURL & "login.pl?display=nothing&onerrdisplay=nothing&action=ispermitted&sessionID=" & sessionID & "&sectask=" & iSecTask, True, RetStr) Then
+            For Each Line As String In RetStr.Split(vbCrLf.ToCharArray)
+                If Line.StartsWith("error=") Then
+                    If Val(Line.Substring(6)) = 0 Then Return True
+                    Exit For
+                End If
+            Next
+        End If
+        If Not bSilent Then g_Log.AddEvent(MascotLog.eEventLevel.Error, uID, task_label, " ", sRefusal, False)
+        Return False
+    End Function
+
+    ''' <summary>
+    ''' Puts the user the task searches as at spoofable(0), the entry MakeTags and MakeUpload read:
+    ''' the server's user whose id is mascot_user_id (or, without one, whose name is the login
+    ''' name), else an entry holding only mascot_user_id.
+    ''' </summary>
+    Protected Sub SetMySpoof(ByVal sURL As String)
+        Dim mySpoof As MASCOT_USERS = Nothing
+        If mascot_user_id > "" Then mySpoof.user_id = CShort(Val(mascot_user_id))
+        If GetSpoofList(sURL) Then
+            For Each user As MASCOT_USERS In spoofable
+                If (mascot_user_id > "" And CStr(user.user_id) = mascot_user_id) Or (mascot_user_id = "" And user.user_name = MascotUserName) Then
+                    mySpoof = user
+                    Exit For
+                End If
+            Next
+        End If
+        ReDim spoofable(0)
+        spoofable(0) = mySpoof
+    End Sub
+
+    ''' <summary>
+    ''' The generic import cannot record its output: pause the task, as AbandonDistiller does.
+    ''' </summary>
+    Protected Function AbandonGeneric() As Boolean
+        On Error Resume Next
+        g_Log.AddEvent(MascotLog.eEventLevel.Information, uID, task_label, my_data_file, "Pausing task because of a task database problem", False)
+        PleasePause = False
+        PauseTask()
+        my_job_import_generic = False
+        On Error GoTo 0
+        Return False
+    End Function
+
+    ' Distiller import and quantitation are done by clsDistillerJob, which overrides these. A plain
+    ' clsJob has no Distiller: they report failure and the task pauses.
+    Protected Overridable Function InitialiseDistiller() As Boolean
+        Return False
+    End Function
+
+    Protected Overridable Function CreateNewDistillerEntries() As Integer
+        Return 0
+    End Function
+
+    Protected Overridable Function ImportDistiller(ByRef sample_number As Integer) As Boolean
+        Return False
+    End Function
+
+    Protected Overridable Function ServiceDistiller() As Boolean
+        Return False
+    End Function
+
+    Protected Overridable Sub DestroyDistillerObjects()
+    End Sub
+
+    Protected Overridable Function DistillerQuantitateInit() As Boolean
+        Return False
+    End Function
+
+    Protected Overridable Function DistillerQuantitateService() As Boolean
+        Return False
+    End Function
+
+    Protected Overridable Function UpdateDistillerSearchStatus(ByRef Status As DISTILLER_STATUS_INFO) As Boolean
+        Return False
+    End Function
+
+#End Region
+
 End Class

@@ -343,32 +343,6 @@ Module modGlobal
                         g_bparametersFromFile = IIf(strValue = "0", False, True)
                     Case "CopyEventLogToTable"
                         g_bEventsToTable = IIf(strValue = "0", False, True)
-                        ' The log is switched only for exactly "1", and only when the event table
-                        ' can be reloaded. Otherwise file logging continues.
-                        If strValue = "1" Then
-                            '
-                            ' The database definition may not allow copying the event log to the database
-                            '
-                            Using olddb As New MascotDBConnection(strADOConnect, iOdbcDbEngine)
-                                Dim oldEventTable As DaemonEventTable = Nothing
-                                Try
-                                    oldEventTable = New DaemonEventTable(olddb)
-                                    ' Check for the event table
-                                    oldEventTable.Reload()
-                                Catch
-                                    ' Does not exist
-                                    oldEventTable = Nothing
-                                End Try
-                                If oldEventTable IsNot Nothing Then
-                                    ' The current log is closed before its replacement opens on
-                                    ' the database.
-                                    g_Log.Close()
-                                    g_Log = New MascotLog(True, strADOConnect, iOdbcDbEngine)
-                                    g_Log.Open(System.IO.FileAccess.Write)
-                                End If
-                            End Using
-                        End If
-
                 End Select
             Next
             ' BaseUrl is mandatory. Without it no connection string is built.
@@ -418,6 +392,33 @@ Module modGlobal
                     connect_str.Replace(OdbcParams.password, passwordx)
                 End If
                 g_Log.AddEvent(MascotLog.eEventLevel.NORM, 0, " ", " ", "Database connection string: " & connect_str.ToString, False)
+            End If
+
+            ' The event table is looked for once the connection string is built.
+            ' The log is switched only for exactly "1", and only when the event table
+            ' can be reloaded. Otherwise file logging continues.
+            If allprefs.ContainsKey("CopyEventLogToTable") AndAlso allprefs("CopyEventLogToTable") = "1" Then
+                '
+                ' The database definition may not allow copying the event log to the database
+                '
+                Using olddb As New MascotDBConnection(strADOConnect, iOdbcDbEngine)
+                    Dim oldEventTable As DaemonEventTable = Nothing
+                    Try
+                        oldEventTable = New DaemonEventTable(olddb)
+                        ' Check for the event table
+                        oldEventTable.Reload()
+                    Catch
+                        ' Does not exist
+                        oldEventTable = Nothing
+                    End Try
+                    If oldEventTable IsNot Nothing Then
+                        ' The current log is closed before its replacement opens on
+                        ' the database.
+                        g_Log.Close()
+                        g_Log = New MascotLog(True, strADOConnect, iOdbcDbEngine)
+                        g_Log.Open(System.IO.FileAccess.Write)
+                    End If
+                End Using
             End If
 
             Return True
@@ -619,7 +620,13 @@ Module modGlobal
         Dim rc As Integer
         ' The helper is imported by ordinal. Response and errorCode are filled through the ByRef
         ' arguments.
-        rc = GenerateCIMResponse(uuidValue, primerValue, response, errorCode)
+        Try
+            rc = GenerateCIMResponse(uuidValue, primerValue, response, errorCode)
+        Catch ex As Exception
+            ' The helper cannot be called here (its VARIANT arguments cannot be marshalled, or the
+            ' library is missing): that is a failure like any other, so no response is returned.
+            rc = System.Runtime.InteropServices.Marshal.GetHRForException(ex)
+        End Try
         If rc = 0 Then
             CIMClientResponse = CStr(response)
             ' return results
