@@ -907,7 +907,7 @@ CaughtError:
             oJob.post_task_wait = GetFieldOrDefault(.post_task_wait, False)
             oJob.post_task_halt = GetFieldOrDefault(.post_task_halt, False)
 
-            g_Log.AddEvent(MascotLog.eEventLevel.Info, .task_UID, .task_label, " ", "Starting new task", False)
+            g_Log.AddEvent(MascotLog.eEventLevel.Info, .task_UID.Value, .task_label, " ", "Starting new task", False)
 
             bDidStart = True
 
