@@ -444,7 +444,12 @@ Public Module Utilities
 		End If
 		' now we can get it
 		Try
-			Lock = New StreamWriter(Path.Combine(sAppData, sLockName))
+			' The region lock keeps a second process out where sharing modes are not enforced between
+			' processes (Mono on Linux); the file is emptied only once it is held.
+			Dim LockStream As New FileStream(Path.Combine(sAppData, sLockName), FileMode.OpenOrCreate, FileAccess.Write, FileShare.Read)
+			LockStream.Lock(0, 1)
+			LockStream.SetLength(0)
+			Lock = New StreamWriter(LockStream)
 			Lock.WriteLine(pID.ToString)
 			Lock.Flush()
 			Select Case sExe
