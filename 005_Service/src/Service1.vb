@@ -132,6 +132,7 @@ Public Class Service1
                 End If
             Catch ex As Exception
                 MessageBox.Show(String.Format("The service failed to {0}. Are you logged in as an administrator?", sAction), "Mascot Daemon", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                Exit Sub
             End Try
         End If
 
