@@ -132,6 +132,7 @@ Public Class Service1
                 End If
             Catch ex As Exception
                 MessageBox.Show(String.Format("The service failed to {0}. Are you logged in as an administrator?", sAction), "Mascot Daemon", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                Exit Sub
             End Try
         End If
 
@@ -907,7 +908,7 @@ CaughtError:
             oJob.post_task_wait = GetFieldOrDefault(.post_task_wait, False)
             oJob.post_task_halt = GetFieldOrDefault(.post_task_halt, False)
 
-            g_Log.AddEvent(MascotLog.eEventLevel.Info, .task_UID, .task_label, " ", "Starting new task", False)
+            g_Log.AddEvent(MascotLog.eEventLevel.Info, .task_UID.Value, .task_label, " ", "Starting new task", False)
 
             bDidStart = True
 
