@@ -1,31 +1,48 @@
-using System.Collections;
+using System;
 using System.Windows.Forms;
 using VistaDB;
 
 namespace DBASampleTool
 {
     /// <summary>
-    /// Creates or alters a user-defined function (child window)
+    /// Creates or alters a user-defined function (child window): the procedure editor with a
+    /// return type (a data type, or TABLE)
     /// </summary>
-    public class CreateUdfForm : Form
+    public class CreateUdfForm : CreateStoredProcForm
     {
-        private StoredProcApiDelegate storedProcApi;
-        private bool alter;
-        private string udfName;
+        private ComboBox comboReturnType;
 
         public CreateUdfForm(StoredProcApiDelegate storedProcApi, CloseChildFormDelegate closeForm, bool alter, string name)
+            : base(storedProcApi, closeForm, alter, name)
         {
-            this.storedProcApi = storedProcApi;
-            this.alter = alter;
-            udfName = name;
             Text = alter ? "Alter Function " + name : "Create Function";
-            FormClosed += delegate { closeForm(this); };
         }
 
-        public void SetSpAttributes(ArrayList parameters, string body) { }
+        protected override void AddFields()
+        {
+            comboReturnType = AddRow("Returns:", new ComboBox(), 22);
+            foreach (VistaDBType type in Enum.GetValues(typeof(VistaDBType)))
+                if (type != VistaDBType.Unknown)
+                    comboReturnType.Items.Add(type.ToString());
+            comboReturnType.Items.Add("TABLE");
+            comboReturnType.Text = VistaDBType.Int.ToString();
+        }
 
-        public void SetReturnType(string returnType) { }
+        protected override string Kind { get { return "FUNCTION"; } }
 
-        public void SetReturnType(VistaDBType returnType) { }
+        protected override string Header()
+        {
+            return "(" + ParameterList() + ")" + Environment.NewLine + "RETURNS " + comboReturnType.Text.Trim() + Environment.NewLine;
+        }
+
+        public void SetReturnType(string returnType)
+        {
+            comboReturnType.Text = returnType.Trim();
+        }
+
+        public void SetReturnType(VistaDBType returnType)
+        {
+            comboReturnType.Text = returnType.ToString();
+        }
     }
 }

@@ -125,7 +125,7 @@ namespace DBASampleTool
 				if (item.Checked == true)
 				{
 					if (CreateCLRProcedure(e.Item.Text,
-						e.Item.SubItems[1].Text, assemblyName, e.Item.SubItems[1].Text) == false)
+						e.Item.SubItems[1].Text, assemblyName, e.Item.SubItems[3].Text) == false)
 					{
 						listViewReady = false;
 						// When the register call fails, the checkbox is flipped back so it still
@@ -561,6 +561,8 @@ namespace DBASampleTool
 			}
 			CreateCLRProcForm clrForm = CreateChildForm(TypeOfInfo.ClrProc, false) as
 				CreateCLRProcForm;
+			if (clrForm != null)
+				clrForm.SetActiveAssembly(assemblyName);
 		}
 
 		private void DropStoredObject(string objName, bool procedure)

@@ -814,9 +814,8 @@ namespace DBASampleTool
             // The parameter node is expected two levels below its procedure node, so the
             // grandparent's text is the procedure name.
             var prname = this.mainTreeView.SelectedNode.Parent.Parent.Text;
-            // The third argument is true here, so the parameter is always read as a
-            // stored-procedure parameter, even under a function.
-            var info = this.ReadSPparameterInfo(prname, pname, true);
+            // The third argument says whether the parameter is a stored procedure's or a function's.
+            var info = this.ReadSPparameterInfo(prname, pname, this.mainTreeView.SelectedNode.Parent.Parent.Name == KeyStoredProc);
             var it = this.listViewMain.Items.Add("Name");
             it.Group = this.listViewMain.Groups[20];
             it.SubItems.Add(info.Name);

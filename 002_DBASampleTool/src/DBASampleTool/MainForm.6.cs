@@ -262,6 +262,7 @@ namespace DBASampleTool
                         }
 						break;
 					case TypeOfInfo.Udf:
+						FillParameterNodes(node, false);
 						break;
 					case TypeOfInfo.ClrProcs:
                         IVistaDBClrProcedureCollection procss = database.GetClrProcedures();
@@ -314,6 +315,7 @@ namespace DBASampleTool
                         }
 						break;
 					case TypeOfInfo.StoredProc:
+						FillParameterNodes(node, true);
 						break;
 				}
 				// Nested calls report their own errors and return false, but callers ignore that

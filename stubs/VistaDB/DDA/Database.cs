@@ -140,7 +140,7 @@ namespace VistaDB.DDA
         }
     }
 
-    internal sealed class Database : Table, IVistaDBDatabase
+    internal sealed partial class Database : Table, IVistaDBDatabase
     {
         readonly string path;
         readonly VistaDBDatabaseOpenMode mode;
@@ -320,22 +320,6 @@ namespace VistaDB.DDA
             else
                 Execute("ROLLBACK TO level" + transactionLevel + "; RELEASE level" + transactionLevel);
         }
-
-        public IVistaDBAssemblyCollection GetAssemblies() { return new ClrCollection(); }
-
-        public void AddAssembly(string name, string fileName, string description) { throw NotYet(); }
-
-        public void DropAssembly(string name, bool force) { throw NotYet(); }
-
-        public IVistaDBClrProcedureCollection GetClrProcedures() { return new ClrCollection(); }
-
-        public void RegisterClrProcedure(string procedureName, string clrMethod, string assemblyName, string description) { throw NotYet(); }
-
-        public void UnregisterClrProcedure(string procedureName) { throw NotYet(); }
-
-        public IVistaDBClrTriggerCollection GetClrTriggers() { return new ClrCollection(); }
-
-        public IVistaDBClrTriggerCollection GetClrTriggers(string tableName) { return new ClrCollection(); }
 
         public override void Close()
         {

@@ -53,7 +53,7 @@ namespace VistaDB.DDA
         void DropDefaultValue(string column);
     }
 
-    public interface IVistaDBDatabase : IVistaDBTable
+    public partial interface IVistaDBDatabase : IVistaDBTable
     {
         string Name { get; }
         string Description { get; set; }

@@ -319,17 +319,4 @@ namespace VistaDB.DDA
             }
         }
     }
-
-    // Assemblies, CLR procedures and CLR triggers kept in the database.
-    internal sealed class ClrCollection : IVistaDBAssemblyCollection, IVistaDBClrProcedureCollection, IVistaDBClrTriggerCollection
-    {
-        public int Count { get { return 0; } }
-        IVistaDBAssemblyInformation IVistaDBAssemblyCollection.this[string name] { get { return null; } }
-        IVistaDBClrProcedureInformation IVistaDBClrProcedureCollection.this[string name] { get { return null; } }
-        IVistaDBClrTriggerInformation IVistaDBClrTriggerCollection.this[string name] { get { return null; } }
-        IEnumerator<IVistaDBAssemblyInformation> IEnumerable<IVistaDBAssemblyInformation>.GetEnumerator() { yield break; }
-        IEnumerator<IVistaDBClrProcedureInformation> IEnumerable<IVistaDBClrProcedureInformation>.GetEnumerator() { yield break; }
-        IEnumerator<IVistaDBClrTriggerInformation> IEnumerable<IVistaDBClrTriggerInformation>.GetEnumerator() { yield break; }
-        IEnumerator IEnumerable.GetEnumerator() { yield break; }
-    }
 }

@@ -48,7 +48,7 @@ namespace VistaDB.DDA
             get
             {
                 return new[] { "PROC_NAME TEXT", "PROC_DESCRIPTION TEXT", "PROC_BODY TEXT", "PARAM_ORDER INTEGER", "PARAM_NAME TEXT",
-                    "PARAM_TYPE INTEGER", "PARAM_IS_OUT BOOLEAN", "PARAM_DEFAULT TEXT", "RETURN_TYPE INTEGER" };
+                    "PARAM_TYPE INTEGER", "PARAM_IS_OUT BOOLEAN", "PARAM_DEFAULT TEXT", "RETURN_TYPE INT" };
             }
         }
 

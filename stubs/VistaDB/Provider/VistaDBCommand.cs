@@ -72,6 +72,8 @@ namespace VistaDB.Provider
         // The SQLite command for this text, connection, transaction and parameters.
         SqliteCommand Build()
         {
+            if (connection != null && connection.State != ConnectionState.Open && connection.overDatabase)
+                connection.Open();
             if (connection == null || connection.State != ConnectionState.Open)
                 throw new InvalidOperationException("The command's connection is not open.");
             var cmd = new SqliteCommand(CommandText, connection.sqlite);
@@ -90,6 +92,9 @@ namespace VistaDB.Provider
         {
             try
             {
+                int done;
+                if (RunStoredCode(out done))
+                    return done;
                 using (var cmd = Build())
                     return cmd.ExecuteNonQuery();
             }

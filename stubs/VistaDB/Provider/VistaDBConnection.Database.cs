@@ -7,8 +7,12 @@ namespace VistaDB.Provider
 {
     public partial class VistaDBConnection
     {
+        // Such a connection is open for the database's commands without an Open() of its own.
+        internal readonly bool overDatabase;
+
         public VistaDBConnection(IVistaDBDatabase database)
         {
+            overDatabase = true;
             TableFunctions.Register();
             ConnectionString = "Data Source=\"" + database.Name + "\"";
         }
