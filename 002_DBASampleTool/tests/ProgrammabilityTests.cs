@@ -216,7 +216,7 @@ namespace DBASampleTool.Tests
 
                 // unregister: from the menu on a procedure node, and by clearing the list's checkbox
                 Select(f, procs, "Echo");
-                Ui.Call(f, "DropCLRProc", null, new EventArgs());
+                Ui.Get<ToolStripItem>(f, "dropProcedureToolStripMenuItem").PerformClick();
                 procs = Programmability(f).Nodes[0].Nodes[0].Nodes[0];
                 Tree(f).SelectedNode = procs;
                 list.Items.Cast<ListViewItem>().Single(i => i.Text == "Calc_Add").Checked = false;

@@ -653,7 +653,7 @@ namespace DBASampleTool
 		private void DropCLRProc(object sender, EventArgs e)
 		{
 			string procName = string.Empty;
-			if (e == EventArgs.Empty)
+			if (sender is string)
 				procName = sender.ToString();
 			else
 			{
