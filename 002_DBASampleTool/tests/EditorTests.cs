@@ -12,11 +12,11 @@ namespace DBASampleTool.Tests
 {
     public class EditorTests
     {
-        static TreeView Tree(MainForm f) { return Ui.Get<TreeView>(f, "mainTreeView"); }
-        static ListView List(MainForm f) { return Ui.Get<ListView>(f, "listViewMain"); }
-        static IVistaDBDatabase Db(MainForm f) { return Ui.Get<IVistaDBDatabase>(f, "database"); }
+        internal static TreeView Tree(MainForm f) { return Ui.Get<TreeView>(f, "mainTreeView"); }
+        internal static ListView List(MainForm f) { return Ui.Get<ListView>(f, "listViewMain"); }
+        internal static IVistaDBDatabase Db(MainForm f) { return Ui.Get<IVistaDBDatabase>(f, "database"); }
 
-        static TreeNode Node(MainForm f, params string[] path)
+        internal static TreeNode Node(MainForm f, params string[] path)
         {
             TreeNodeCollection nodes = Tree(f).Nodes;
             TreeNode node = null;
@@ -28,14 +28,14 @@ namespace DBASampleTool.Tests
             return node;
         }
 
-        static string[] Rows(MainForm f)
+        internal static string[] Rows(MainForm f)
         {
             return List(f).Items.Cast<ListViewItem>()
                 .Select(i => string.Join("|", i.SubItems.Cast<ListViewItem.ListViewSubItem>().Select(s => s.Text))).ToArray();
         }
 
         // A new database through File > New, with the values the dialog takes.
-        static string NewDatabase(MainForm f, string dir, string password)
+        internal static string NewDatabase(MainForm f, string dir, string password)
         {
             string file = Path.Combine(dir, "new.vdb5");
             using (new Dialogs(Dialogs.With<CreateDBForm>(d =>
@@ -48,7 +48,7 @@ namespace DBASampleTool.Tests
         }
 
         // Runs SQL through the editor's SQL window.
-        static string RunSql(MainForm f, string sql)
+        internal static string RunSql(MainForm f, string sql)
         {
             Ui.Call(f, "ShowSQLWnd");
             SQLForm sqlForm = Ui.Get<SQLForm>(f, "sqlForm");
@@ -57,7 +57,7 @@ namespace DBASampleTool.Tests
             return sqlForm.Messages;
         }
 
-        static void OpenAs(MainForm f, string file, string password, VistaDBDatabaseOpenMode mode)
+        internal static void OpenAs(MainForm f, string file, string password, VistaDBDatabaseOpenMode mode)
         {
             f.SetDDAConnectionParamethres(file, password, mode, false);
             Assert.True(f.OpenDatabase(false));

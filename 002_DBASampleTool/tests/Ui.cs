@@ -93,14 +93,17 @@ namespace DBASampleTool.Tests
             if (dialog == null)
                 return;
             Seen.Add(dialog.GetType().Name + ": " + Ui.MessageText(dialog));
+            Func<Form, DialogResult> handler = Dialogs.Answer(DialogResult.Cancel);
             if (handlers.Count == 0)
             {
                 Seen.Add("unexpected");
                 Console.Error.WriteLine("unexpected dialog: " + Seen[Seen.Count - 2]);
-                dialog.DialogResult = DialogResult.Cancel;
-                return;
             }
-            dialog.DialogResult = handlers.Dequeue()(dialog);
+            else
+                handler = handlers.Dequeue();
+            // closed after this tick: what the closing opens gets answered by the next ticks
+            timer.Stop();
+            dialog.BeginInvoke((Action)(() => { timer.Start(); dialog.DialogResult = handler(dialog); }));
         }
 
         // Queues the answers to the next dialogs.

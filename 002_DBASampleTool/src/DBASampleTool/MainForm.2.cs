@@ -865,7 +865,7 @@ namespace DBASampleTool
             {
                 // Dropping a table can remove relationships, so the Relationships node is refilled
                 // straight away.
-                mainTreeView.Nodes.Remove(mainTreeView.SelectedNode);
+                mainTreeView.SelectedNode.Remove();
                 TreeNode node = mainTreeView.Nodes[0].Nodes[KeyRels];
                 node.Nodes.Clear();
                 FillTreeViewNode(TypeOfInfo.Relationships, node);
@@ -975,7 +975,7 @@ namespace DBASampleTool
         {
             if (DropTable())
             {
-                mainTreeView.Nodes.Remove(mainTreeView.SelectedNode);
+                mainTreeView.SelectedNode.Remove();
                 TreeNode node = mainTreeView.Nodes[0].Nodes[KeyRels];
                 node.Nodes.Clear();
                 FillTreeViewNode(TypeOfInfo.Relationships, node);
@@ -1135,7 +1135,7 @@ namespace DBASampleTool
         {
             if (DropTable())
             {
-                mainTreeView.Nodes.Remove(mainTreeView.SelectedNode);
+                mainTreeView.SelectedNode.Remove();
                 TreeNode node = mainTreeView.Nodes[0].Nodes[KeyRels];
                 node.Nodes.Clear();
                 FillTreeViewNode(TypeOfInfo.Relationships, node);

@@ -436,7 +436,7 @@ namespace DBASampleTool
 			// later reads.
 			if (sMenuString.CompareTo(toolStripMenuItemAlterTbl.Text) == 0)
 				bAltering = true;
-			if (sMenuString.CompareTo(cmCopyTblStruct.Text) == 0)
+			if (sMenuString.CompareTo(cmCopyTblStruct.Text) == 0 || sMenuString.CompareTo(copyStructToolStripMenuItem.Text) == 0)
 			{
 				bAltering = true;
 				copySchemaFlag = true;

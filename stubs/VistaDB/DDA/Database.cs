@@ -3,6 +3,7 @@
 using System;
 using System.Collections.Generic;
 using System.Globalization;
+using System.Linq;
 using Mono.Data.Sqlite;
 using VistaDB.Diagnostic;
 
@@ -72,10 +73,11 @@ namespace VistaDB.DDA
             position++;
         }
 
-        // Checks an expression against the table's columns; an invalid one is an engine error.
+        // Checks an expression (or a list of them) against the table's columns; an invalid one is
+        // an engine error.
         public object Evaluate(string expression)
         {
-            return db.Scalar("SELECT (" + expression + ") FROM " + Q + " LIMIT 1");
+            return db.Scalar("SELECT " + expression + " FROM " + Q + " LIMIT 1");
         }
 
         public void SetDDAEventDelegate(VistaDBDDAEventDelegate eventDelegate)
@@ -83,7 +85,7 @@ namespace VistaDB.DDA
             this.eventDelegate = eventDelegate;
         }
 
-        internal void Notify()
+        internal virtual void Notify()
         {
             if (eventDelegate != null)
             {
@@ -93,11 +95,42 @@ namespace VistaDB.DDA
             }
         }
 
+        TableSchemaImpl Schema()
+        {
+            return TableSchemaReader.Read(db, TableName());
+        }
+
+        // Applies a change to the table's schema by rebuilding the table.
+        void Change(Action<TableSchemaImpl> change)
+        {
+            TableSchemaImpl schema = Schema();
+            change(schema);
+            TableBuilder.Rebuild(db, schema.Name, schema);
+            db.Notify();
+        }
+
+        static void Require<T>(VistaDBSchemaCollection<T> items, string name, string what) where T : class
+        {
+            if (items[name] == null)
+                throw DirectDataAccess.Error(0, what + " not found: " + name);
+        }
+
         public void CreateIndex(string name, string keyExpression, bool primary, bool unique)
         {
-            db.Execute("CREATE " + (unique || primary ? "UNIQUE " : "") + "INDEX " + Quote(name) + " ON " + Q + " (" + keyExpression.Replace(';', ',') + ")");
+            Evaluate(keyExpression.Replace(';', ','));
             if (primary)
-                db.SetMeta("primary:" + tableName, name);
+                Change(s =>
+                {
+                    foreach (var old in s.Indexes.Values.Where(i => i.Primary).ToList())
+                        s.Indexes.Remove(old.Name);
+                    s.Indexes[name] = new IndexImpl { Name = name, KeyExpression = keyExpression, Primary = true, Unique = true };
+                });
+            else
+            {
+                db.Execute("CREATE " + (unique ? "UNIQUE " : "") + "INDEX " + Quote(name) + " ON " + Q + " ("
+                    + string.Join(", ", keyExpression.Split(';', ',').Select(c => c.Trim()).Where(c => c.Length > 0)) + ")");
+                db.Notify();
+            }
         }
 
         public void CreateFTSIndex(string name, string keyExpression)
@@ -107,36 +140,82 @@ namespace VistaDB.DDA
 
         public void DropIndex(string name)
         {
-            db.Execute("DROP INDEX " + Quote(name));
-            if (string.Equals(db.GetMeta("primary:" + tableName), name, StringComparison.OrdinalIgnoreCase))
-                db.SetMeta("primary:" + tableName, null);
+            IVistaDBIndexInformation index = Schema().Indexes[name];
+            if (index == null)
+                throw DirectDataAccess.Error(0, "Index not found: " + name);
+            if (index.Primary)
+                Change(s => s.Indexes.Remove(name));
+            else
+            {
+                db.Execute("DROP INDEX " + Quote(name));
+                db.Notify();
+            }
         }
 
-        public virtual void CreateConstraint(string name, string expression, string description, bool onInsert, bool onUpdate, bool onDelete)
+        public void CreateConstraint(string name, string expression, string description, bool onInsert, bool onUpdate, bool onDelete)
         {
-            throw NotYet();
+            Change(s => s.Constraints[name] = new ConstraintImpl
+            {
+                Name = name, Expression = expression, Description = description ?? "",
+                AffectsInsertion = onInsert, AffectsUpdate = onUpdate, AffectsDelete = onDelete
+            });
         }
 
-        public virtual void DropConstraint(string name) { throw NotYet(); }
-
-        public virtual void CreateForeignKey(string name, string foreignKey, string primaryTable, VistaDBReferentialIntegrity onUpdate, VistaDBReferentialIntegrity onDelete, string description)
+        public void DropConstraint(string name)
         {
-            throw NotYet();
+            Change(s => { Require(s.Constraints, name, "Constraint"); s.Constraints.Remove(name); });
         }
 
-        public virtual void DropForeignKey(string name) { throw NotYet(); }
-
-        public virtual void CreateIdentity(string column, string seed, string step) { throw NotYet(); }
-
-        public virtual void DropIdentity(string column) { throw NotYet(); }
-
-        public virtual void CreateDefaultValue(string column, string expression, bool useInUpdate, string description) { throw NotYet(); }
-
-        public virtual void DropDefaultValue(string column) { throw NotYet(); }
-
-        protected static VistaDBException NotYet()
+        public void CreateForeignKey(string name, string foreignKey, string primaryTable, VistaDBReferentialIntegrity onUpdate, VistaDBReferentialIntegrity onDelete, string description)
         {
-            return DirectDataAccess.Error(0, "This schema change is not supported by the engine stand-in");
+            if (!db.TableExists(primaryTable))
+                throw DirectDataAccess.Error(0, "Primary table not found: " + primaryTable);
+            Change(s => s.ForeignKeys[name] = new RelationshipImpl
+            {
+                Name = name, ForeignTable = s.Name, ForeignKey = foreignKey, PrimaryTable = primaryTable,
+                UpdateIntegrity = onUpdate, DeleteIntegrity = onDelete, Description = description ?? ""
+            });
+        }
+
+        public void DropForeignKey(string name)
+        {
+            Change(s => { Require(s.ForeignKeys, name, "Foreign key"); s.ForeignKeys.Remove(name); });
+        }
+
+        public void CreateIdentity(string column, string seed, string step)
+        {
+            TableSchemaImpl schema = Schema();
+            if (schema[column] == null)
+                throw DirectDataAccess.Error(0, "Column not found: " + column);
+            db.Scalar("SELECT (" + seed + ") + (" + step + ")");
+            TableBuilder.DropIdentityTrigger(db, schema.Name, column);
+            TableBuilder.CreateIdentityTrigger(db, schema.Name, column, seed, step);
+            db.SetMeta(TableMeta.Key(schema.Name, "identity", column), seed + "\n" + step);
+            db.Notify();
+        }
+
+        public void DropIdentity(string column)
+        {
+            TableSchemaImpl schema = Schema();
+            Require(schema.Identities, column, "Identity");
+            TableBuilder.DropIdentityTrigger(db, schema.Name, column);
+            db.SetMeta(TableMeta.Key(schema.Name, "identity", column), null);
+            db.Notify();
+        }
+
+        public void CreateDefaultValue(string column, string expression, bool useInUpdate, string description)
+        {
+            Change(s =>
+            {
+                if (s[column] == null)
+                    throw DirectDataAccess.Error(0, "Column not found: " + column);
+                s.DefaultValues[column] = new DefaultValueImpl { Expression = expression, UseInUpdate = useInUpdate, Description = description ?? "" };
+            });
+        }
+
+        public void DropDefaultValue(string column)
+        {
+            Change(s => { Require(s.DefaultValues, column, "Default value"); s.DefaultValues.Remove(column); });
         }
     }
 
@@ -190,6 +269,26 @@ namespace VistaDB.DDA
             }
         }
 
+        internal void DeleteMetaPrefix(string prefix)
+        {
+            Execute("DELETE FROM " + DirectDataAccess.MetaTable + " WHERE substr(name, 1, length(@p0)) = @p0", prefix);
+            foreach (string key in meta.Keys.Where(k => k.StartsWith(prefix, StringComparison.Ordinal)).ToList())
+                meta.Remove(key);
+        }
+
+        internal void ReloadMeta()
+        {
+            meta.Clear();
+            foreach (var pair in DirectDataAccess.ReadMeta(Connection))
+                meta[pair.Key] = pair.Value;
+        }
+
+        internal override void Notify()
+        {
+            if (!closed)
+                base.Notify();
+        }
+
         internal string GetMeta(string name)
         {
             string value;
@@ -202,7 +301,10 @@ namespace VistaDB.DDA
                 Execute("DELETE FROM " + DirectDataAccess.MetaTable + " WHERE name = @p0", name);
             else
                 Execute("INSERT OR REPLACE INTO " + DirectDataAccess.MetaTable + " (name, value) VALUES (@p0, @p1)", name, value);
-            meta[name] = value;
+            if (value == null)
+                meta.Remove(name);
+            else
+                meta[name] = value;
         }
 
         public string Name { get { return path; } }
@@ -267,19 +369,41 @@ namespace VistaDB.DDA
             return new Table(this, tableName);
         }
 
+        // Creates a table from a schema (a new one, or one read from another table to copy it).
         public IVistaDBTable CreateTable(IVistaDBTableSchema schema, bool exclusive, bool readOnly)
         {
-            throw NotYet();
+            var source = (TableSchemaImpl)schema;
+            var copy = new TableSchemaImpl(source.Name);
+            foreach (ColumnImpl c in source.Columns)
+                copy.Columns.Add(new ColumnImpl { Name = c.Name, Type = c.Type, MaxLength = c.MaxLength, AllowNull = c.AllowNull, Caption = c.Caption, Description = c.Description, RowIndex = c.RowIndex });
+            // index names are the database's: a copied one that is taken gets the table's name in front
+            foreach (IVistaDBIndexInformation i in source.Indexes.Values)
+            {
+                string name = !i.Primary && Convert.ToInt32(Scalar("SELECT COUNT(*) FROM sqlite_master WHERE type='index' AND name = @p0 COLLATE NOCASE", i.Name)) > 0
+                    ? copy.Name + "_" + i.Name : i.Name;
+                copy.Indexes[name] = new IndexImpl { Name = name, KeyExpression = i.KeyExpression, KeyStructure = i.KeyStructure, Primary = i.Primary, Unique = i.Unique };
+            }
+            foreach (var pair in source.Constraints) copy.Constraints[pair.Key] = pair.Value;
+            foreach (var pair in source.ForeignKeys) copy.ForeignKeys[pair.Key] = pair.Value;
+            foreach (var pair in source.Identities) copy.Identities[pair.Key] = pair.Value;
+            foreach (var pair in source.DefaultValues) copy.DefaultValues[pair.Key] = pair.Value;
+            TableBuilder.Create(this, copy);
+            Notify();
+            return new Table(this, copy.Name);
         }
 
         public void AlterTable(string oldName, IVistaDBTableSchema schema)
         {
-            throw NotYet();
+            if (!TableExists(oldName))
+                throw DirectDataAccess.Error(0, "Table not found: " + oldName);
+            TableBuilder.Rebuild(this, oldName, (TableSchemaImpl)schema);
+            Notify();
         }
 
         public void DropTable(string tableName)
         {
             Execute("DROP TABLE " + Quote(tableName));
+            TableMeta.Delete(this, tableName);
             Notify();
         }
 
@@ -319,6 +443,7 @@ namespace VistaDB.DDA
                 Execute("ROLLBACK");
             else
                 Execute("ROLLBACK TO level" + transactionLevel + "; RELEASE level" + transactionLevel);
+            ReloadMeta();
         }
 
         public IVistaDBAssemblyCollection GetAssemblies() { return new ClrCollection(); }
@@ -336,6 +461,11 @@ namespace VistaDB.DDA
         public IVistaDBClrTriggerCollection GetClrTriggers() { return new ClrCollection(); }
 
         public IVistaDBClrTriggerCollection GetClrTriggers(string tableName) { return new ClrCollection(); }
+
+        static VistaDBException NotYet()
+        {
+            return DirectDataAccess.Error(0, "This operation is not supported by the engine stand-in");
+        }
 
         public override void Close()
         {

@@ -165,6 +165,10 @@ namespace VistaDB.DDA
         VistaDBSchemaCollection<IVistaDBIdentityInformation> Identities { get; }
         VistaDBSchemaCollection<IVistaDBDefaultValueInformation> DefaultValues { get; }
         void DropColumn(string columnName);
+        IVistaDBColumnAttributes AddColumn(string columnName, VistaDBType type, int maxLength);
+        void AlterColumnName(string oldName, string newName);
+        void AlterColumnType(string columnName, VistaDBType type, int maxLength);
+        void DefineColumnAttributes(string columnName, bool allowNull, string caption, string description);
     }
 
     public interface IVistaDBAssemblyInformation

@@ -22,6 +22,8 @@ namespace VistaDB.DDA
         public string Caption { get; set; }
         public string Description { get; set; }
         public int RowIndex { get; set; }
+        // The column's name in the table as stored; null for a column not stored yet.
+        public string OriginalName { get; set; }
     }
 
     internal sealed class KeyColumn : IVistaDBKeyColumn
@@ -60,6 +62,7 @@ namespace VistaDB.DDA
     {
         public string Expression { get; set; }
         public bool UseInUpdate { get; set; }
+        public string Description { get; set; }
     }
 
     internal sealed class RelationshipImpl : IVistaDBRelationshipInformation
@@ -104,11 +107,62 @@ namespace VistaDB.DDA
             get { return Columns.Find(c => string.Equals(c.Name, columnName, StringComparison.OrdinalIgnoreCase)); }
         }
 
+        ColumnImpl Column(string columnName)
+        {
+            ColumnImpl column = (ColumnImpl)this[columnName];
+            if (column == null)
+                throw DirectDataAccess.Error(0, "Column not found: " + columnName);
+            return column;
+        }
+
         public void DropColumn(string columnName)
         {
-            Columns.RemoveAll(c => string.Equals(c.Name, columnName, StringComparison.OrdinalIgnoreCase));
+            Columns.Remove(Column(columnName));
             Identities.Remove(columnName);
             DefaultValues.Remove(columnName);
+        }
+
+        public IVistaDBColumnAttributes AddColumn(string columnName, VistaDBType type, int maxLength)
+        {
+            if (this[columnName] != null)
+                throw DirectDataAccess.Error(0, "Column already exists: " + columnName);
+            var column = new ColumnImpl { Name = columnName, Type = type, MaxLength = maxLength, AllowNull = true, Caption = "", Description = "", RowIndex = Columns.Count };
+            Columns.Add(column);
+            return column;
+        }
+
+        public void AlterColumnName(string oldName, string newName)
+        {
+            ColumnImpl column = Column(oldName);
+            if (!string.Equals(oldName, newName, StringComparison.OrdinalIgnoreCase) && this[newName] != null)
+                throw DirectDataAccess.Error(0, "Column already exists: " + newName);
+            column.Name = newName;
+            Move(Identities, oldName, newName);
+            Move(DefaultValues, oldName, newName);
+        }
+
+        static void Move<T>(VistaDBSchemaCollection<T> items, string oldName, string newName) where T : class
+        {
+            T item = items[oldName];
+            if (item == null)
+                return;
+            items.Remove(oldName);
+            items[newName] = item;
+        }
+
+        public void AlterColumnType(string columnName, VistaDBType type, int maxLength)
+        {
+            ColumnImpl column = Column(columnName);
+            column.Type = type;
+            column.MaxLength = maxLength;
+        }
+
+        public void DefineColumnAttributes(string columnName, bool allowNull, string caption, string description)
+        {
+            ColumnImpl column = Column(columnName);
+            column.AllowNull = allowNull;
+            column.Caption = caption ?? "";
+            column.Description = description ?? "";
         }
 
         public IEnumerator<IVistaDBColumnAttributes> GetEnumerator()
@@ -192,6 +246,7 @@ namespace VistaDB.DDA
                         Name = Convert.ToString(r["name"]),
                         Type = TypeMap.FromDeclared(Convert.ToString(r["type"]), out length),
                         AllowNull = Convert.ToInt32(r["notnull"]) == 0,
+                        OriginalName = Convert.ToString(r["name"]),
                         Caption = "",
                         Description = ""
                     };
@@ -210,7 +265,7 @@ namespace VistaDB.DDA
             using (var r = cmd.ExecuteReader())
                 while (r.Read())
                     indexNames.Add(new KeyValuePair<string, string>(Convert.ToString(r["name"]), Convert.ToInt32(r["unique"]) + Convert.ToString(r["origin"])));
-            string primaryName = db.GetMeta("primary:" + table);
+            string primaryName = db.GetMeta(TableMeta.Key(table, "primary", ""));
             foreach (var pair in indexNames)
             {
                 var keys = new List<IVistaDBKeyColumn>();
@@ -224,9 +279,10 @@ namespace VistaDB.DDA
                     }
                 bool primary = pair.Value.EndsWith("pk") || string.Equals(pair.Key, primaryName, StringComparison.OrdinalIgnoreCase);
                 hasPrimaryIndex |= primary;
-                schema.Indexes[pair.Key] = new IndexImpl
+                string indexName = primary && primaryName != null ? primaryName : pair.Key;
+                schema.Indexes[indexName] = new IndexImpl
                 {
-                    Name = pair.Key,
+                    Name = indexName,
                     KeyExpression = string.Join(";", names),
                     KeyStructure = keys.ToArray(),
                     Primary = primary,
@@ -237,9 +293,10 @@ namespace VistaDB.DDA
             if (!hasPrimaryIndex && pkColumns.Count > 0)
             {
                 pkColumns.Sort((a, b) => a.Key.CompareTo(b.Key));
-                schema.Indexes["PK_" + table] = new IndexImpl
+                string pkName = primaryName ?? "PK_" + table;
+                schema.Indexes[pkName] = new IndexImpl
                 {
-                    Name = "PK_" + table,
+                    Name = pkName,
                     KeyExpression = string.Join(";", pkColumns.ConvertAll(p => p.Value.Name)),
                     KeyStructure = pkColumns.ConvertAll(p => (IVistaDBKeyColumn)new KeyColumn { RowIndex = p.Value.RowIndex }).ToArray(),
                     Primary = true,
@@ -251,6 +308,7 @@ namespace VistaDB.DDA
 
             ReadConstraints(schema, sql);
             ReadForeignKeys(db, schema, q, sql);
+            TableMeta.Apply(db, schema);
             return schema;
         }
 
