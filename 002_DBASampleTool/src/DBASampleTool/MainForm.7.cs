@@ -267,7 +267,9 @@ namespace DBASampleTool
 
         private void mainTreeView_AfterLabelEdit(object sender, NodeLabelEditEventArgs e)
         {
-            // A failed rename cancels the edit, so the node keeps its old text.
+            // A failed rename cancels the edit, so the node keeps its old text. Label editing
+            // ends here, so only the view rename command starts it.
+            mainTreeView.LabelEdit = false;
             e.CancelEdit = !RenameView(e.Node.Text, e.Label);
         }
         private void cmCreateUdf_Click(object sender, EventArgs e) { CreateChildForm(TypeOfInfo.Udfs, false); }

@@ -180,11 +180,14 @@ namespace DBASampleTool
             {
                 if (row["VIEW_NAME"].ToString() != viewName)
                     continue;
+                List<string> columns = new List<string>();
+                foreach (System.Data.DataRow column in LoadViewsInformation(viewName, false).Rows)
+                    columns.Add(column["COLUMN_NAME"].ToString());
+                // rows 4 and 5 are read back by the view editor
                 string[,] rows =
                 {
-                    { "Name", viewName }, { "Type", "View" },
-                    { "Columns", LoadViewsInformation(viewName, false).Rows.Count.ToString() },
-                    { "Updatable", "No" }, { "Aliases", string.Empty }, { "Description", row["DESCRIPTION"].ToString() }
+                    { "Name", viewName }, { "Type", "View" }, { "Columns", columns.Count.ToString() },
+                    { "Updatable", "No" }, { "Aliases", string.Join(", ", columns.ToArray()) }, { "Description", row["DESCRIPTION"].ToString() }
                 };
                 ListViewItem item = null;
                 for (int i = 0; i < rows.GetLength(0); i++)
@@ -214,9 +217,15 @@ namespace DBASampleTool
             sqlTextBox.BringToFront();
         }
 
+        // The view's column names are its aliases; its description is a comment in front of its query.
         private bool CreateView(string viewName, string aliases, string description, string sqlExpression)
         {
-            return RunDDLSQL("CREATE VIEW [" + viewName.Replace("]", "]]") + "] AS " + sqlExpression) >= 0;
+            string columns = string.IsNullOrEmpty(aliases) ? string.Empty : " (" + aliases + ")";
+            string comment = string.IsNullOrEmpty(description) ? string.Empty : "/* " + description.Replace("*/", "* /") + " */ ";
+            if (RunDDLSQL("CREATE VIEW [" + viewName.Replace("]", "]]") + "]" + columns + " AS " + comment + sqlExpression) < 0)
+                return false;
+            FillTreeView();
+            return true;
         }
 
         private bool AlterView(string viewName, string aliases, string description, string sqlExpression)
@@ -249,13 +258,14 @@ namespace DBASampleTool
 
         private bool RenameView(string oldName, string newName)
         {
-            System.Data.DataTable views = LoadViewsInformation(null, false);
-            foreach (System.Data.DataRow row in views.Rows)
+            if (string.IsNullOrEmpty(newName) || newName == oldName)
+                return false;
+            foreach (System.Data.DataRow row in LoadViewsInformation(null, false).Rows)
                 if (row["VIEW_NAME"].ToString() == oldName)
                 {
                     if (RunDDLSQL("DROP VIEW [" + oldName.Replace("]", "]]") + "]") < 0)
                         return false;
-                    return CreateView(newName, null, null, row["VIEW_DEFINITION"].ToString());
+                    return CreateView(newName, null, row["DESCRIPTION"].ToString(), row["VIEW_DEFINITION"].ToString());
                 }
             return false;
         }

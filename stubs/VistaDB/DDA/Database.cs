@@ -49,14 +49,36 @@ namespace VistaDB.DDA
             get { return Convert.ToInt64(db.Scalar("SELECT COUNT(*) FROM " + Q)); }
         }
 
+        List<string> columns;
+        List<object[]> rows;
+
+        // Reads the rows (row id first) in row id order and stands on the first.
         public void First()
         {
             rowIds = new List<long>();
-            using (var cmd = db.Command("SELECT rowid FROM " + Q + " ORDER BY rowid"))
+            rows = new List<object[]>();
+            using (var cmd = db.Command("SELECT rowid, * FROM " + Q + " ORDER BY rowid"))
             using (var r = cmd.ExecuteReader())
+            {
+                columns = new List<string>();
+                for (int i = 1; i < r.FieldCount; i++)
+                    columns.Add(r.GetName(i));
                 while (r.Read())
+                {
+                    var row = new object[r.FieldCount - 1];
+                    for (int i = 1; i < r.FieldCount; i++)
+                        row[i - 1] = r.IsDBNull(i) ? null : r.GetValue(i);
                     rowIds.Add(r.GetInt64(0));
+                    rows.Add(row);
+                }
+            }
             position = 0;
+        }
+
+        public void Next()
+        {
+            if (!EndOfTable)
+                position++;
         }
 
         public bool EndOfTable
@@ -64,13 +86,63 @@ namespace VistaDB.DDA
             get { return rowIds == null || position >= rowIds.Count; }
         }
 
+        public long RowId
+        {
+            get
+            {
+                if (EndOfTable)
+                    throw DirectDataAccess.Error(0, "No current row in table " + tableName);
+                return rowIds[position];
+            }
+        }
+
+        // The current row's value of a column; null for NULL.
+        public object Get(string columnName)
+        {
+            long id = RowId;
+            int i = columns.FindIndex(c => string.Equals(c, columnName, StringComparison.OrdinalIgnoreCase));
+            if (i < 0)
+                throw DirectDataAccess.Error(0, "Column not found: " + columnName);
+            return rows[position][i];
+        }
+
+        public bool Seek(long rowId)
+        {
+            if (rowIds == null)
+                First();
+            int i = rowIds.IndexOf(rowId);
+            position = i < 0 ? rowIds.Count : i;
+            return i >= 0;
+        }
+
         // Deletes the current row and moves to the next one.
         public void Delete()
         {
-            if (EndOfTable)
-                throw DirectDataAccess.Error(0, "No current row in table " + tableName);
-            db.Execute("DELETE FROM " + Q + " WHERE rowid = @p0", rowIds[position]);
+            db.Execute("DELETE FROM " + Q + " WHERE rowid = @p0", RowId);
             position++;
+        }
+
+        public long Insert(IDictionary<string, object> values)
+        {
+            var names = values.Keys.ToList();
+            db.Execute(names.Count == 0 ? "INSERT INTO " + Q + " DEFAULT VALUES"
+                : "INSERT INTO " + Q + " (" + string.Join(", ", names.Select(Quote)) + ") VALUES ("
+                    + string.Join(", ", names.Select((n, i) => "@p" + i)) + ")", names.Select(n => values[n]).ToArray());
+            long id = Convert.ToInt64(db.Scalar("SELECT last_insert_rowid()"));
+            First();
+            Seek(id);
+            return id;
+        }
+
+        // Writes values into the current row.
+        public void Put(IDictionary<string, object> values)
+        {
+            var names = values.Keys.ToList();
+            var args = names.Select(n => values[n]).ToList();
+            args.Add(RowId);
+            if (names.Count > 0)
+                db.Execute("UPDATE " + Q + " SET " + string.Join(", ", names.Select((n, i) => Quote(n) + " = @p" + i))
+                    + " WHERE rowid = @p" + names.Count, args.ToArray());
         }
 
         // Checks an expression (or a list of them) against the table's columns; an invalid one is

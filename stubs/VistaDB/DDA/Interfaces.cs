@@ -37,7 +37,13 @@ namespace VistaDB.DDA
         long RowCount { get; }
         void Close();
         void First();
+        void Next();
         void Delete();
+        long RowId { get; }
+        object Get(string columnName);
+        bool Seek(long rowId);
+        long Insert(IDictionary<string, object> values);
+        void Put(IDictionary<string, object> values);
         object Evaluate(string expression);
         void SetDDAEventDelegate(VistaDBDDAEventDelegate eventDelegate);
         void CreateIndex(string name, string keyExpression, bool primary, bool unique);

@@ -61,9 +61,18 @@ namespace VistaDB.DDA
             foreach (var r in Query(db, "SELECT name, sql" + (meta ? ", (SELECT value FROM " + DirectDataAccess.MetaTable + " WHERE name = 'view:' || m.name)" : ", ''")
                 + " FROM sqlite_master m WHERE type='view' ORDER BY name"))
             {
+                // the query after AS; a comment in front of it is the view's description
                 string sql = Convert.ToString(r[1]);
                 int i = sql.IndexOf(" AS ", StringComparison.OrdinalIgnoreCase);
-                rows.Add(new object[] { r[0], i < 0 ? sql : sql.Substring(i + 4).Trim(), r[2] ?? "" });
+                string definition = i < 0 ? sql : sql.Substring(i + 4).Trim();
+                string description = Convert.ToString(r[2] ?? "");
+                if (definition.StartsWith("/*") && definition.IndexOf("*/", StringComparison.Ordinal) > 0)
+                {
+                    int end = definition.IndexOf("*/", StringComparison.Ordinal);
+                    description = definition.Substring(2, end - 2).Trim();
+                    definition = definition.Substring(end + 2).Trim();
+                }
+                rows.Add(new object[] { r[0], definition, description });
             }
             return rows;
         }
