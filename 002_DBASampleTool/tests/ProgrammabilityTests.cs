@@ -249,7 +249,15 @@ namespace DBASampleTool.Tests
 
                 using (new Dialogs(Dialogs.Answer(DialogResult.Yes)))
                     Ui.Call(f, "cmDropTrigger_Click", null, EventArgs.Empty);
-                Assert.Empty(Ui.Get<IVistaDBDatabase>(f, "database").GetClrTriggers());
+                IVistaDBDatabase db = Ui.Get<IVistaDBDatabase>(f, "database");
+                Assert.Empty(db.GetClrTriggers());
+
+                // a dropped table's triggers go with it
+                db.RegisterClrTrigger("OnDelete", "Procs.Calc.OnOrder", "MathProcs", "Orders", TriggerAction.AfterDelete, "");
+                Tree(f).SelectedNode = Tree(f).Nodes[0].Nodes[1].Nodes.Cast<TreeNode>().Single(n => n.Text == "Orders");
+                using (new Dialogs(Dialogs.Answer(DialogResult.Yes)))
+                    Assert.True((bool)Ui.Call(f, "DropTable"));
+                Assert.Empty(db.GetClrTriggers());
             });
         }
     }

@@ -476,6 +476,7 @@ namespace VistaDB.DDA
         {
             Execute("DROP TABLE " + Quote(tableName));
             TableMeta.Delete(this, tableName);
+            DropClrTriggers(tableName);
             Notify();
         }
 

@@ -171,6 +171,13 @@ namespace VistaDB.DDA
                 triggerName, tableName, assemblyName, ClrAssembly.HostedName(method), method.ToString(), (int)action, description ?? "");
         }
 
+        // A dropped table's triggers go with it.
+        internal void DropClrTriggers(string tableName)
+        {
+            if (Rows(ClrTriggers, "table_name = @p0 COLLATE NOCASE", tableName).Count > 0)
+                Execute("DELETE FROM " + ClrTriggers + " WHERE table_name = @p0 COLLATE NOCASE", tableName);
+        }
+
         public void UnregisterClrTrigger(string triggerName)
         {
             if (Rows(ClrTriggers, "name = @p0", triggerName).Count == 0)
