@@ -125,7 +125,7 @@ namespace DBASampleTool
 				if (item.Checked == true)
 				{
 					if (CreateCLRProcedure(e.Item.Text,
-						e.Item.SubItems[1].Text, assemblyName, e.Item.SubItems[1].Text) == false)
+						e.Item.SubItems[1].Text, assemblyName, e.Item.SubItems[3].Text) == false)
 					{
 						listViewReady = false;
 						// When the register call fails, the checkbox is flipped back so it still
@@ -436,7 +436,7 @@ namespace DBASampleTool
 			// later reads.
 			if (sMenuString.CompareTo(toolStripMenuItemAlterTbl.Text) == 0)
 				bAltering = true;
-			if (sMenuString.CompareTo(cmCopyTblStruct.Text) == 0)
+			if (sMenuString.CompareTo(cmCopyTblStruct.Text) == 0 || sMenuString.CompareTo(copyStructToolStripMenuItem.Text) == 0)
 			{
 				bAltering = true;
 				copySchemaFlag = true;
@@ -561,6 +561,8 @@ namespace DBASampleTool
 			}
 			CreateCLRProcForm clrForm = CreateChildForm(TypeOfInfo.ClrProc, false) as
 				CreateCLRProcForm;
+			if (clrForm != null)
+				clrForm.SetActiveAssembly(assemblyName);
 		}
 
 		private void DropStoredObject(string objName, bool procedure)
@@ -651,7 +653,7 @@ namespace DBASampleTool
 		private void DropCLRProc(object sender, EventArgs e)
 		{
 			string procName = string.Empty;
-			if (e == EventArgs.Empty)
+			if (sender is string)
 				procName = sender.ToString();
 			else
 			{

@@ -180,11 +180,14 @@ namespace DBASampleTool
             {
                 if (row["VIEW_NAME"].ToString() != viewName)
                     continue;
+                List<string> columns = new List<string>();
+                foreach (System.Data.DataRow column in LoadViewsInformation(viewName, false).Rows)
+                    columns.Add(column["COLUMN_NAME"].ToString());
+                // rows 4 and 5 are read back by the view editor
                 string[,] rows =
                 {
-                    { "Name", viewName }, { "Type", "View" },
-                    { "Columns", LoadViewsInformation(viewName, false).Rows.Count.ToString() },
-                    { "Updatable", "No" }, { "Aliases", string.Empty }, { "Description", row["DESCRIPTION"].ToString() }
+                    { "Name", viewName }, { "Type", "View" }, { "Columns", columns.Count.ToString() },
+                    { "Updatable", "No" }, { "Aliases", string.Join(", ", columns.ToArray()) }, { "Description", row["DESCRIPTION"].ToString() }
                 };
                 ListViewItem item = null;
                 for (int i = 0; i < rows.GetLength(0); i++)
@@ -214,9 +217,15 @@ namespace DBASampleTool
             sqlTextBox.BringToFront();
         }
 
+        // The view's column names are its aliases; its description is a comment in front of its query.
         private bool CreateView(string viewName, string aliases, string description, string sqlExpression)
         {
-            return RunDDLSQL("CREATE VIEW [" + viewName.Replace("]", "]]") + "] AS " + sqlExpression) >= 0;
+            string columns = string.IsNullOrEmpty(aliases) ? string.Empty : " (" + aliases + ")";
+            string comment = string.IsNullOrEmpty(description) ? string.Empty : "/* " + description.Replace("*/", "* /") + " */ ";
+            if (RunDDLSQL("CREATE VIEW [" + viewName.Replace("]", "]]") + "]" + columns + " AS " + comment + sqlExpression) < 0)
+                return false;
+            FillTreeView();
+            return true;
         }
 
         private bool AlterView(string viewName, string aliases, string description, string sqlExpression)
@@ -249,13 +258,14 @@ namespace DBASampleTool
 
         private bool RenameView(string oldName, string newName)
         {
-            System.Data.DataTable views = LoadViewsInformation(null, false);
-            foreach (System.Data.DataRow row in views.Rows)
+            if (string.IsNullOrEmpty(newName) || newName == oldName)
+                return false;
+            foreach (System.Data.DataRow row in LoadViewsInformation(null, false).Rows)
                 if (row["VIEW_NAME"].ToString() == oldName)
                 {
                     if (RunDDLSQL("DROP VIEW [" + oldName.Replace("]", "]]") + "]") < 0)
                         return false;
-                    return CreateView(newName, null, null, row["VIEW_DEFINITION"].ToString());
+                    return CreateView(newName, null, row["DESCRIPTION"].ToString(), row["VIEW_DEFINITION"].ToString());
                 }
             return false;
         }
@@ -280,74 +290,6 @@ namespace DBASampleTool
                 return;
             if (RunDDLSQL("DROP VIEW [" + node.Text.Replace("]", "]]") + "]") >= 0)
                 FillTreeView();
-        }
-        #endregion
-
-        #region Stored code and triggers
-        /// <summary>
-        /// Names of the stored procedures, or of the functions
-        /// </summary>
-        private IList EnumStoredCode(bool procedures)
-        {
-            ArrayList names = new ArrayList();
-            if (database == null)
-                return names;
-            using (VistaDBConnection conn = new VistaDBConnection(database))
-            {
-                conn.Open();
-                using (VistaDBCommand cmd = new VistaDBCommand("SELECT DISTINCT PROC_NAME FROM "
-                    + (procedures ? "sp_stored_procedures()" : "sp_udf()") + " ORDER BY PROC_NAME", conn))
-                using (VistaDBDataReader reader = cmd.ExecuteReader())
-                    while (reader.Read())
-                        names.Add(reader.GetString(0));
-            }
-            return names;
-        }
-
-        /// <summary>
-        /// The parameters of a stored procedure or function, in their order
-        /// </summary>
-        private IList EnumStoredObjectParams(string name, bool procedure)
-        {
-            ArrayList parameters = new ArrayList();
-            using (VistaDBConnection conn = new VistaDBConnection(database))
-            {
-                conn.Open();
-                using (VistaDBCommand cmd = new VistaDBCommand("SELECT * FROM "
-                    + (procedure ? "sp_stored_procedures()" : "sp_udf()") + " WHERE PROC_NAME = @procName AND PARAM_ORDER > -1 ORDER BY PARAM_ORDER", conn))
-                {
-                    cmd.Parameters.AddWithValue("@procName", name);
-                    using (VistaDBDataReader reader = cmd.ExecuteReader())
-                        while (reader.Read())
-                        {
-                            VistaDBParameterInformation info = new VistaDBParameterInformation();
-                            info.Orninal = reader.GetInt32(3);
-                            info.Name = reader.GetString(4);
-                            info.Type = (VistaDBType)reader.GetInt32(5);
-                            info.OutParameter = reader.GetBoolean(6);
-                            info.DefaultValue = reader.IsDBNull(7) ? null : reader.GetString(7);
-                            parameters.Add(info);
-                        }
-                }
-            }
-            return parameters;
-        }
-
-        /// <summary>
-        /// The operations a trigger fires on, as text
-        /// </summary>
-        private string ParseTriggerEvent(TriggerAction action)
-        {
-            List<string> events = new List<string>();
-            if ((action & TriggerAction.AfterInsert) != 0) events.Add("Insert");
-            if ((action & TriggerAction.AfterUpdate) != 0) events.Add("Update");
-            if ((action & TriggerAction.AfterDelete) != 0) events.Add("Delete");
-            return string.Join(", ", events.ToArray());
-        }
-
-        private void DropTrigger(string name)
-        {
-            MessageBox.Show("CLR triggers are not kept by this engine.", WindowTitle);
         }
         #endregion
     }
