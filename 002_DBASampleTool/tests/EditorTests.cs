@@ -323,7 +323,7 @@ namespace DBASampleTool.Tests
         }
 
         // Finds the file name box and the accept button of the file dialog.
-        static DialogResult ChooseFile(Form dialog, string file)
+        internal static DialogResult ChooseFile(Form dialog, string file)
         {
             var all = new System.Collections.Generic.List<Control>();
             Action<Control> walk = null;

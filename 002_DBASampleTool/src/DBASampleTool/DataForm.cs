@@ -1,4 +1,5 @@
 using System;
+using System.Collections.Generic;
 using System.Data;
 using System.Drawing;
 using System.Windows.Forms;
@@ -9,21 +10,47 @@ using VistaDB.Provider;
 namespace DBASampleTool
 {
     /// <summary>
-    /// Right-hand grid of a table's rows
+    /// Right-hand grid of a table's rows: a value changed or a row deleted in the grid is written to
+    /// the table at once, a row added (Add Row) when the grid leaves it; null cells show the chosen
+    /// text, font and colour
     /// </summary>
     public class DataForm : Form
     {
         private MainForm mainForm;
         private DataGridView grid;
+        private ToolStripButton addRowButton;
+        private ToolStripButton deleteRowButton;
         private IVistaDBDatabase database;
         private string tableName;
+        private DataBaseConfiguration dbConfig;
+        private string nullText;
+        private Font nullFont;
+        private Color nullColor;
+
+        /// <summary>
+        /// The row id of each row read from the table, by which changes find their row; a row
+        /// not in it is new
+        /// </summary>
+        private Dictionary<DataRow, long> rowIds = new Dictionary<DataRow, long>();
+        private bool saving;
 
         public DataForm(MainForm mainForm)
         {
             this.mainForm = mainForm;
             FormBorderStyle = FormBorderStyle.None;
-            grid = new DataGridView { Dock = DockStyle.Fill };
+            // Rows are added and deleted from the tool strip, not from the grid's new row and Delete
+            // key (which Mono's grid mishandles on a bound table).
+            grid = new DataGridView { Dock = DockStyle.Fill, AllowUserToAddRows = false, AllowUserToDeleteRows = false };
+            grid.DataError += GridDataError;
+            grid.CellPainting += GridCellPainting;
+            grid.RowEnter += delegate(object sender, DataGridViewCellEventArgs e) { InsertNewRows(e.RowIndex); };
+            ToolStrip toolStrip = new ToolStrip();
+            addRowButton = new ToolStripButton("Add Row", null, delegate { AddRow(); });
+            deleteRowButton = new ToolStripButton("Delete Row", null, delegate { DeleteRow(); });
+            toolStrip.Items.Add(addRowButton);
+            toolStrip.Items.Add(deleteRowButton);
             Controls.Add(grid);
+            Controls.Add(toolStrip);
         }
 
         /// <summary>
@@ -34,8 +61,28 @@ namespace DBASampleTool
             get { return grid.DataSource as DataTable; }
         }
 
+        internal DataGridView Grid
+        {
+            get { return grid; }
+        }
+
+        /// <summary>
+        /// Writes what is pending and unbinds the grid; the current row is kept in the database
+        /// configuration
+        /// </summary>
         public void ClearDataBinding()
         {
+            if (Rows != null)
+            {
+                grid.EndEdit();
+                SaveChanges();
+                if (dbConfig != null && grid.CurrentCell != null)
+                {
+                    TableConfigInfo info = dbConfig[tableName];
+                    info.RecNo = grid.CurrentCell.RowIndex;
+                    dbConfig[tableName] = info;
+                }
+            }
             grid.DataSource = null;
         }
 
@@ -44,10 +91,21 @@ namespace DBASampleTool
         {
             this.database = database;
             this.tableName = tableName;
-            grid.ReadOnly = readOnly;
-            grid.DefaultCellStyle.NullValue = nullText;
+            this.dbConfig = dbConfig;
+            this.nullText = nullText;
+            this.nullFont = nullFont;
+            this.nullColor = nullColor;
+            grid.ReadOnly = readOnly || isView;
+            addRowButton.Enabled = !grid.ReadOnly;
+            deleteRowButton.Enabled = !grid.ReadOnly;
             RefreshGrid();
             Show();
+            if (dbConfig != null && Rows != null)
+            {
+                int recNo = dbConfig[tableName].RecNo;
+                if (recNo > 0 && recNo < grid.Rows.Count)
+                    grid.CurrentCell = grid.Rows[recNo].Cells[grid.CurrentCell == null ? 0 : grid.CurrentCell.ColumnIndex];
+            }
         }
 
         public void RefreshGrid()
@@ -58,18 +116,182 @@ namespace DBASampleTool
             {
                 DataTable table = new DataTable(tableName);
                 using (VistaDBConnection conn = new VistaDBConnection(database))
-                {
-                    conn.Open();
-                    using (VistaDBCommand cmd = new VistaDBCommand("SELECT * FROM [" + tableName.Replace("]", "]]") + "]", conn))
-                    using (VistaDBDataAdapter adapter = new VistaDBDataAdapter(cmd))
-                        adapter.Fill(table);
-                }
+                using (VistaDBCommand cmd = new VistaDBCommand("SELECT rowid AS __rowid, * FROM " + QuotedTable, conn))
+                using (VistaDBDataAdapter adapter = new VistaDBDataAdapter(cmd))
+                    adapter.Fill(table);
+                rowIds = new Dictionary<DataRow, long>();
+                foreach (DataRow row in table.Rows)
+                    rowIds[row] = Convert.ToInt64(row[0]);
+                table.Columns.RemoveAt(0);
+                table.AcceptChanges();
+                table.ColumnChanging += TableColumnChanging;
+                table.RowDeleting += TableRowDeleting;
                 grid.DataSource = table;
             }
             catch (VistaDBException ex)
             {
                 Extra.VistaDBErrorBox.Show(ex, "Load table data");
             }
+        }
+
+        private string QuotedTable
+        {
+            get { return "[" + tableName.Replace("]", "]]") + "]"; }
+        }
+
+        private static string Quote(DataColumn column)
+        {
+            return "[" + column.ColumnName.Replace("]", "]]") + "]";
+        }
+
+        /// <summary>
+        /// Adds an empty row at the end of the grid and makes it current
+        /// </summary>
+        internal void AddRow()
+        {
+            if (Rows == null || grid.ReadOnly)
+                return;
+            Rows.Rows.Add(Rows.NewRow());
+            grid.CurrentCell = grid.Rows[grid.Rows.Count - 1].Cells[0];
+        }
+
+        /// <summary>
+        /// Deletes the current row from the grid and the table; the engine's message when it
+        /// refuses
+        /// </summary>
+        internal void DeleteRow()
+        {
+            if (Rows == null || grid.ReadOnly || grid.CurrentRow == null || !(grid.CurrentRow.DataBoundItem is DataRowView))
+                return;
+            try
+            {
+                ((DataRowView)grid.CurrentRow.DataBoundItem).Delete();
+            }
+            catch (VistaDBException ex)
+            {
+                Extra.VistaDBErrorBox.Show(ex, "Delete row");
+            }
+        }
+
+        // A value changed in a row read from the table is written at once; a value the engine
+        // refuses is not taken (the grid's error handler shows the engine's message).
+        private void TableColumnChanging(object sender, DataColumnChangeEventArgs e)
+        {
+            long rowId;
+            if (saving || !rowIds.TryGetValue(e.Row, out rowId))
+                return;
+            using (VistaDBConnection conn = new VistaDBConnection(database))
+                Execute(conn, "UPDATE " + QuotedTable + " SET " + Quote(e.Column) + " = @p0 WHERE rowid = @rowid",
+                    rowId, new List<object> { e.ProposedValue ?? DBNull.Value });
+        }
+
+        // A row deleted in the grid is deleted from the table; a refused delete keeps the row.
+        private void TableRowDeleting(object sender, DataRowChangeEventArgs e)
+        {
+            long rowId;
+            if (saving || !rowIds.TryGetValue(e.Row, out rowId))
+                return;
+            using (VistaDBConnection conn = new VistaDBConnection(database))
+                Execute(conn, "DELETE FROM " + QuotedTable + " WHERE rowid = @rowid", rowId, new List<object>());
+            rowIds.Remove(e.Row);
+        }
+
+        /// <summary>
+        /// Writes the rows added in the grid (when it leaves them, and before the grid is unbound)
+        /// </summary>
+        internal void SaveChanges()
+        {
+            InsertNewRows(-1);
+        }
+
+        // Inserts each new row with a value but the one at the grid's current row; a row the engine refuses
+        // stays in the grid, with the engine's message shown.
+        private void InsertNewRows(int currentRow)
+        {
+            DataTable table = Rows;
+            if (saving || table == null)
+                return;
+            DataRow current = currentRow >= 0 && currentRow < grid.Rows.Count && grid.Rows[currentRow].DataBoundItem is DataRowView
+                ? ((DataRowView)grid.Rows[currentRow].DataBoundItem).Row : null;
+            saving = true;
+            try
+            {
+                using (VistaDBConnection conn = new VistaDBConnection(database))
+                    foreach (DataRow row in table.Select())
+                        if (row != current && !rowIds.ContainsKey(row) && Array.Exists(row.ItemArray, value => value != DBNull.Value))
+                            try
+                            {
+                                Insert(conn, row);
+                            }
+                            catch (VistaDBException ex)
+                            {
+                                Extra.VistaDBErrorBox.Show(ex, "Save table data");
+                            }
+            }
+            finally
+            {
+                saving = false;
+            }
+        }
+
+        // Inserts the row's non-null values, then reads the row back (identity and default values).
+        private void Insert(VistaDBConnection conn, DataRow row)
+        {
+            List<string> columns = new List<string>();
+            List<string> names = new List<string>();
+            List<object> values = new List<object>();
+            foreach (DataColumn column in row.Table.Columns)
+                if (row[column] != DBNull.Value)
+                {
+                    columns.Add(Quote(column));
+                    names.Add("@p" + values.Count);
+                    values.Add(row[column]);
+                }
+            Execute(conn, "INSERT INTO " + QuotedTable + " (" + string.Join(", ", columns.ToArray()) + ") VALUES ("
+                + string.Join(", ", names.ToArray()) + ")", null, values);
+            using (VistaDBCommand cmd = new VistaDBCommand("SELECT rowid AS __rowid, * FROM " + QuotedTable + " WHERE rowid = last_insert_rowid()", conn))
+            using (VistaDBDataReader reader = cmd.ExecuteReader())
+                if (reader.Read())
+                {
+                    rowIds[row] = reader.GetInt64(0);
+                    foreach (DataColumn column in row.Table.Columns)
+                        row[column] = reader[column.ColumnName];
+                }
+            row.AcceptChanges();
+        }
+
+        // Runs a statement with its values as @p0, @p1 ... and the row id as @rowid.
+        private static void Execute(VistaDBConnection conn, string sql, object rowId, List<object> values)
+        {
+            using (VistaDBCommand cmd = new VistaDBCommand(sql, conn))
+            {
+                for (int i = 0; i < values.Count; i++)
+                    cmd.Parameters.AddWithValue("@p" + i, values[i]);
+                if (rowId != null)
+                    cmd.Parameters.AddWithValue("@rowid", rowId);
+                cmd.ExecuteNonQuery();
+            }
+        }
+
+        // Null cells show the chosen text, in the chosen font and colour.
+        private void GridCellPainting(object sender, DataGridViewCellPaintingEventArgs e)
+        {
+            if (e.RowIndex < 0 || e.ColumnIndex < 0 || e.Value != DBNull.Value)
+                return;
+            e.Paint(e.ClipBounds, e.PaintParts & ~DataGridViewPaintParts.ContentForeground);
+            TextRenderer.DrawText(e.Graphics, nullText, nullFont ?? e.CellStyle.Font, e.CellBounds, nullColor,
+                TextFormatFlags.VerticalCenter | TextFormatFlags.EndEllipsis);
+            e.Handled = true;
+        }
+
+        // A value the column cannot take (wrong type, or refused by the engine) is reported, and
+        // the cell stays in edit.
+        private void GridDataError(object sender, DataGridViewDataErrorEventArgs e)
+        {
+            string column = e.ColumnIndex >= 0 ? grid.Columns[e.ColumnIndex].HeaderText : string.Empty;
+            MessageBox.Show(this, "Invalid value for column " + column + ": " + Extra.VistaDBErrorBox.Text(e.Exception), "Table data",
+                MessageBoxButtons.OK, MessageBoxIcon.Error);
+            e.Cancel = true;
         }
     }
 }

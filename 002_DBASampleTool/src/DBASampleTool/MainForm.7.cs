@@ -269,6 +269,8 @@ namespace DBASampleTool
         {
             // A failed rename cancels the edit, so the node keeps its old text.
             e.CancelEdit = !RenameView(e.Node.Text, e.Label);
+            // Label editing is switched on for this one rename only.
+            mainTreeView.LabelEdit = false;
         }
         private void cmCreateUdf_Click(object sender, EventArgs e) { CreateChildForm(TypeOfInfo.Udfs, false); }
         private void cmAlterUdf_Click(object sender, EventArgs e)  { CreateChildForm(TypeOfInfo.Udfs, true);  }

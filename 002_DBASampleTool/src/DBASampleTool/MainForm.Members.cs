@@ -171,6 +171,10 @@ namespace DBASampleTool
         #endregion
 
         #region Views
+        /// <summary>
+        /// Lists the selected view's properties (its column aliases in row 4 and its description in
+        /// row 5, which the alter form reads) and shows its SELECT in the text box under the list
+        /// </summary>
         private void GetViewInformation()
         {
             string viewName = mainTreeView.SelectedNode.Text;
@@ -180,11 +184,12 @@ namespace DBASampleTool
             {
                 if (row["VIEW_NAME"].ToString() != viewName)
                     continue;
+                System.Data.DataTable columns = LoadViewsInformation(viewName, false);
                 string[,] rows =
                 {
                     { "Name", viewName }, { "Type", "View" },
-                    { "Columns", LoadViewsInformation(viewName, false).Rows.Count.ToString() },
-                    { "Updatable", "No" }, { "Aliases", string.Empty }, { "Description", row["DESCRIPTION"].ToString() }
+                    { "Columns", columns.Rows.Count.ToString() },
+                    { "Updatable", "No" }, { "Aliases", ViewAliases(columns) }, { "Description", row["DESCRIPTION"].ToString() }
                 };
                 ListViewItem item = null;
                 for (int i = 0; i < rows.GetLength(0); i++)
@@ -195,6 +200,22 @@ namespace DBASampleTool
                 }
                 PrepareTextBox(row["VIEW_DEFINITION"].ToString(), item);
             }
+        }
+
+        /// <summary>
+        /// The view's column names, comma separated, when its column list renames the columns of
+        /// its SELECT; otherwise empty
+        /// </summary>
+        private static string ViewAliases(System.Data.DataTable columns)
+        {
+            List<string> names = new List<string>();
+            bool renamed = false;
+            foreach (System.Data.DataRow column in columns.Rows)
+            {
+                names.Add(column["COLUMN_NAME"].ToString());
+                renamed |= column["COLUMN_NAME"].ToString() != column["BASE_COLUMN_NAME"].ToString();
+            }
+            return renamed ? string.Join(", ", names.ToArray()) : string.Empty;
         }
 
         /// <summary>
@@ -214,25 +235,74 @@ namespace DBASampleTool
             sqlTextBox.BringToFront();
         }
 
+        /// <summary>
+        /// Runs CREATE VIEW, with the column aliases and the description when given
+        /// </summary>
+        private bool ExecCreateView(string viewName, string aliases, string description, string sqlExpression)
+        {
+            try
+            {
+                using (VistaDBConnection conn = new VistaDBConnection(database))
+                using (VistaDBCommand cmd = new VistaDBCommand("CREATE VIEW [" + viewName.Replace("]", "]]") + "]"
+                    + (string.IsNullOrEmpty(aliases) ? "" : " (" + aliases + ")") + " DESCRIPTION @description AS " + sqlExpression, conn))
+                {
+                    cmd.Parameters.AddWithValue("@description", description ?? string.Empty);
+                    cmd.ExecuteNonQuery();
+                    return true;
+                }
+            }
+            catch (VistaDBException ex)
+            {
+                VistaDBErrorBox.Show(ex, "Create View");
+                return false;
+            }
+        }
+
+        /// <summary>
+        /// Creates the view and shows it in the tree
+        /// </summary>
         private bool CreateView(string viewName, string aliases, string description, string sqlExpression)
         {
-            return RunDDLSQL("CREATE VIEW [" + viewName.Replace("]", "]]") + "] AS " + sqlExpression) >= 0;
+            if (!ExecCreateView(viewName, aliases, description, sqlExpression))
+                return false;
+            FillTreeView();
+            mainTreeView.SelectedNode = FindViewNode(viewName);
+            return true;
         }
 
+        private TreeNode FindViewNode(string viewName)
+        {
+            foreach (TreeNode node in mainTreeView.Nodes[0].Nodes[KeyViews].Nodes)
+                if (node.Text == viewName)
+                    return node;
+            return null;
+        }
+
+        /// <summary>
+        /// Replaces the view's definition (drop and create in one transaction)
+        /// </summary>
         private bool AlterView(string viewName, string aliases, string description, string sqlExpression)
         {
-            if (RunDDLSQL("DROP VIEW [" + viewName.Replace("]", "]]") + "]") < 0)
-                return false;
-            return CreateView(viewName, aliases, description, sqlExpression);
+            database.BeginTransaction();
+            bool done = RunDDLSQL("DROP VIEW [" + viewName.Replace("]", "]]") + "]") >= 0
+                && ExecCreateView(viewName, aliases, description, sqlExpression);
+            if (done)
+                database.CommitTransaction();
+            else
+                database.RollbackTransaction();
+            FillTreeView();
+            return done;
         }
 
+        /// <summary>
+        /// Runs the view's query; the number of rows it returns, or -1 when it fails
+        /// </summary>
         private int TestView(string queryText)
         {
             try
             {
                 using (VistaDBConnection conn = new VistaDBConnection(database))
                 {
-                    conn.Open();
                     System.Data.DataTable table = new System.Data.DataTable();
                     using (VistaDBCommand cmd = new VistaDBCommand(queryText, conn))
                     using (VistaDBDataAdapter adapter = new VistaDBDataAdapter(cmd))
@@ -247,15 +317,26 @@ namespace DBASampleTool
             }
         }
 
+        /// <summary>
+        /// Gives the view a new name, with its definition, aliases and description (the tree
+        /// node's label edit shows the new name)
+        /// </summary>
         private bool RenameView(string oldName, string newName)
         {
-            System.Data.DataTable views = LoadViewsInformation(null, false);
-            foreach (System.Data.DataRow row in views.Rows)
+            if (string.IsNullOrEmpty(newName) || newName == oldName)
+                return false;
+            foreach (System.Data.DataRow row in LoadViewsInformation(null, false).Rows)
                 if (row["VIEW_NAME"].ToString() == oldName)
                 {
-                    if (RunDDLSQL("DROP VIEW [" + oldName.Replace("]", "]]") + "]") < 0)
-                        return false;
-                    return CreateView(newName, null, null, row["VIEW_DEFINITION"].ToString());
+                    string aliases = ViewAliases(LoadViewsInformation(oldName, false));
+                    database.BeginTransaction();
+                    bool done = ExecCreateView(newName, aliases, row["DESCRIPTION"].ToString(), row["VIEW_DEFINITION"].ToString())
+                        && RunDDLSQL("DROP VIEW [" + oldName.Replace("]", "]]") + "]") >= 0;
+                    if (done)
+                        database.CommitTransaction();
+                    else
+                        database.RollbackTransaction();
+                    return done;
                 }
             return false;
         }

@@ -27,7 +27,7 @@ namespace DBASampleTool
             this.mainForm = mainForm;
             FormBorderStyle = FormBorderStyle.None;
             ToolStrip toolStrip = new ToolStrip();
-            toolStrip.Items.Add("Run", null, delegate { RunQuery(); });
+            toolStrip.Items.Add("Run (F5)", null, delegate { RunQuery(); });
             textBoxQuery = new TextBox { Multiline = true, Dock = DockStyle.Top, Height = 150, ScrollBars = ScrollBars.Both, AcceptsTab = true };
             gridResults = new DataGridView { Dock = DockStyle.Fill, ReadOnly = true, AllowUserToAddRows = false };
             textBoxMessages = new TextBox { Multiline = true, Dock = DockStyle.Bottom, Height = 60, ReadOnly = true, ScrollBars = ScrollBars.Vertical };
@@ -36,6 +36,7 @@ namespace DBASampleTool
             Controls.Add(textBoxQuery);
             Controls.Add(toolStrip);
             VisibleChanged += delegate { if (!Visible) mainForm.OnHideSqlWnd(); };
+            textBoxQuery.KeyDown += delegate(object sender, KeyEventArgs e) { if (e.KeyCode == Keys.F5) RunQuery(); };
         }
 
         /// <summary>

@@ -5,6 +5,7 @@ using System;
 using System.Collections.Generic;
 using System.Runtime.InteropServices;
 using System.Text;
+using System.Text.RegularExpressions;
 
 namespace VistaDB.DDA
 {
@@ -61,23 +62,34 @@ namespace VistaDB.DDA
             foreach (var r in Query(db, "SELECT name, sql" + (meta ? ", (SELECT value FROM " + DirectDataAccess.MetaTable + " WHERE name = 'view:' || m.name)" : ", ''")
                 + " FROM sqlite_master m WHERE type='view' ORDER BY name"))
             {
-                string sql = Convert.ToString(r[1]);
-                int i = sql.IndexOf(" AS ", StringComparison.OrdinalIgnoreCase);
-                rows.Add(new object[] { r[0], i < 0 ? sql : sql.Substring(i + 4).Trim(), r[2] ?? "" });
+                rows.Add(new object[] { r[0], Definition(Convert.ToString(r[1])), r[2] ?? "" });
             }
             return rows;
         }
 
+        // The SELECT of a view's CREATE VIEW statement
+        static string Definition(string sql)
+        {
+            Match m = Regex.Match(sql, @"\sAS\s", RegexOptions.IgnoreCase);
+            return m.Success ? sql.Substring(m.Index + m.Length).Trim() : sql;
+        }
+
+        // The base column of each view column is the name its SELECT gives the column (a view's
+        // column list renames them).
         static List<object[]> ViewColumns(IntPtr db, string view)
         {
             var rows = new List<object[]>();
             if (view == null)
                 return rows;
+            var baseNames = new List<string>();
+            foreach (var r in Query(db, "SELECT sql FROM sqlite_master WHERE type = 'view' AND name = '" + view.Replace("'", "''") + "'"))
+                baseNames = ColumnNames(db, Definition(Convert.ToString(r[0])));
             foreach (var r in Query(db, "PRAGMA table_info([" + view.Replace("]", "]]") + "])"))
             {
                 int length;
                 VistaDBType type = TypeMap.FromDeclared(Convert.ToString(r[2]), out length);
-                rows.Add(new object[] { r[1], r[1], type.ToString(), TypeMap.IsExtended(type) ? 1L : 0L, (long)length,
+                int ordinal = Convert.ToInt32(r[0]);
+                rows.Add(new object[] { r[1], ordinal < baseNames.Count ? baseNames[ordinal] : r[1], type.ToString(), TypeMap.IsExtended(type) ? 1L : 0L, (long)length,
                     0L, 0L, "", "", 0L, Convert.ToInt64(r[5]) > 0 ? 1L : 0L, Convert.ToInt64(r[3]) == 0 ? 1L : 0L,
                     null, null, null, r[4], 0L });
             }
@@ -133,6 +145,18 @@ namespace VistaDB.DDA
                 sqlite3_finalize(stmt);
             }
             return rows;
+        }
+
+        static List<string> ColumnNames(IntPtr db, string sql)
+        {
+            var names = new List<string>();
+            IntPtr stmt, tail;
+            if (sqlite3_prepare_v2(db, Encoding.UTF8.GetBytes(sql + "\0"), -1, out stmt, out tail) != SQLITE_OK)
+                return names;
+            for (int i = 0; i < sqlite3_column_count(stmt); i++)
+                names.Add(Utf8(sqlite3_column_name(stmt, i)));
+            sqlite3_finalize(stmt);
+            return names;
         }
 
         static string Utf8(IntPtr p)
@@ -339,6 +363,7 @@ namespace VistaDB.DDA
         [DllImport(Lib)] static extern long sqlite3_column_int64(IntPtr stmt, int i);
         [DllImport(Lib)] static extern double sqlite3_column_double(IntPtr stmt, int i);
         [DllImport(Lib)] static extern IntPtr sqlite3_column_text(IntPtr stmt, int i);
+        [DllImport(Lib)] static extern IntPtr sqlite3_column_name(IntPtr stmt, int i);
         [DllImport(Lib)] static extern IntPtr sqlite3_errmsg(IntPtr db);
         [DllImport(Lib)] static extern IntPtr sqlite3_value_text(IntPtr value);
         [DllImport(Lib)] static extern void sqlite3_result_null(IntPtr ctx);

@@ -74,6 +74,7 @@ namespace VistaDB.Provider
         {
             if (connection == null || connection.State != ConnectionState.Open)
                 throw new InvalidOperationException("The command's connection is not open.");
+            connection.ResetChanges();
             var cmd = new SqliteCommand(CommandText, connection.sqlite);
             if (transaction != null)
                 cmd.Transaction = transaction.sqlite;
@@ -83,6 +84,7 @@ namespace VistaDB.Provider
                 sp.Value = p.Value ?? DBNull.Value;
                 cmd.Parameters.Add(sp);
             }
+            ViewStatements.Apply(cmd);
             return cmd;
         }
 

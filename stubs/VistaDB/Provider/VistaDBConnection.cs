@@ -63,6 +63,8 @@ namespace VistaDB.Provider
 
         public override void Open()
         {
+            if (database != null)
+                return;
             if (State == ConnectionState.Open)
                 throw new InvalidOperationException("The connection is already open.");
             string file = DataSource;
@@ -84,7 +86,7 @@ namespace VistaDB.Provider
 
         public override void Close()
         {
-            if (sqlite != null)
+            if (sqlite != null && database == null)
                 sqlite.Close();
         }
 
@@ -119,7 +121,8 @@ namespace VistaDB.Provider
         {
             if (disposing && sqlite != null)
             {
-                sqlite.Dispose();
+                if (database == null)
+                    sqlite.Dispose();
                 sqlite = null;
             }
             base.Dispose(disposing);
