@@ -26,6 +26,7 @@ namespace DBASampleTool
             this.testView = testView;
             this.alter = alter;
             Text = alter ? "Alter View" : "Create View";
+            ClientSize = new Size(544, 370);
             textBoxName = DialogLayout.AddRow(this, "Name:", new TextBox { ReadOnly = alter });
             textBoxAliases = DialogLayout.AddRow(this, "Column aliases:", new TextBox());
             textBoxDescription = DialogLayout.AddRow(this, "Description:", new TextBox());
@@ -44,7 +45,6 @@ namespace DBASampleTool
             save.Click += delegate { if (Save()) Close(); };
             close.Click += delegate { Close(); };
             Controls.AddRange(new Control[] { test, save, close });
-            ClientSize = new Size(544, 370);
             FormClosed += delegate { closeForm(this); };
         }
 

@@ -627,6 +627,7 @@ namespace DBASampleTool
                 dataGridView.ShowCellErrors = false;
                 dataGridView.ShowRowErrors = false;
                 dataGridView.ReadOnly = true;
+                dataGridView.AllowUserToAddRows = false;
                 dataGridView.DataError += GridDataError;
                 dataGridView.Dock = DockStyle.Fill;
             }
