@@ -10,9 +10,9 @@ using VistaDB.Provider;
 namespace DBASampleTool
 {
     /// <summary>
-    /// Right-hand grid of a table's rows: a value changed or a row deleted in the grid is written to
-    /// the table at once, a row added (Add Row) when the grid leaves it; null cells show the chosen
-    /// text, font and colour
+    /// Right-hand grid of a table's rows, through the engine's row access: a value changed or a row
+    /// deleted in the grid is written to the table at once, a row added (Add Row) when the grid
+    /// leaves it; null cells show the chosen text, font and colour
     /// </summary>
     public class DataForm : Form
     {
@@ -108,6 +108,10 @@ namespace DBASampleTool
             }
         }
 
+        /// <summary>
+        /// Reads the table's rows again (through the engine's row access; the column types come
+        /// from the table's SQL)
+        /// </summary>
         public void RefreshGrid()
         {
             if (database == null || tableName == null)
@@ -116,13 +120,19 @@ namespace DBASampleTool
             {
                 DataTable table = new DataTable(tableName);
                 using (VistaDBConnection conn = new VistaDBConnection(database))
-                using (VistaDBCommand cmd = new VistaDBCommand("SELECT rowid AS __rowid, * FROM " + QuotedTable, conn))
+                using (VistaDBCommand cmd = new VistaDBCommand("SELECT * FROM " + QuotedTable + " WHERE 0 = 1", conn))
                 using (VistaDBDataAdapter adapter = new VistaDBDataAdapter(cmd))
                     adapter.Fill(table);
                 rowIds = new Dictionary<DataRow, long>();
-                foreach (DataRow row in table.Rows)
-                    rowIds[row] = Convert.ToInt64(row[0]);
-                table.Columns.RemoveAt(0);
+                using (IVistaDBTable data = database.OpenTable(tableName, false, true))
+                    for (data.First(); !data.EndOfTable; data.Next())
+                    {
+                        DataRow row = table.NewRow();
+                        foreach (DataColumn column in table.Columns)
+                            row[column] = data.Get(column.ColumnName) ?? DBNull.Value;
+                        table.Rows.Add(row);
+                        rowIds[row] = data.RowId;
+                    }
                 table.AcceptChanges();
                 table.ColumnChanging += TableColumnChanging;
                 table.RowDeleting += TableRowDeleting;
@@ -137,11 +147,6 @@ namespace DBASampleTool
         private string QuotedTable
         {
             get { return "[" + tableName.Replace("]", "]]") + "]"; }
-        }
-
-        private static string Quote(DataColumn column)
-        {
-            return "[" + column.ColumnName.Replace("]", "]]") + "]";
         }
 
         /// <summary>
@@ -180,9 +185,9 @@ namespace DBASampleTool
             long rowId;
             if (saving || !rowIds.TryGetValue(e.Row, out rowId))
                 return;
-            using (VistaDBConnection conn = new VistaDBConnection(database))
-                Execute(conn, "UPDATE " + QuotedTable + " SET " + Quote(e.Column) + " = @p0 WHERE rowid = @rowid",
-                    rowId, new List<object> { e.ProposedValue ?? DBNull.Value });
+            using (IVistaDBTable data = database.OpenTable(tableName, false, false))
+                if (data.Seek(rowId))
+                    data.Put(new Dictionary<string, object> { { e.Column.ColumnName, e.ProposedValue == DBNull.Value ? null : e.ProposedValue } });
         }
 
         // A row deleted in the grid is deleted from the table; a refused delete keeps the row.
@@ -191,8 +196,9 @@ namespace DBASampleTool
             long rowId;
             if (saving || !rowIds.TryGetValue(e.Row, out rowId))
                 return;
-            using (VistaDBConnection conn = new VistaDBConnection(database))
-                Execute(conn, "DELETE FROM " + QuotedTable + " WHERE rowid = @rowid", rowId, new List<object>());
+            using (IVistaDBTable data = database.OpenTable(tableName, false, false))
+                if (data.Seek(rowId))
+                    data.Delete();
             rowIds.Remove(e.Row);
         }
 
@@ -216,12 +222,12 @@ namespace DBASampleTool
             saving = true;
             try
             {
-                using (VistaDBConnection conn = new VistaDBConnection(database))
+                using (IVistaDBTable data = database.OpenTable(tableName, false, false))
                     foreach (DataRow row in table.Select())
                         if (row != current && !rowIds.ContainsKey(row) && Array.Exists(row.ItemArray, value => value != DBNull.Value))
                             try
                             {
-                                Insert(conn, row);
+                                Insert(data, row);
                             }
                             catch (VistaDBException ex)
                             {
@@ -235,42 +241,16 @@ namespace DBASampleTool
         }
 
         // Inserts the row's non-null values, then reads the row back (identity and default values).
-        private void Insert(VistaDBConnection conn, DataRow row)
+        private void Insert(IVistaDBTable data, DataRow row)
         {
-            List<string> columns = new List<string>();
-            List<string> names = new List<string>();
-            List<object> values = new List<object>();
+            Dictionary<string, object> values = new Dictionary<string, object>();
             foreach (DataColumn column in row.Table.Columns)
                 if (row[column] != DBNull.Value)
-                {
-                    columns.Add(Quote(column));
-                    names.Add("@p" + values.Count);
-                    values.Add(row[column]);
-                }
-            Execute(conn, "INSERT INTO " + QuotedTable + " (" + string.Join(", ", columns.ToArray()) + ") VALUES ("
-                + string.Join(", ", names.ToArray()) + ")", null, values);
-            using (VistaDBCommand cmd = new VistaDBCommand("SELECT rowid AS __rowid, * FROM " + QuotedTable + " WHERE rowid = last_insert_rowid()", conn))
-            using (VistaDBDataReader reader = cmd.ExecuteReader())
-                if (reader.Read())
-                {
-                    rowIds[row] = reader.GetInt64(0);
-                    foreach (DataColumn column in row.Table.Columns)
-                        row[column] = reader[column.ColumnName];
-                }
+                    values[column.ColumnName] = row[column];
+            rowIds[row] = data.Insert(values);
+            foreach (DataColumn column in row.Table.Columns)
+                row[column] = data.Get(column.ColumnName) ?? DBNull.Value;
             row.AcceptChanges();
-        }
-
-        // Runs a statement with its values as @p0, @p1 ... and the row id as @rowid.
-        private static void Execute(VistaDBConnection conn, string sql, object rowId, List<object> values)
-        {
-            using (VistaDBCommand cmd = new VistaDBCommand(sql, conn))
-            {
-                for (int i = 0; i < values.Count; i++)
-                    cmd.Parameters.AddWithValue("@p" + i, values[i]);
-                if (rowId != null)
-                    cmd.Parameters.AddWithValue("@rowid", rowId);
-                cmd.ExecuteNonQuery();
-            }
         }
 
         // Null cells show the chosen text, in the chosen font and colour.

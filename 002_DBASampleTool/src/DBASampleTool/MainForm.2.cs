@@ -866,7 +866,7 @@ namespace DBASampleTool
             {
                 // Dropping a table can remove relationships, so the Relationships node is refilled
                 // straight away.
-                mainTreeView.Nodes.Remove(mainTreeView.SelectedNode);
+                mainTreeView.SelectedNode.Remove();
                 TreeNode node = mainTreeView.Nodes[0].Nodes[KeyRels];
                 node.Nodes.Clear();
                 FillTreeViewNode(TypeOfInfo.Relationships, node);
@@ -976,7 +976,7 @@ namespace DBASampleTool
         {
             if (DropTable())
             {
-                mainTreeView.Nodes.Remove(mainTreeView.SelectedNode);
+                mainTreeView.SelectedNode.Remove();
                 TreeNode node = mainTreeView.Nodes[0].Nodes[KeyRels];
                 node.Nodes.Clear();
                 FillTreeViewNode(TypeOfInfo.Relationships, node);
@@ -1136,7 +1136,7 @@ namespace DBASampleTool
         {
             if (DropTable())
             {
-                mainTreeView.Nodes.Remove(mainTreeView.SelectedNode);
+                mainTreeView.SelectedNode.Remove();
                 TreeNode node = mainTreeView.Nodes[0].Nodes[KeyRels];
                 node.Nodes.Clear();
                 FillTreeViewNode(TypeOfInfo.Relationships, node);

@@ -37,7 +37,13 @@ namespace VistaDB.DDA
         long RowCount { get; }
         void Close();
         void First();
+        void Next();
         void Delete();
+        long RowId { get; }
+        object Get(string columnName);
+        bool Seek(long rowId);
+        long Insert(IDictionary<string, object> values);
+        void Put(IDictionary<string, object> values);
         object Evaluate(string expression);
         void SetDDAEventDelegate(VistaDBDDAEventDelegate eventDelegate);
         void CreateIndex(string name, string keyExpression, bool primary, bool unique);
@@ -165,6 +171,10 @@ namespace VistaDB.DDA
         VistaDBSchemaCollection<IVistaDBIdentityInformation> Identities { get; }
         VistaDBSchemaCollection<IVistaDBDefaultValueInformation> DefaultValues { get; }
         void DropColumn(string columnName);
+        IVistaDBColumnAttributes AddColumn(string columnName, VistaDBType type, int maxLength);
+        void AlterColumnName(string oldName, string newName);
+        void AlterColumnType(string columnName, VistaDBType type, int maxLength);
+        void DefineColumnAttributes(string columnName, bool allowNull, string caption, string description);
     }
 
     public interface IVistaDBAssemblyInformation
