@@ -97,17 +97,21 @@ namespace DBASampleTool.Tests
                     grid.CancelEdit();
                     // a value the table refuses is not taken
                     Assert.Contains("NOT NULL", Assert.Throws<VistaDB.Diagnostic.VistaDBException>(() => data.Rows.Rows[1]["Name"] = DBNull.Value).Message);
+                    // leaving the data view writes a new row too
+                    data.AddRow();
+                    Type(grid, 3, "Name", "Eve");
+                    Tree(f).SelectedNode = Node(f, "data.vdb5", "Tables", "People", "Columns");
 
                     Ui.Call(f, "ClearDatabase");
                     f.SetDDAConnectionParamethres(file, null, VistaDBDatabaseOpenMode.NonexclusiveReadOnly, false);
                     Assert.True(f.OpenDatabase(false));
                     Tree(f).SelectedNode = Node(f, "data.vdb5", "Tables", "People", "Data");
-                    Assert.Equal(new[] { "Anna", "Bob", "Dan" }, Column(data.Rows, "Name"));
-                    Assert.Equal(new[] { "30", "", "7" }, Column(data.Rows, "Age"));
+                    Assert.Equal(new[] { "Anna", "Bob", "Dan", "Eve" }, Column(data.Rows, "Name"));
+                    Assert.Equal(new[] { "30", "", "7", "" }, Column(data.Rows, "Age"));
                     // read-only database: read-only grid, and SQL that writes is refused
                     Assert.True(grid.ReadOnly);
                     data.AddRow();
-                    Assert.Equal(3, data.Rows.Rows.Count);
+                    Assert.Equal(4, data.Rows.Rows.Count);
                     Assert.Contains("readonly", Sql(f, "DELETE FROM People").Messages);
                     Ui.Call(f, "ClearDatabase");
                     Assert.DoesNotContain("unexpected", d.Seen);

@@ -44,6 +44,8 @@ namespace DBASampleTool
             grid.DataError += GridDataError;
             grid.CellPainting += GridCellPainting;
             grid.RowEnter += delegate(object sender, DataGridViewCellEventArgs e) { InsertNewRows(e.RowIndex); };
+            // leaving the data view (another tree node, closing the database) writes a new row too
+            VisibleChanged += delegate { if (!Visible && Rows != null) { grid.EndEdit(); SaveChanges(); } };
             ToolStrip toolStrip = new ToolStrip();
             addRowButton = new ToolStripButton("Add Row", null, delegate { AddRow(); });
             deleteRowButton = new ToolStripButton("Delete Row", null, delegate { DeleteRow(); });
@@ -215,7 +217,7 @@ namespace DBASampleTool
         private void InsertNewRows(int currentRow)
         {
             DataTable table = Rows;
-            if (saving || table == null)
+            if (saving || table == null || database == null || database.IsClosed)
                 return;
             DataRow current = currentRow >= 0 && currentRow < grid.Rows.Count && grid.Rows[currentRow].DataBoundItem is DataRowView
                 ? ((DataRowView)grid.Rows[currentRow].DataBoundItem).Row : null;
