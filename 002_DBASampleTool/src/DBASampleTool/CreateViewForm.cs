@@ -1,10 +1,11 @@
-using System;
+using System.Drawing;
 using System.Windows.Forms;
 
 namespace DBASampleTool
 {
     /// <summary>
-    /// Creates or alters a view: name, column aliases, description and its query (child window)
+    /// Creates or alters a view (child window): its name, column aliases, description and SELECT;
+    /// Test runs the SELECT
     /// </summary>
     public class CreateViewForm : Form
     {
@@ -16,7 +17,6 @@ namespace DBASampleTool
         private TextBox textBoxAliases;
         private TextBox textBoxDescription;
         private TextBox textBoxSql;
-        private Label labelTest;
 
         public CreateViewForm(CreateViewDelegate createView, AlterViewDelefate alterView, TestViewDelegate testView,
             CloseChildFormDelegate closeForm, bool alter)
@@ -26,48 +26,54 @@ namespace DBASampleTool
             this.testView = testView;
             this.alter = alter;
             Text = alter ? "Alter View" : "Create View";
-            textBoxName = DialogLayout.AddRow(this, "View name:", new TextBox { ReadOnly = alter });
+            ClientSize = new Size(544, 370);
+            textBoxName = DialogLayout.AddRow(this, "Name:", new TextBox { ReadOnly = alter });
             textBoxAliases = DialogLayout.AddRow(this, "Column aliases:", new TextBox());
             textBoxDescription = DialogLayout.AddRow(this, "Description:", new TextBox());
-            textBoxSql = new TextBox { Multiline = true, ScrollBars = ScrollBars.Both, Left = 12, Top = 100, Width = 398, Height = 150 };
+            Controls.Add(new Label { Text = "SELECT statement:", Left = 12, Top = 105, Width = 200 });
+            textBoxSql = new TextBox
+            {
+                Multiline = true, ScrollBars = ScrollBars.Both, AcceptsReturn = true, Left = 12, Top = 125,
+                Width = 520, Height = 200, Anchor = AnchorStyles.Left | AnchorStyles.Top | AnchorStyles.Right | AnchorStyles.Bottom
+            };
             Controls.Add(textBoxSql);
-            labelTest = new Label { Left = 12, Top = 260, Width = 220 };
-            Controls.Add(labelTest);
-            Button buttonTest = new Button { Text = "Test", Left = 250, Top = 256, Width = 75 };
-            buttonTest.Click += delegate { Test(); };
-            Button buttonOK = new Button { Text = alter ? "Alter" : "Create", Left = 335, Top = 256, Width = 75 };
-            buttonOK.Click += delegate { Save(); };
-            Controls.Add(buttonTest);
-            Controls.Add(buttonOK);
-            ClientSize = new System.Drawing.Size(424, 290);
+            AnchorStyles bottom = AnchorStyles.Bottom | AnchorStyles.Right;
+            Button test = new Button { Text = "Test", Left = 282, Top = 335, Anchor = bottom };
+            Button save = new Button { Text = alter ? "Alter" : "Create", Left = 367, Top = 335, Anchor = bottom };
+            Button close = new Button { Text = "Close", Left = 452, Top = 335, Anchor = bottom };
+            test.Click += delegate { Test(); };
+            save.Click += delegate { if (Save()) Close(); };
+            close.Click += delegate { Close(); };
+            Controls.AddRange(new Control[] { test, save, close });
             FormClosed += delegate { closeForm(this); };
         }
 
         public string ViewName { get { return textBoxName.Text; } set { textBoxName.Text = value; } }
+
         public string SqlExpression { get { return textBoxSql.Text; } set { textBoxSql.Text = value; } }
+
         public string Description { get { return textBoxDescription.Text; } set { textBoxDescription.Text = value; } }
+
         public string Aliases { get { return textBoxAliases.Text; } set { textBoxAliases.Text = value; } }
 
         /// <summary>
-        /// Runs the query and shows how many rows it gives; -1 when it failed
+        /// Runs the SELECT and tells how many rows it returns (a failure is shown by MainForm)
         /// </summary>
         internal int Test()
         {
             int rows = testView(SqlExpression);
-            labelTest.Text = rows < 0 ? "The query failed" : rows + " row(s)";
+            if (rows >= 0)
+                MessageBox.Show(this, "The statement returned " + rows + " row(s).", Text, MessageBoxButtons.OK, MessageBoxIcon.Information);
             return rows;
         }
 
         /// <summary>
-        /// Creates or alters the view; closes the form when that succeeded
+        /// Creates or alters the view; true when it was done
         /// </summary>
         internal bool Save()
         {
-            bool done = alter ? alterView(ViewName, Aliases, Description, SqlExpression)
+            return alter ? alterView(ViewName, Aliases, Description, SqlExpression)
                 : createView(ViewName, Aliases, Description, SqlExpression);
-            if (done)
-                Close();
-            return done;
         }
     }
 }

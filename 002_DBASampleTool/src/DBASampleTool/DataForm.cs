@@ -5,34 +5,54 @@ using System.Drawing;
 using System.Windows.Forms;
 using VistaDB.DDA;
 using VistaDB.Diagnostic;
+using VistaDB.Provider;
 
 namespace DBASampleTool
 {
     /// <summary>
-    /// Right-hand grid of a table's rows: rows added, edited or deleted in the grid are written to
-    /// the table at once (through the database's own connection, so the toolbar's transactions
-    /// hold them)
+    /// Right-hand grid of a table's rows, through the engine's row access: a value changed or a row
+    /// deleted in the grid is written to the table at once, a row added (Add Row) when the grid
+    /// leaves it; null cells show the chosen text, font and colour
     /// </summary>
     public class DataForm : Form
     {
-        private const string RowIdColumn = "__rowid";
         private MainForm mainForm;
         private DataGridView grid;
+        private ToolStripButton addRowButton;
+        private ToolStripButton deleteRowButton;
         private IVistaDBDatabase database;
         private string tableName;
         private DataBaseConfiguration dbConfig;
+        private string nullText;
         private Font nullFont;
         private Color nullColor;
-        private bool loading;
+
+        /// <summary>
+        /// The row id of each row read from the table, by which changes find their row; a row
+        /// not in it is new
+        /// </summary>
+        private Dictionary<DataRow, long> rowIds = new Dictionary<DataRow, long>();
+        private bool saving;
 
         public DataForm(MainForm mainForm)
         {
             this.mainForm = mainForm;
             FormBorderStyle = FormBorderStyle.None;
-            grid = new DataGridView { Dock = DockStyle.Fill };
-            grid.DataError += grid_DataError;
-            grid.CellFormatting += grid_CellFormatting;
+            // Rows are added and deleted from the tool strip, not from the grid's new row and Delete
+            // key (which Mono's grid mishandles on a bound table).
+            grid = new DataGridView { Dock = DockStyle.Fill, AllowUserToAddRows = false, AllowUserToDeleteRows = false };
+            grid.DataError += GridDataError;
+            grid.CellPainting += GridCellPainting;
+            grid.RowEnter += delegate(object sender, DataGridViewCellEventArgs e) { InsertNewRows(e.RowIndex); };
+            // leaving the data view (another tree node, closing the database) writes a new row too
+            VisibleChanged += delegate { if (!Visible && Rows != null) { grid.EndEdit(); SaveChanges(); } };
+            ToolStrip toolStrip = new ToolStrip();
+            addRowButton = new ToolStripButton("Add Row", null, delegate { AddRow(); });
+            deleteRowButton = new ToolStripButton("Delete Row", null, delegate { DeleteRow(); });
+            toolStrip.Items.Add(addRowButton);
+            toolStrip.Items.Add(deleteRowButton);
             Controls.Add(grid);
+            Controls.Add(toolStrip);
         }
 
         /// <summary>
@@ -49,15 +69,21 @@ namespace DBASampleTool
         }
 
         /// <summary>
-        /// Keeps the current row in the database configuration and unbinds the grid
+        /// Writes what is pending and unbinds the grid; the current row is kept in the database
+        /// configuration
         /// </summary>
         public void ClearDataBinding()
         {
-            if (tableName != null && dbConfig != null && grid.CurrentCell != null)
+            if (Rows != null)
             {
-                TableConfigInfo info = dbConfig[tableName];
-                info.RecNo = grid.CurrentCell.RowIndex;
-                dbConfig[tableName] = info;
+                grid.EndEdit();
+                SaveChanges();
+                if (dbConfig != null && grid.CurrentCell != null)
+                {
+                    TableConfigInfo info = dbConfig[tableName];
+                    info.RecNo = grid.CurrentCell.RowIndex;
+                    dbConfig[tableName] = info;
+                }
             }
             grid.DataSource = null;
         }
@@ -68,20 +94,25 @@ namespace DBASampleTool
             this.database = database;
             this.tableName = tableName;
             this.dbConfig = dbConfig;
+            this.nullText = nullText;
             this.nullFont = nullFont;
             this.nullColor = nullColor;
-            grid.ReadOnly = readOnly;
-            grid.AllowUserToAddRows = grid.AllowUserToDeleteRows = !readOnly;
-            grid.DefaultCellStyle.NullValue = nullText;
+            grid.ReadOnly = readOnly || isView;
+            addRowButton.Enabled = !grid.ReadOnly;
+            deleteRowButton.Enabled = !grid.ReadOnly;
             RefreshGrid();
             Show();
-            int recNo = dbConfig == null ? 0 : dbConfig[tableName].RecNo;
-            if (recNo > 0 && recNo < grid.Rows.Count && grid.Columns.Count > 1)
-                grid.CurrentCell = grid.Rows[recNo].Cells[1];
+            if (dbConfig != null && Rows != null)
+            {
+                int recNo = dbConfig[tableName].RecNo;
+                if (recNo > 0 && recNo < grid.Rows.Count)
+                    grid.CurrentCell = grid.Rows[recNo].Cells[grid.CurrentCell == null ? 0 : grid.CurrentCell.ColumnIndex];
+            }
         }
 
         /// <summary>
-        /// Reads the table's rows again
+        /// Reads the table's rows again (through the engine's row access; the column types come
+        /// from the table's SQL)
         /// </summary>
         public void RefreshGrid()
         {
@@ -89,131 +120,160 @@ namespace DBASampleTool
                 return;
             try
             {
-                loading = true;
                 DataTable table = new DataTable(tableName);
-                table.Columns.Add(RowIdColumn, typeof(long));
-                foreach (IVistaDBColumnAttributes column in database.TableSchema(tableName))
-                    table.Columns.Add(column.Name, column.SystemType);
-                List<object[]> rows = new List<object[]>();
+                using (VistaDBConnection conn = new VistaDBConnection(database))
+                using (VistaDBCommand cmd = new VistaDBCommand("SELECT * FROM " + QuotedTable + " WHERE 0 = 1", conn))
+                using (VistaDBDataAdapter adapter = new VistaDBDataAdapter(cmd))
+                    adapter.Fill(table);
+                rowIds = new Dictionary<DataRow, long>();
                 using (IVistaDBTable data = database.OpenTable(tableName, false, true))
                     for (data.First(); !data.EndOfTable; data.Next())
                     {
-                        object[] values = new object[table.Columns.Count];
-                        values[0] = data.RowId;
-                        for (int i = 1; i < values.Length; i++)
-                            values[i] = data.Get(table.Columns[i].ColumnName) ?? DBNull.Value;
-                        rows.Add(values);
+                        DataRow row = table.NewRow();
+                        foreach (DataColumn column in table.Columns)
+                            row[column] = data.Get(column.ColumnName) ?? DBNull.Value;
+                        table.Rows.Add(row);
+                        rowIds[row] = data.RowId;
                     }
-                // a column holding values its type cannot take shows them as they are stored
-                for (int i = 1; i < table.Columns.Count; i++)
-                    foreach (object[] values in rows)
-                        if (!Fits(values[i], table.Columns[i].DataType))
-                        {
-                            table.Columns[i].DataType = typeof(object);
-                            break;
-                        }
-                foreach (object[] values in rows)
-                    table.Rows.Add(values);
                 table.AcceptChanges();
-                table.RowChanged += table_RowChanged;
-                table.RowDeleting += table_RowDeleting;
+                table.ColumnChanging += TableColumnChanging;
+                table.RowDeleting += TableRowDeleting;
                 grid.DataSource = table;
-                grid.Columns[RowIdColumn].Visible = false;
             }
             catch (VistaDBException ex)
             {
                 Extra.VistaDBErrorBox.Show(ex, "Load table data");
             }
-            finally
-            {
-                loading = false;
-            }
         }
 
-        private static bool Fits(object value, Type type)
+        private string QuotedTable
         {
-            try
-            {
-                if (value != DBNull.Value && type != typeof(object))
-                    Convert.ChangeType(value, type);
-                return true;
-            }
-            catch (Exception)
-            {
-                return false;
-            }
+            get { return "[" + tableName.Replace("]", "]]") + "]"; }
         }
 
-        private static Dictionary<string, object> Values(DataRow row, bool withNulls)
+        /// <summary>
+        /// Adds an empty row at the end of the grid and makes it current
+        /// </summary>
+        internal void AddRow()
         {
-            Dictionary<string, object> values = new Dictionary<string, object>();
-            foreach (DataColumn column in row.Table.Columns)
-                if (column.ColumnName != RowIdColumn && (withNulls || row[column] != DBNull.Value))
-                    values[column.ColumnName] = row[column] == DBNull.Value ? null : row[column];
-            return values;
+            if (Rows == null || grid.ReadOnly)
+                return;
+            Rows.Rows.Add(Rows.NewRow());
+            grid.CurrentCell = grid.Rows[grid.Rows.Count - 1].Cells[0];
         }
 
-        private void table_RowChanged(object sender, DataRowChangeEventArgs e)
+        /// <summary>
+        /// Deletes the current row from the grid and the table; the engine's message when it
+        /// refuses
+        /// </summary>
+        internal void DeleteRow()
         {
-            if (loading || (e.Action != DataRowAction.Add && e.Action != DataRowAction.Change))
+            if (Rows == null || grid.ReadOnly || grid.CurrentRow == null || !(grid.CurrentRow.DataBoundItem is DataRowView))
                 return;
             try
             {
-                using (IVistaDBTable data = database.OpenTable(tableName, false, false))
-                {
-                    if (e.Action == DataRowAction.Add)
-                    {
-                        loading = true;
-                        e.Row[RowIdColumn] = data.Insert(Values(e.Row, false));
-                    }
-                    else if (data.Seek((long)e.Row[RowIdColumn]))
-                        data.Put(Values(e.Row, true));
-                }
-                e.Row.AcceptChanges();
-            }
-            catch (VistaDBException ex)
-            {
-                Extra.VistaDBErrorBox.Show(ex, "Save row");
-                BeginInvoke((Action)RefreshGrid);
-            }
-            finally
-            {
-                loading = false;
-            }
-        }
-
-        private void table_RowDeleting(object sender, DataRowChangeEventArgs e)
-        {
-            if (loading || e.Row.RowState == DataRowState.Added)
-                return;
-            try
-            {
-                using (IVistaDBTable data = database.OpenTable(tableName, false, false))
-                    if (data.Seek((long)e.Row[RowIdColumn]))
-                        data.Delete();
+                ((DataRowView)grid.CurrentRow.DataBoundItem).Delete();
             }
             catch (VistaDBException ex)
             {
                 Extra.VistaDBErrorBox.Show(ex, "Delete row");
-                BeginInvoke((Action)RefreshGrid);
             }
         }
 
-        // A value that does not fit its column is reported, and the cell keeps being edited.
-        private void grid_DataError(object sender, DataGridViewDataErrorEventArgs e)
+        // A value changed in a row read from the table is written at once; a value the engine
+        // refuses is not taken (the grid's error handler shows the engine's message).
+        private void TableColumnChanging(object sender, DataColumnChangeEventArgs e)
         {
-            MessageBox.Show(this, e.Exception.Message, "Wrong value in " + grid.Columns[e.ColumnIndex].HeaderText,
-                MessageBoxButtons.OK, MessageBoxIcon.Warning);
-            e.ThrowException = false;
+            long rowId;
+            if (saving || !rowIds.TryGetValue(e.Row, out rowId))
+                return;
+            using (IVistaDBTable data = database.OpenTable(tableName, false, false))
+                if (data.Seek(rowId))
+                    data.Put(new Dictionary<string, object> { { e.Column.ColumnName, e.ProposedValue == DBNull.Value ? null : e.ProposedValue } });
         }
 
-        private void grid_CellFormatting(object sender, DataGridViewCellFormattingEventArgs e)
+        // A row deleted in the grid is deleted from the table; a refused delete keeps the row.
+        private void TableRowDeleting(object sender, DataRowChangeEventArgs e)
         {
-            if (e.Value == DBNull.Value || e.Value == null)
+            long rowId;
+            if (saving || !rowIds.TryGetValue(e.Row, out rowId))
+                return;
+            using (IVistaDBTable data = database.OpenTable(tableName, false, false))
+                if (data.Seek(rowId))
+                    data.Delete();
+            rowIds.Remove(e.Row);
+        }
+
+        /// <summary>
+        /// Writes the rows added in the grid (when it leaves them, and before the grid is unbound)
+        /// </summary>
+        internal void SaveChanges()
+        {
+            InsertNewRows(-1);
+        }
+
+        // Inserts each new row with a value but the one at the grid's current row; a row the engine refuses
+        // stays in the grid, with the engine's message shown.
+        private void InsertNewRows(int currentRow)
+        {
+            DataTable table = Rows;
+            if (saving || table == null || database == null || database.IsClosed)
+                return;
+            DataRow current = currentRow >= 0 && currentRow < grid.Rows.Count && grid.Rows[currentRow].DataBoundItem is DataRowView
+                ? ((DataRowView)grid.Rows[currentRow].DataBoundItem).Row : null;
+            saving = true;
+            try
             {
-                e.CellStyle.Font = nullFont;
-                e.CellStyle.ForeColor = nullColor;
+                using (IVistaDBTable data = database.OpenTable(tableName, false, false))
+                    foreach (DataRow row in table.Select())
+                        if (row != current && !rowIds.ContainsKey(row) && Array.Exists(row.ItemArray, value => value != DBNull.Value))
+                            try
+                            {
+                                Insert(data, row);
+                            }
+                            catch (VistaDBException ex)
+                            {
+                                Extra.VistaDBErrorBox.Show(ex, "Save table data");
+                            }
             }
+            finally
+            {
+                saving = false;
+            }
+        }
+
+        // Inserts the row's non-null values, then reads the row back (identity and default values).
+        private void Insert(IVistaDBTable data, DataRow row)
+        {
+            Dictionary<string, object> values = new Dictionary<string, object>();
+            foreach (DataColumn column in row.Table.Columns)
+                if (row[column] != DBNull.Value)
+                    values[column.ColumnName] = row[column];
+            rowIds[row] = data.Insert(values);
+            foreach (DataColumn column in row.Table.Columns)
+                row[column] = data.Get(column.ColumnName) ?? DBNull.Value;
+            row.AcceptChanges();
+        }
+
+        // Null cells show the chosen text, in the chosen font and colour.
+        private void GridCellPainting(object sender, DataGridViewCellPaintingEventArgs e)
+        {
+            if (e.RowIndex < 0 || e.ColumnIndex < 0 || e.Value != DBNull.Value)
+                return;
+            e.Paint(e.ClipBounds, e.PaintParts & ~DataGridViewPaintParts.ContentForeground);
+            TextRenderer.DrawText(e.Graphics, nullText, nullFont ?? e.CellStyle.Font, e.CellBounds, nullColor,
+                TextFormatFlags.VerticalCenter | TextFormatFlags.EndEllipsis);
+            e.Handled = true;
+        }
+
+        // A value the column cannot take (wrong type, or refused by the engine) is reported, and
+        // the cell stays in edit.
+        private void GridDataError(object sender, DataGridViewDataErrorEventArgs e)
+        {
+            string column = e.ColumnIndex >= 0 ? grid.Columns[e.ColumnIndex].HeaderText : string.Empty;
+            MessageBox.Show(this, "Invalid value for column " + column + ": " + Extra.VistaDBErrorBox.Text(e.Exception), "Table data",
+                MessageBoxButtons.OK, MessageBoxIcon.Error);
+            e.Cancel = true;
         }
     }
 }

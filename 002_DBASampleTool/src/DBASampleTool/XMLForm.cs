@@ -2,6 +2,7 @@ using System;
 using System.Collections;
 using System.Collections.Generic;
 using System.Data;
+using System.Drawing;
 using System.Windows.Forms;
 using VistaDB.DDA;
 using VistaDB.Diagnostic;
@@ -10,33 +11,44 @@ using VistaDB.Provider;
 namespace DBASampleTool
 {
     /// <summary>
-    /// Exports the chosen tables (schema and rows) to an XML file and imports such a file: a table
-    /// the database lacks is created, and the rows are added
+    /// Exports the chosen tables to an XML file (rows and schema) and imports such a file back:
+    /// a table the database lacks is created, the rows are added
     /// </summary>
     public class XMLForm : Form
     {
         private IVistaDBDatabase database;
-        private CheckedListBox listTables;
         private ArrayList availableTables;
+        private CheckedListBox listTables;
+        private TextBox textBoxFile;
 
         public XMLForm(IVistaDBDatabase database)
         {
             this.database = database;
             Text = "XML Import and Export";
-            listTables = new CheckedListBox { Left = 12, Top = 12, Width = 300, Height = 200, CheckOnClick = true };
-            Controls.Add(listTables);
-            Button buttonExport = new Button { Text = "Export...", Left = 325, Top = 12, Width = 90 };
-            buttonExport.Click += delegate { Browse(true); };
-            Button buttonImport = new Button { Text = "Import...", Left = 325, Top = 45, Width = 90 };
-            buttonImport.Click += delegate { Browse(false); };
-            Button buttonClose = new Button { Text = "Close", DialogResult = DialogResult.Cancel, Left = 325, Top = 187, Width = 90 };
-            Controls.AddRange(new Control[] { buttonExport, buttonImport, buttonClose });
-            CancelButton = buttonClose;
+            Controls.Add(new Label { Text = "Tables to export:", Left = 12, Top = 12, Width = 200 });
+            listTables = new CheckedListBox { Left = 12, Top = 32, Width = 400, Height = 160, CheckOnClick = true };
+            Controls.Add(new Label { Text = "XML file:", Left = 12, Top = 205, Width = 70 });
+            textBoxFile = new TextBox { Left = 85, Top = 202, Width = 290 };
+            Button browse = new Button { Text = "...", Left = 382, Top = 201, Width = 30 };
+            Button export = new Button { Text = "Export", Left = 162, Top = 240 };
+            Button import = new Button { Text = "Import", Left = 247, Top = 240 };
+            Button close = new Button { Text = "Close", Left = 332, Top = 240, DialogResult = DialogResult.Cancel };
+            browse.Click += delegate { Browse(); };
+            export.Click += delegate { Run(true); };
+            import.Click += delegate { Run(false); };
+            Controls.AddRange(new Control[] { listTables, textBoxFile, browse, export, import, close });
+            CancelButton = close;
             FormBorderStyle = FormBorderStyle.FixedDialog;
             StartPosition = FormStartPosition.CenterParent;
-            ClientSize = new System.Drawing.Size(427, 224);
+            MaximizeBox = false;
+            MinimizeBox = false;
+            ShowInTaskbar = false;
+            ClientSize = new Size(424, 276);
         }
 
+        /// <summary>
+        /// The tables offered for export (all checked at first)
+        /// </summary>
         public ArrayList AvailableTables
         {
             get { return availableTables; }
@@ -50,96 +62,144 @@ namespace DBASampleTool
         }
 
         /// <summary>
-        /// The tables checked for export
+        /// The XML file
         /// </summary>
-        internal CheckedListBox TablesList
+        public string FileName
         {
-            get { return listTables; }
+            get { return textBoxFile.Text; }
+            set { textBoxFile.Text = value; }
         }
 
-        private void Browse(bool export)
+        /// <summary>
+        /// Checks the tables to export, and only these
+        /// </summary>
+        public void CheckTables(params string[] tables)
         {
-            using (FileDialog dlg = export ? (FileDialog)new SaveFileDialog() : new OpenFileDialog())
+            for (int i = 0; i < listTables.Items.Count; i++)
+                listTables.SetItemChecked(i, Array.IndexOf(tables, listTables.Items[i].ToString()) >= 0);
+        }
+
+        private void Browse()
+        {
+            using (SaveFileDialog dlg = new SaveFileDialog())
             {
                 dlg.Filter = "XML files (*.xml)|*.xml|All Files (*.*)|*.*";
-                if (dlg.ShowDialog(this) != DialogResult.OK)
-                    return;
-                try
-                {
-                    if (export)
-                        Export(dlg.FileName);
-                    else
-                        Import(dlg.FileName);
-                    MessageBox.Show(this, (export ? "Exported to " : "Imported from ") + dlg.FileName, Text);
-                }
-                catch (Exception ex)
-                {
-                    Extra.VistaDBErrorBox.Show(ex, Text);
-                }
+                dlg.OverwritePrompt = false;
+                dlg.FileName = FileName;
+                if (dlg.ShowDialog(this) == DialogResult.OK)
+                    FileName = dlg.FileName;
             }
         }
 
-        internal void Export(string fileName)
+        private void Run(bool export)
+        {
+            if (FileName.Length == 0)
+            {
+                MessageBox.Show(this, "Choose the XML file first.", Text);
+                return;
+            }
+            try
+            {
+                string done = export ? "Exported " + Export() + " table(s)." : "Imported " + Import() + " row(s).";
+                MessageBox.Show(this, done, Text, MessageBoxButtons.OK, MessageBoxIcon.Information);
+            }
+            catch (VistaDBException ex)
+            {
+                Extra.VistaDBErrorBox.Show(ex, Text);
+            }
+            catch (Exception ex)
+            {
+                MessageBox.Show(this, ex.Message, Text, MessageBoxButtons.OK, MessageBoxIcon.Error);
+            }
+        }
+
+        /// <summary>
+        /// Writes the checked tables, schema and rows, to the file; the number of tables
+        /// </summary>
+        internal int Export()
         {
             DataSet data = new DataSet("Database");
             using (VistaDBConnection conn = new VistaDBConnection(database))
-            {
-                conn.Open();
-                foreach (string table in listTables.CheckedItems)
-                    using (VistaDBCommand cmd = new VistaDBCommand("SELECT * FROM [" + table.Replace("]", "]]") + "]", conn))
+                foreach (object table in listTables.CheckedItems)
+                {
+                    DataTable rows = data.Tables.Add(table.ToString());
+                    using (VistaDBCommand cmd = new VistaDBCommand("SELECT * FROM [" + table.ToString().Replace("]", "]]") + "]", conn))
                     using (VistaDBDataAdapter adapter = new VistaDBDataAdapter(cmd))
-                        adapter.Fill(data, table);
-            }
-            data.WriteXml(fileName, XmlWriteMode.WriteSchema);
+                        adapter.Fill(rows);
+                }
+            data.WriteXml(FileName, XmlWriteMode.WriteSchema);
+            return data.Tables.Count;
         }
 
-        private static string SqlType(Type type)
-        {
-            if (type == typeof(long)) return "BIGINT";
-            if (type == typeof(int) || type == typeof(short) || type == typeof(byte)) return "INT";
-            if (type == typeof(double) || type == typeof(float)) return "FLOAT";
-            if (type == typeof(decimal)) return "DECIMAL";
-            if (type == typeof(bool)) return "BIT";
-            if (type == typeof(DateTime)) return "DATETIME";
-            if (type == typeof(byte[])) return "IMAGE";
-            return "NTEXT";
-        }
-
-        internal void Import(string fileName)
+        /// <summary>
+        /// Adds the file's rows to the database, creating the tables it lacks, in one transaction;
+        /// the number of rows
+        /// </summary>
+        internal int Import()
         {
             DataSet data = new DataSet();
-            data.ReadXml(fileName, XmlReadMode.ReadSchema);
-            List<string> existing = database.GetTableNames();
-            using (VistaDBConnection conn = new VistaDBConnection(database))
+            data.ReadXml(FileName, XmlReadMode.ReadSchema);
+            List<string> existing = new List<string>();
+            foreach (string name in database.GetTableNames())
+                existing.Add(name.ToUpperInvariant());
+            int count = 0;
+            database.BeginTransaction();
+            try
             {
-                conn.Open();
-                foreach (DataTable table in data.Tables)
-                {
-                    string name = "[" + table.TableName.Replace("]", "]]") + "]";
-                    List<string> columns = new List<string>();
-                    foreach (DataColumn column in table.Columns)
-                        columns.Add("[" + column.ColumnName.Replace("]", "]]") + "]");
-                    if (!existing.Contains(table.TableName))
+                using (VistaDBConnection conn = new VistaDBConnection(database))
+                    foreach (DataTable table in data.Tables)
                     {
+                        string quoted = "[" + table.TableName.Replace("]", "]]") + "]";
+                        List<string> columns = new List<string>();
                         List<string> definitions = new List<string>();
+                        List<string> names = new List<string>();
                         foreach (DataColumn column in table.Columns)
-                            definitions.Add(columns[column.Ordinal] + " " + SqlType(column.DataType));
-                        using (VistaDBCommand cmd = new VistaDBCommand("CREATE TABLE " + name + " (" + string.Join(", ", definitions.ToArray()) + ")", conn))
-                            cmd.ExecuteNonQuery();
-                    }
-                    List<string> parameters = new List<string>();
-                    for (int i = 0; i < columns.Count; i++)
-                        parameters.Add("@p" + i);
-                    foreach (DataRow row in table.Rows)
-                        using (VistaDBCommand cmd = new VistaDBCommand("INSERT INTO " + name + " (" + string.Join(", ", columns.ToArray())
-                            + ") VALUES (" + string.Join(", ", parameters.ToArray()) + ")", conn))
                         {
-                            for (int i = 0; i < columns.Count; i++)
-                                cmd.Parameters.AddWithValue("@p" + i, row[i]);
-                            cmd.ExecuteNonQuery();
+                            columns.Add("[" + column.ColumnName.Replace("]", "]]") + "]");
+                            definitions.Add(columns[columns.Count - 1] + " " + SqlType(column.DataType));
+                            names.Add("@p" + names.Count);
                         }
-                }
+                        if (!existing.Contains(table.TableName.ToUpperInvariant()))
+                            using (VistaDBCommand create = new VistaDBCommand("CREATE TABLE " + quoted + " (" + string.Join(", ", definitions.ToArray()) + ")", conn))
+                                create.ExecuteNonQuery();
+                        foreach (DataRow row in table.Rows)
+                            using (VistaDBCommand insert = new VistaDBCommand("INSERT INTO " + quoted + " (" + string.Join(", ", columns.ToArray())
+                                + ") VALUES (" + string.Join(", ", names.ToArray()) + ")", conn))
+                            {
+                                for (int i = 0; i < names.Count; i++)
+                                    insert.Parameters.AddWithValue(names[i], row[i]);
+                                count += insert.ExecuteNonQuery();
+                            }
+                    }
+                database.CommitTransaction();
             }
+            catch
+            {
+                database.RollbackTransaction();
+                throw;
+            }
+            return count;
+        }
+
+        // The column type a new table gets for the values of a column of the file.
+        private static string SqlType(Type type)
+        {
+            switch (Type.GetTypeCode(type))
+            {
+                case TypeCode.Boolean: return "BIT";
+                case TypeCode.Byte: return "TINYINT";
+                case TypeCode.Int16: return "SMALLINT";
+                case TypeCode.Int32: return "INT";
+                case TypeCode.Int64: return "BIGINT";
+                case TypeCode.Single: return "REAL";
+                case TypeCode.Double: return "FLOAT";
+                case TypeCode.Decimal: return "DECIMAL";
+                case TypeCode.DateTime: return "DATETIME";
+                case TypeCode.String: return "NVARCHAR";
+            }
+            if (type == typeof(Guid))
+                return "UNIQUEIDENTIFIER";
+            return "VARBINARY";
         }
     }
 }

@@ -70,10 +70,9 @@ namespace VistaDB.Provider
         // The SQLite command for this text, connection, transaction and parameters.
         SqliteCommand Build()
         {
-            if (connection != null && connection.State != ConnectionState.Open && connection.overDatabase)
-                connection.Open();
             if (connection == null || connection.State != ConnectionState.Open)
                 throw new InvalidOperationException("The command's connection is not open.");
+            connection.ResetChanges();
             var cmd = new SqliteCommand(CommandText, connection.sqlite);
             if (transaction != null)
                 cmd.Transaction = transaction.sqlite;
@@ -83,6 +82,7 @@ namespace VistaDB.Provider
                 sp.Value = p.Value ?? DBNull.Value;
                 cmd.Parameters.Add(sp);
             }
+            ViewStatements.Apply(cmd);
             return cmd;
         }
 
