@@ -355,7 +355,8 @@ namespace SearchServer
             Query cur = null, pmfQuery = null; bool mgf = false; int n = 0;
             foreach (var raw in text.Split('\n'))
             {
-                string line = raw.Trim();
+                // a file written with a byte-order mark (the service's merged file) comes after the FORMAT line
+                string line = raw.Replace("\uFEFF", "").Trim();
                 double[] v;
                 if (line == "" || line.StartsWith("#")) { if (!mgf) cur = null; continue; }
                 if (line.StartsWith("FORMAT=") || line.StartsWith("COM=")) continue;
