@@ -633,6 +633,8 @@ ERR_HANDLER2:
           my_fu_interval = "days"
         Case "weeks"
           my_fu_interval = "weeks"
+        Case "months"
+          my_fu_interval = "months"
       End Select
     End Set
   End Property
