@@ -430,7 +430,7 @@ ExternalProcess_Err:
 
             g_Log.AddEvent(MascotLog.eEventLevel.Status, uID, task_label, my_data_file, "Command line: " & import_filter_path & nodestring, False)
             m_GenericProc = New Process
-            m_GenericProc.StartInfo.FileName = """" & import_filter_path & """"
+            m_GenericProc.StartInfo.FileName = import_filter_path
             m_GenericProc.StartInfo.WindowStyle = ProcessWindowStyle.Hidden
             If Not String.IsNullOrEmpty(nodestring) Then
                 m_GenericProc.StartInfo.Arguments = nodestring

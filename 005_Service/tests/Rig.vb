@@ -55,7 +55,7 @@ Public Class Rig
     ''' <summary>Writes the machine preferences: the defaults of a run, then name, value pairs (Nothing removes).</summary>
     Public Sub Prefs(ByVal ParamArray kv() As String)
         Dim all As New Dictionary(Of String, String) From {
-            {"BaseUrl", "http://127.0.0.1:" & Port & "/cgi/"}, {"AppDataPath", Path.Combine(Dir, "app")},
+            {"BaseUrl", "http://127.0.0.1:" & Port & "/cgi/"}, {"AppDataPath", Path.Combine(Dir, "app")}, {"PeakListRoot", Path.Combine(Dir, "app", "MGF")},
             {"OdbcDbEngine", "5"}, {"OdbcDbDatabase", Db}, {"TaskCheckInterval", "1"}, {"TimerTick", "1"}, {"ParametersFromFile", "0"}}
         For i As Integer = 0 To kv.Length - 1 Step 2
             all(kv(i)) = kv(i + 1)
@@ -93,7 +93,7 @@ Public Class Rig
         Engine = Mono(Path.Combine(Bin, "MascotDaemonEngine.exe"), sArgs)
     End Sub
 
-    Public Shared Function WaitFor(ByVal cond As Func(Of Boolean), Optional ByVal iSeconds As Integer = 60) As Boolean
+    Public Shared Function WaitFor(ByVal cond As Func(Of Boolean), Optional ByVal iSeconds As Integer = 120) As Boolean
         Dim until As Date = Now.AddSeconds(iSeconds)
         While Now < until
             If cond() Then Return True

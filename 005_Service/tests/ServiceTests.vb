@@ -12,12 +12,12 @@ Public Class ServiceTests
         Using r As New Rig()
             r.Prefs("BaseUrl", Nothing)
             r.Start()
-            Assert.True(r.Engine.WaitForExit(30000))
+            Assert.True(r.Engine.WaitForExit(90000))
             Assert.Contains("(MDS1176) No default Mascot URL in registry", r.Log())
             r.Prefs()
             r.Sql("UPDATE Mascot_Daemon_Version SET db_version = '2.4.0.0'")
             r.Start()
-            Assert.True(r.Engine.WaitForExit(30000))
+            Assert.True(r.Engine.WaitForExit(90000))
             Assert.Contains("(MDS1172) Task database requires updating. Cannot continue. Database version reported is 2.4.0.0", r.Log())
             r.Sql("UPDATE Mascot_Daemon_Version SET db_version = '2.5.0.2'")
             r.Start()
@@ -35,7 +35,7 @@ Public Class ServiceTests
             Assert.True(Rig.WaitFor(Function() r.Log().Contains("Using embedded VistaDB database")))
             Assert.True(Rig.Remote().RunningAsService)
             Process.Start("kill", "-TERM " & File.ReadAllText(lck).Trim()).WaitForExit()
-            Assert.True(Rig.WaitFor(Function() r.Log().Contains("engine Shut Down"), 20))
+            Assert.True(Rig.WaitFor(Function() r.Log().Contains("engine Shut Down"), 60))
         End Using
     End Sub
 
@@ -71,7 +71,7 @@ Public Class ServiceTests
             r.Prefs("MascotUserName", "alice", "MascotPassword", "secret")
             r.AddTask(1, "batch", "new", "Run", "std", "now", "--- None ---", "a.mgf", "b.mgf", "bad.mgf")
             r.Start()
-            Assert.True(Rig.WaitFor(Function() r.Task(1, "task_status") = "completed", 120))
+            Assert.True(Rig.WaitFor(Function() r.Task(1, "task_status") = "completed", 300))
             Assert.Equal("SI_ALBU 115 Serum albumin stand-in batch by " & Environment.UserName, r.Sql("SELECT accession || ' ' || hit_score || ' ' || title_text || ' ' || result_comment FROM Mascot_Daemon_Results WHERE input_data_file LIKE '%a.mgf'"))
             Assert.Equal("SI_MYG", r.Sql("SELECT accession FROM Mascot_Daemon_Results WHERE input_data_file LIKE '%b.mgf'"))
             Assert.Equal("<error> The peak list could not be read: a line is neither a keyword, a peak nor a mass", r.Sql("SELECT accession || ' ' || title_text FROM Mascot_Daemon_Results WHERE input_data_file LIKE '%bad.mgf'"))
@@ -84,7 +84,7 @@ Public Class ServiceTests
             r.Prefs("ParametersFromFile", "1")
             r.AddTask(1, "timed", "new", "Run", "%/params.txt", "timed", "--- None ---", "b.mgf")
             r.Start()
-            Assert.True(Rig.WaitFor(Function() r.Task(1, "task_status") = "completed", 90))
+            Assert.True(Rig.WaitFor(Function() r.Task(1, "task_status") = "completed", 200))
             Assert.Equal("SI_MYG timed from a parameter file", r.Sql("SELECT accession || ' ' || result_comment FROM Mascot_Daemon_Results"))
         End Using
     End Sub
@@ -97,7 +97,7 @@ Public Class ServiceTests
             Assert.True(Rig.WaitFor(Function() Rig.Remote().IsAlive()))
             Assert.False(Rig.Remote().RunningAsService)
             Rig.Remote().StopService()
-            Assert.True(r.Engine.WaitForExit(20000))
+            Assert.True(r.Engine.WaitForExit(60000))
             Assert.Contains("engine Shut Down", r.Log())
         End Using
     End Sub

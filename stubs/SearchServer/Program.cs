@@ -355,7 +355,7 @@ namespace SearchServer
             Query cur = null, pmfQuery = null; bool mgf = false; int n = 0;
             foreach (var raw in text.Split('\n'))
             {
-                string line = raw.Trim();
+                string line = raw.Trim().TrimStart('\uFEFF');
                 double[] v;
                 if (line == "" || line.StartsWith("#")) { if (!mgf) cur = null; continue; }
                 if (line.StartsWith("FORMAT=") || line.StartsWith("COM=")) continue;
