@@ -355,8 +355,7 @@ namespace SearchServer
             Query cur = null, pmfQuery = null; bool mgf = false; int n = 0;
             foreach (var raw in text.Split('\n'))
             {
-                // a file written with a byte-order mark (the service's merged file) comes after the FORMAT line
-                string line = raw.Replace("\uFEFF", "").Trim();
+                string line = raw.Trim().TrimStart('\uFEFF');
                 double[] v;
                 if (line == "" || line.StartsWith("#")) { if (!mgf) cur = null; continue; }
                 if (line.StartsWith("FORMAT=") || line.StartsWith("COM=")) continue;
