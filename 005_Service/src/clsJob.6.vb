@@ -216,7 +216,9 @@ Partial Friend Class clsJob
                     End If
                 End If
             End If
-            ExitCode = ExecCmd(exec_cmd, exec_args, wait, ProcessWindowStyle.Normal)
+            ' The enclosing quotes only mark where the executable ends: it is started by its bare path
+            ' (Mono finds no program by a quoted name).
+            ExitCode = ExecCmd(exec_cmd.Trim(""""c, "'"c), exec_args, wait, ProcessWindowStyle.Normal)
             ' If there is an external process and we were waiting for it and it has
             ' haltIfFail set to True and the exit code is non-zero then fail the task
             ' or search, etc

@@ -5,7 +5,8 @@ Imports Xunit
 ''' <summary>
 ''' One engine run with the branches of the other kinds of work that WorkRun leaves out: a monitor
 ''' without sub-folders and not only new files, a repeat search after one of each interval unit,
-''' user commands that cannot start or whose failure is not to halt, and a merge of Sequest files.
+''' user commands that cannot start, whose failure is not to halt or whose executable is quoted,
+''' and a merge of Sequest files.
 ''' </summary>
 Public Class WorkBranchRun
     Implements IDisposable
@@ -43,6 +44,8 @@ Public Class WorkBranchRun
             .Sql("UPDATE Mascot_Daemon_Tasks SET pre_search_command = '" & cmd & "', pre_search_wait = 1, pre_search_halt = 0 WHERE task_UID = 8")
             .AddTask(9, "no wait", "new", "Run", "std", "now", "--- None ---", "a.mgf")
             .Sql("UPDATE Mascot_Daemon_Tasks SET pre_search_command = '" & cmd & "', pre_search_wait = 0, pre_search_halt = 1 WHERE task_UID = 9")
+            .AddTask(11, "quoted", "new", "Run", "std", "now", "--- None ---", "b.mgf")
+            .Sql("UPDATE Mascot_Daemon_Tasks SET pre_task_command = '""/bin/sh"" " & Path.Combine(.Dir, "cmd.sh") & " quoted <taskname>', pre_task_wait = 1, pre_task_halt = 1 WHERE task_UID = 11")
             ' a.mgf's first two queries as Sequest files (MH+ and charge, then the peaks)
             Dim blocks() As String = File.ReadAllText(Path.Combine(.Dir, "a.mgf")).Split({"END IONS"}, StringSplitOptions.None)
             For i As Integer = 0 To 1
@@ -58,7 +61,7 @@ Public Class WorkBranchRun
             Rig.WaitFor(Function() CInt(.Sql("SELECT COUNT(*) FROM Mascot_Daemon_Files WHERE task_UID = 1")) = 1)
             File.Copy(Path.Combine(.Dir, "b.mgf"), Path.Combine(.Dir, "mon", "new.mgf"))
             ' the minutes task searches again a minute after its first search
-            Rig.WaitFor(Function() CInt(.Sql("SELECT COUNT(*) FROM Mascot_Daemon_Tasks WHERE task_status = 'completed'")) = 3 AndAlso
+            Rig.WaitFor(Function() CInt(.Sql("SELECT COUNT(*) FROM Mascot_Daemon_Tasks WHERE task_status = 'completed'")) = 4 AndAlso
                                    CInt(.Sql("SELECT COUNT(*) FROM Mascot_Daemon_Results WHERE task_UID IN (1, 2)")) = 4, 400)
         End With
     End Sub
@@ -104,6 +107,9 @@ Public Class WorkBranchTests
         Assert.Contains("(MDS1026) : Cannot find the specified file", R.Log())
         Assert.Equal("SI_ALBU 115 a.mgf", Results(8))
         Assert.Equal("SI_ALBU 115 a.mgf", Results(9))
+        ' an executable in quotes (as a path with spaces must be) is started by its path
+        Assert.Contains("quoted quoted", File.ReadAllText(Path.Combine(R.Dir, "commands.log")))
+        Assert.Equal("SI_MYG 65 b.mgf", Results(11))
     End Sub
 
     <Fact>
