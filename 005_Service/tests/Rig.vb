@@ -118,17 +118,25 @@ Public Class Rig
         Return CType(Activator.GetObject(GetType(IInterCommunication), "ipc://MascotDaemonServer/MascotDaemonServiceRemote"), IInterCommunication)
     End Function
 
-    Public Sub Dispose() Implements IDisposable.Dispose
+    Public Sub StopEngine()
         If Engine IsNot Nothing AndAlso Not Engine.HasExited Then
-            Try
-                Remote().StopService()
-                Engine.WaitForExit(15000)
-            Catch
-            End Try
+            Engine.Kill()
+            Engine.WaitForExit(10000)
         End If
-        For Each p As Process In {Engine, Server}
-            If p IsNot Nothing AndAlso Not p.HasExited Then p.Kill()
-        Next
+    End Sub
+
+    ''' <summary>Whether an engine answers on the IPC channel (one name for every engine on the machine).</summary>
+    Public Shared Function Answers() As Boolean
+        Try
+            Return Remote().IsAlive()
+        Catch
+            Return False
+        End Try
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        StopEngine()
+        If Not Server.HasExited Then Server.Kill()
         Try
             If Environment.GetEnvironmentVariable("KEEP") Is Nothing Then Directory.Delete(Dir, True)
         Catch

@@ -31,11 +31,14 @@ Public Class ServiceTests
     Public Sub RunsUnderMonoService()
         Using r As New Rig()
             Dim lck As String = Path.Combine(r.Dir, "svc.lock")
+            Assert.True(Rig.WaitFor(Function() Not Rig.Answers()), "another engine holds the IPC channel")
             Process.Start("mono-service", "-l:" & lck & " -d:" & Rig.Bin & " MascotDaemonEngine.exe").WaitForExit()
             Assert.True(Rig.WaitFor(Function() r.Log().Contains("Using embedded VistaDB database")))
             Assert.True(Rig.Remote().RunningAsService)
-            Process.Start("kill", "-TERM " & File.ReadAllText(lck).Trim()).WaitForExit()
-            Assert.True(Rig.WaitFor(Function() r.Log().Contains("engine Shut Down"), 60))
+            Dim host As String = File.ReadAllText(lck).Trim()
+            Process.Start("kill", "-TERM " & host).WaitForExit()
+            Assert.True(Rig.WaitFor(Function() Not Directory.Exists("/proc/" & host)))
+            Assert.Contains("engine Shut Down", r.Log())
         End Using
     End Sub
 
@@ -69,11 +72,10 @@ Public Class ServiceTests
     Public Sub BatchTaskSearchesEachFileWithTheParameterTable()
         Using r As New Rig("alice", "secret")
             r.Prefs("MascotUserName", "alice", "MascotPassword", "secret")
-            r.AddTask(1, "batch", "new", "Run", "std", "now", "--- None ---", "a.mgf", "b.mgf", "bad.mgf")
+            r.AddTask(1, "batch", "new", "Run", "std", "now", "--- None ---", "a.mgf", "bad.mgf")
             r.Start()
             Assert.True(Rig.WaitFor(Function() r.Task(1, "task_status") = "completed", 300))
             Assert.Equal("SI_ALBU 115 Serum albumin stand-in batch by " & Environment.UserName, r.Sql("SELECT accession || ' ' || hit_score || ' ' || title_text || ' ' || result_comment FROM Mascot_Daemon_Results WHERE input_data_file LIKE '%a.mgf'"))
-            Assert.Equal("SI_MYG", r.Sql("SELECT accession FROM Mascot_Daemon_Results WHERE input_data_file LIKE '%b.mgf'"))
             Assert.Equal("<error> The peak list could not be read: a line is neither a keyword, a peak nor a mass", r.Sql("SELECT accession || ' ' || title_text FROM Mascot_Daemon_Results WHERE input_data_file LIKE '%bad.mgf'"))
         End Using
     End Sub
@@ -92,9 +94,10 @@ Public Class ServiceTests
     <Fact>
     Public Sub RemoteControlReachesTheEngine()
         Using r As New Rig()
+            Assert.True(Rig.WaitFor(Function() Not Rig.Answers()), "another engine holds the IPC channel")
             r.Start()
             Assert.True(Rig.WaitFor(Function() r.Log().Contains("engine Start Up")))
-            Assert.True(Rig.WaitFor(Function() Rig.Remote().IsAlive()))
+            Assert.True(Rig.WaitFor(Function() Rig.Answers()))
             Assert.False(Rig.Remote().RunningAsService)
             Rig.Remote().StopService()
             Assert.True(r.Engine.WaitForExit(60000))

@@ -4,12 +4,12 @@ Imports System.Xml
 Imports Xunit
 
 ''' <summary>
-''' One engine run holding a task of each other kind of work: monitor, follow-up (repeat, move to
-''' a follower, discard), generic import, merge, PMF stop masses, user commands, result export.
+''' One engine run, made by the first of the tests below and stopped before they look at it, holding
+''' a task of each other kind of work: monitor, follow-up (repeat, move to a follower, discard),
+''' generic import, merge, PMF stop masses, user commands, result export.
 ''' </summary>
 Public Class WorkRun
-    Implements IDisposable
-
+    Public Shared ReadOnly Run As New Lazy(Of Rig)(Function() New WorkRun().R)
     Public ReadOnly R As New Rig()
 
     Public Sub New()
@@ -58,22 +58,15 @@ Public Class WorkRun
             File.Copy(Path.Combine(.Dir, "a.mgf"), Path.Combine(mon, "deep", "new.mgf"))
             Rig.WaitFor(Function() CInt(.Sql("SELECT COUNT(*) FROM Mascot_Daemon_Tasks WHERE task_status = 'completed'")) = 7 AndAlso
                                    CInt(.Sql("SELECT COUNT(*) FROM Mascot_Daemon_Results WHERE task_UID IN (1, 4)")) = 2, 400)
+            .StopEngine()
+            AddHandler AppDomain.CurrentDomain.ProcessExit, Sub() R.Dispose()
+            AddHandler AppDomain.CurrentDomain.DomainUnload, Sub() R.Dispose()
         End With
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        R.Dispose()
     End Sub
 End Class
 
 Public Class WorkTests
-    Implements IClassFixture(Of WorkRun)
-
-    Private ReadOnly R As Rig
-
-    Public Sub New(ByVal run As WorkRun)
-        R = run.R
-    End Sub
+    Private ReadOnly R As Rig = WorkRun.Run.Value
 
     Private Function Result(ByVal iTask As Integer) As String
         Return CStr(R.Sql("SELECT accession || ' ' || hit_score || ' ' || input_data_file FROM Mascot_Daemon_Results WHERE task_UID = " & iTask))
