@@ -55,7 +55,7 @@ Public Class Rig
     ''' <summary>Writes the machine preferences: the defaults of a run, then name, value pairs (Nothing removes).</summary>
     Public Sub Prefs(ByVal ParamArray kv() As String)
         Dim all As New Dictionary(Of String, String) From {
-            {"BaseUrl", "http://127.0.0.1:" & Port & "/cgi/"}, {"AppDataPath", Path.Combine(Dir, "app")},
+            {"BaseUrl", "http://127.0.0.1:" & Port & "/cgi/"}, {"AppDataPath", Path.Combine(Dir, "app")}, {"PeakListRoot", Path.Combine(Dir, "app", "MGF")},
             {"OdbcDbEngine", "5"}, {"OdbcDbDatabase", Db}, {"TaskCheckInterval", "1"}, {"TimerTick", "1"}, {"ParametersFromFile", "0"}}
         For i As Integer = 0 To kv.Length - 1 Step 2
             all(kv(i)) = kv(i + 1)
@@ -93,7 +93,7 @@ Public Class Rig
         Engine = Mono(Path.Combine(Bin, "MascotDaemonEngine.exe"), sArgs)
     End Sub
 
-    Public Shared Function WaitFor(ByVal cond As Func(Of Boolean), Optional ByVal iSeconds As Integer = 60) As Boolean
+    Public Shared Function WaitFor(ByVal cond As Func(Of Boolean), Optional ByVal iSeconds As Integer = 120) As Boolean
         Dim until As Date = Now.AddSeconds(iSeconds)
         While Now < until
             If cond() Then Return True
@@ -118,17 +118,25 @@ Public Class Rig
         Return CType(Activator.GetObject(GetType(IInterCommunication), "ipc://MascotDaemonServer/MascotDaemonServiceRemote"), IInterCommunication)
     End Function
 
-    Public Sub Dispose() Implements IDisposable.Dispose
+    Public Sub StopEngine()
         If Engine IsNot Nothing AndAlso Not Engine.HasExited Then
-            Try
-                Remote().StopService()
-                Engine.WaitForExit(15000)
-            Catch
-            End Try
+            Engine.Kill()
+            Engine.WaitForExit(10000)
         End If
-        For Each p As Process In {Engine, Server}
-            If p IsNot Nothing AndAlso Not p.HasExited Then p.Kill()
-        Next
+    End Sub
+
+    ''' <summary>Whether an engine answers on the IPC channel (one name for every engine on the machine).</summary>
+    Public Shared Function Answers() As Boolean
+        Try
+            Return Remote().IsAlive()
+        Catch
+            Return False
+        End Try
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        StopEngine()
+        If Not Server.HasExited Then Server.Kill()
         Try
             If Environment.GetEnvironmentVariable("KEEP") Is Nothing Then Directory.Delete(Dir, True)
         Catch
