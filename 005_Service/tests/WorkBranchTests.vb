@@ -63,6 +63,7 @@ Public Class WorkBranchRun
             ' the minutes task searches again a minute after its first search
             Rig.WaitFor(Function() CInt(.Sql("SELECT COUNT(*) FROM Mascot_Daemon_Tasks WHERE task_status = 'completed'")) = 4 AndAlso
                                    CInt(.Sql("SELECT COUNT(*) FROM Mascot_Daemon_Results WHERE task_UID IN (1, 2)")) = 4, 400)
+            .StopEngine()   ' the checks read a state that no longer moves
         End With
     End Sub
 
