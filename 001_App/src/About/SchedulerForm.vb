@@ -516,6 +516,7 @@ Partial Public Class SchedulerForm
     Private Sub SchedulerForm_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
         Me.AppointmentsTableAdapter.Fill(Me.SchedulerDataSet.Appointments)
         Me.Sheet1TableAdapter.Fill(Me.DataSet2.Sheet1)
+        AddHandler Me.Sheet1BindingNavigator.AddNewItem.Click, AddressOf Sheet1BindingNavigatorAddNewItem_Click
     End Sub
 
     Private Sub RadScheduler1_AppointmentsChanged(ByVal sender As Object, ByVal e As EventArgs) Handles RadScheduler1.AppointmentsChanged
@@ -528,6 +529,17 @@ Partial Public Class SchedulerForm
         Me.RadGridView1.EndEdit()
         Me.Sheet1BindingSource.EndEdit()
         Me.TableAdapterManager.UpdateAll(Me.DataSet2)
+        Me.Sheet1BindingSource.ResetBindings(False)
+    End Sub
+
+    ' Runs after the navigator's own AddNew, which under Mono may leave the old row current. Mono's DataView reports
+    ' a row added through AddNew twice (at AddNew and when it is committed), so the grid would hold a row that no
+    ' data row stands behind: the new row is made current and committed here at once, and the reset brings the grid
+    ' back to the table's rows.
+    Private Sub Sheet1BindingNavigatorAddNewItem_Click(ByVal sender As Object, ByVal e As EventArgs)
+        Me.Sheet1BindingSource.Position = Me.Sheet1BindingSource.Count - 1
+        Me.Sheet1BindingSource.EndEdit()
+        Me.Sheet1BindingSource.ResetBindings(False)
     End Sub
 
     Private Sub RadButtonElement5_Click(ByVal sender As Object, ByVal e As EventArgs) Handles RadButtonElement5.Click
