@@ -75,6 +75,11 @@ Public Class DataTests
             Dim saved As RecordSet.Sheet1DataTable = New Global.DataAccess.VistaDbTableAdapter().GetData()
             Assert.Equal("Lovelace", saved.Single().LastName)
 
+            form.Sheet1BindingNavigator.AddNewItem.PerformClick()
+            Assert.Equal(2, form.RadGridView1.Rows.Count)
+            Assert.Equal(1, form.Sheet1BindingSource.Position)
+            form.Sheet1BindingSource.RemoveCurrent()
+
             form.Sheet1BindingSource.Position = 0
             CType(form.Sheet1BindingSource.Current, System.Data.DataRowView)("Title") = "Countess"
             form.Sheet1BindingNavigatorSaveItem.PerformClick()
