@@ -99,6 +99,21 @@ namespace DBASampleTool.Tests
         }
 
         [Fact]
+        public void RefusedCreateTableKeepsTheExistingTable()
+        {
+            WithTable((f, d) =>
+            {
+                CreateTableForm form = OpenTableForm(f, "createToolStripMenuItem");
+                form.TableName = "T";
+                form.ColumnsGrid.Rows.Add("Id", "Int", 0, false, "", "");
+                d.Expect(Dialogs.Answer(DialogResult.OK));
+                Assert.False(form.Save());
+                Assert.Contains("Table already exists: T", d.Seen.Last());
+                Assert.Equal(2L, Db(f).OpenTable("T", false, true).RowCount);
+            });
+        }
+
+        [Fact]
         public void SetsAndDropsIdentityAndDefaultValue()
         {
             WithTable((f, d) =>

@@ -171,7 +171,7 @@ namespace VistaDB.DDA
         internal static void Create(Database db, TableSchemaImpl schema)
         {
             if (db.TableExists(schema.Name))
-                throw DirectDataAccess.Error(0, "Table already exists: " + schema.Name);
+                throw DirectDataAccess.Error(DirectDataAccess.ErrorTableExists, "Table already exists: " + schema.Name);
             InSavepoint(db, () =>
             {
                 db.Execute(CreateTableSql(schema, schema.Name));
@@ -185,7 +185,7 @@ namespace VistaDB.DDA
         {
             const string temp = "__vdb_rebuild";
             if (!string.Equals(oldName, schema.Name, StringComparison.OrdinalIgnoreCase) && db.TableExists(schema.Name))
-                throw DirectDataAccess.Error(0, "Table already exists: " + schema.Name);
+                throw DirectDataAccess.Error(DirectDataAccess.ErrorTableExists, "Table already exists: " + schema.Name);
             InSavepoint(db, () =>
             {
                 db.Execute("DROP TABLE IF EXISTS " + Q(temp));

@@ -34,6 +34,7 @@ namespace VistaDB.DDA
         internal const int ErrorFileNotFound = 122;
         internal const int ErrorLocked = 123;
         internal const int ErrorReadOnly = 124;
+        internal const int ErrorTableExists = 145;
         internal const string MetaTable = "__vdb_meta";
         const string FormatVersion = "5";
 
