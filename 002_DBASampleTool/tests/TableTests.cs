@@ -217,7 +217,7 @@ namespace DBASampleTool.Tests
         {
             WithTable((f, d) =>
             {
-                RunSql(f, "CREATE TABLE P (Id INTEGER PRIMARY KEY)");
+                RunSql(f, "CREATE TABLE P (Id INTEGER PRIMARY KEY); INSERT INTO P VALUES (1), (2)");
                 Ui.Call(f, "FillTreeView");
                 Tree(f).SelectedNode = Node(f, "new.vdb5", "Tables", "T");
                 d.Expect(Dialogs.With<RelationShipEditForm>(r =>
@@ -241,6 +241,35 @@ namespace DBASampleTool.Tests
                 d.Expect(Dialogs.Answer(DialogResult.Yes));
                 Ui.Call(f, "DropFK");
                 Assert.Null(Db(f).Relationships["FK_T_P"]);
+            });
+        }
+
+        [Fact]
+        public void ForeignKeysActAndKeepChildRowsWhenTheParentIsAltered()
+        {
+            WithTable((f, d) =>
+            {
+                RunSql(f, "CREATE TABLE P (Id INTEGER PRIMARY KEY); INSERT INTO P VALUES (1), (2)");
+                Ui.Call(f, "FillTreeView");
+                Tree(f).SelectedNode = Node(f, "new.vdb5", "Tables", "T");
+                d.Expect(Dialogs.With<RelationShipEditForm>(r =>
+                {
+                    r.RelName = "FK_T_P"; r.ForeignKey = "Id"; r.PrimaryTableName = "P"; r.DeleteIntegrity = VistaDBReferentialIntegrity.Cascade;
+                }));
+                Ui.Call(f, "CreateFK");
+
+                // the parent rebuilt inside a transaction keeps the child rows
+                Db(f).BeginTransaction();
+                Tree(f).SelectedNode = Table(f, "P");
+                CreateTableForm form = OpenTableForm(f, "toolStripMenuItemAlterTbl");
+                form.ColumnsGrid.Rows.Add("Name", "NVarChar", 20, true, "", "");
+                Assert.True(form.Save());
+                Db(f).CommitTransaction();
+                Assert.Equal(2L, Db(f).OpenTable("T", false, true).RowCount);
+
+                Assert.Equal("1 row(s) affected", RunSql(f, "DELETE FROM P WHERE Id = 1"));
+                Assert.Equal(1L, Db(f).OpenTable("T", false, true).RowCount);
+                Assert.Contains("FOREIGN KEY constraint failed", RunSql(f, "INSERT INTO T VALUES (9, 'x')"));
             });
         }
     }

@@ -6,7 +6,10 @@ using System;
 using System.Collections.Generic;
 using System.Globalization;
 using System.Linq;
+using System.Reflection;
+using System.Runtime.InteropServices;
 using System.Text;
+using Mono.Data.Sqlite;
 
 namespace VistaDB.DDA
 {
@@ -194,10 +197,19 @@ namespace VistaDB.DDA
                 if (kept.Count > 0)
                     db.Execute("INSERT INTO " + Q(temp) + " (" + string.Join(", ", kept.Select(c => Q(c.Name))) + ") SELECT "
                         + string.Join(", ", kept.Select(c => Q(c.OriginalName))) + " FROM " + Q(oldName));
-                db.Execute("DROP TABLE " + Q(oldName));
-                db.Execute("PRAGMA legacy_alter_table = ON");
-                try { db.Execute("ALTER TABLE " + Q(temp) + " RENAME TO " + Q(schema.Name)); }
-                finally { db.Execute("PRAGMA legacy_alter_table = OFF"); }
+                // no key acts while the table is dropped and made again (its children would lose
+                // their rows or refuse the drop); the keys that refer to it are checked after
+                ForeignKeys(db, false);
+                try
+                {
+                    db.Execute("DROP TABLE " + Q(oldName));
+                    db.Execute("PRAGMA legacy_alter_table = ON");
+                    db.Execute("ALTER TABLE " + Q(temp) + " RENAME TO " + Q(schema.Name));
+                }
+                finally { db.Execute("PRAGMA legacy_alter_table = OFF"); ForeignKeys(db, true); }
+                if (Convert.ToInt32(db.Scalar("SELECT COUNT(*) FROM sqlite_master m, pragma_foreign_key_check(m.name) c WHERE m.type = 'table' AND m.name IN "
+                    + "(SELECT t.name FROM sqlite_master t, pragma_foreign_key_list(t.name) k WHERE k.[table] COLLATE NOCASE IN (@p0, @p1))", schema.Name, oldName)) > 0)
+                    throw DirectDataAccess.Error(0, "FOREIGN KEY constraint failed on the rows that refer to " + oldName);
                 CreateDependents(db, schema, schema.Name);
                 TableMeta.Delete(db, oldName);
                 TableMeta.Write(db, schema);
@@ -205,6 +217,19 @@ namespace VistaDB.DDA
             foreach (ColumnImpl c in schema.Columns)
                 c.OriginalName = c.Name;
         }
+
+        // SQLite's own switch of foreign-key enforcement (SQLITE_DBCONFIG_ENABLE_FKEY), which unlike
+        // PRAGMA foreign_keys also acts inside a transaction, on the native handle of the database's
+        // connection (Mono.Data.Sqlite keeps it to itself).
+        static void ForeignKeys(Database db, bool on)
+        {
+            const BindingFlags field = BindingFlags.Instance | BindingFlags.NonPublic;
+            object sql = typeof(SqliteConnection).GetField("_sql", field).GetValue(db.Connection);
+            object handle = sql.GetType().GetField("_sql", field).GetValue(sql);
+            sqlite3_db_config((IntPtr)handle.GetType().GetField("handle", field).GetValue(handle), 1002, on ? 1 : 0, IntPtr.Zero);
+        }
+
+        [DllImport("sqlite3")] static extern int sqlite3_db_config(IntPtr db, int op, int value, IntPtr result);
 
         static void InSavepoint(Database db, Action work)
         {

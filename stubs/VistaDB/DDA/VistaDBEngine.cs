@@ -71,6 +71,7 @@ namespace VistaDB.DDA
         {
             var conn = new SqliteConnection("Data Source=" + path + ";Version=3;Pooling=False" + (readOnly ? ";Read Only=True" : ""));
             conn.Open();
+            Execute(conn, "PRAGMA foreign_keys = ON");
             return conn;
         }
 

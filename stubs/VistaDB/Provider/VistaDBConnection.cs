@@ -74,8 +74,7 @@ namespace VistaDB.Provider
                     throw new ArgumentException("The connection string names no data source.");
                 if (!File.Exists(file))
                     throw new FileNotFoundException("Database file not found: " + file, file);
-                sqlite = new SqliteConnection("Data Source=" + file + ";Version=3;Pooling=False");
-                sqlite.Open();
+                sqlite = VistaDB.DDA.DirectDataAccess.Connect(file, false);
             }
             catch (Exception ex)
             {
