@@ -1,6 +1,9 @@
 using System;
 using System.Collections.Generic;
 using System.Diagnostics;
+using System.IO;
+using VistaDB;
+using VistaDB.DDA;
 using VistaDB.Diagnostic;
 using Xunit;
 
@@ -19,35 +22,31 @@ namespace VistaDBDiagnostic.Tests
     [Collection("Logging")]
     public class LoggingTests
     {
-        // what an engine call site logs at each level: it tests the level flag first
-        static void LogAtEachLevel()
+        // engine work: open a database and close it
+        static void OpenAndClose(IVistaDBDDA dda, string path)
         {
-            if (Logging.LogNormal) Logging.Info("test", "normal", null);
-            if (Logging.LogDetailed) Logging.Verbose("test", "detailed");
-            if (Logging.LogDebug) Logging.Verbose("test", "debug", "details");
+            dda.OpenDatabase(path, VistaDBDatabaseOpenMode.NonexclusiveReadWrite, null).Close();
         }
 
         [Fact]
-        public void TargetGetsMessagesAtAndAboveTheChosenLevel()
+        public void TargetGetsTheEngineMessagesOnlyAtALevelThatLetsThemThrough()
         {
+            string path = Path.Combine(Path.GetTempPath(), Guid.NewGuid() + ".vdb5");
+            var dda = VistaDBEngine.Connections.OpenDDA();
+            dda.CreateDatabase(path, false, null, 0, 0, false).Close();
             var target = new Target();
-            Logging.LoggingLevel = LogLevel.Detailed;
             Logging.Add(target);
             try
             {
-                LogAtEachLevel();
-                Assert.Equal(new[] { "Information:normal", "Verbose:detailed" }, target.Messages);
-
-                target.Messages.Clear();
                 Logging.LoggingLevel = LogLevel.None;
-                LogAtEachLevel();
+                OpenAndClose(dda, path);
                 Assert.Empty(target.Messages);
 
-                Logging.LoggingLevel = LogLevel.Debug;
-                LogAtEachLevel();
-                Assert.Equal(3, target.Messages.Count);
+                Logging.LoggingLevel = LogLevel.Normal;
+                OpenAndClose(dda, path);
+                Assert.Equal(new[] { "Information:Open database", "Information:Close database" }, target.Messages);
             }
-            finally { Logging.Remove(target); Logging.LoggingLevel = LogLevel.Normal; }
+            finally { Logging.Remove(target); Logging.LoggingLevel = LogLevel.Normal; File.Delete(path); }
         }
 
         [Fact]

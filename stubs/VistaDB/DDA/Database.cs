@@ -534,7 +534,7 @@ namespace VistaDB.DDA
                 transactionLevel = 0;
                 Connection.Dispose();
                 DirectDataAccess.Released(path, mode);
-                Logging.Info(Logging.LogCategoryEngine, "Close database", path);
+                if (Logging.LogNormal) Logging.Info(Logging.LogCategoryEngine, "Close database", path);
             }
         }
     }

@@ -79,7 +79,7 @@ namespace VistaDB.DDA
                 throw DirectDataAccess.Error(0, "Assembly already exists: " + name);
             Execute("INSERT INTO " + Assemblies + " VALUES (@p0, @p1, @p2, @p3, @p4)",
                 name, assembly.FullName, assembly.ImageRuntimeVersion, description ?? "", image);
-            Logging.Info(Logging.LogCategoryEngine, "Add assembly", name);
+            if (Logging.LogNormal) Logging.Info(Logging.LogCategoryEngine, "Add assembly", name);
         }
 
         // Drops an assembly; the procedures and triggers registered from it go with it only when forced.

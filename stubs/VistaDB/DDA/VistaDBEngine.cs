@@ -139,7 +139,7 @@ namespace VistaDB.DDA
             {
                 throw VistaDBException.From(ex, "Cannot create database " + path);
             }
-            Logging.Info(Logging.LogCategoryEngine, "Create database", path);
+            if (Logging.LogNormal) Logging.Info(Logging.LogCategoryEngine, "Create database", path);
             return OpenDatabase(path, exclusive ? VistaDBDatabaseOpenMode.ExclusiveReadWrite : VistaDBDatabaseOpenMode.NonexclusiveReadWrite, password);
         }
 
@@ -173,7 +173,7 @@ namespace VistaDB.DDA
                     openCount[path] = count + 1;
                     if (IsExclusive(mode))
                         exclusiveOpen.Add(path);
-                    Logging.Info(Logging.LogCategoryEngine, "Open database", path + " (" + mode + ")");
+                    if (Logging.LogNormal) Logging.Info(Logging.LogCategoryEngine, "Open database", path + " (" + mode + ")");
                     return db;
                 }
                 catch (Exception ex)
@@ -252,7 +252,7 @@ namespace VistaDB.DDA
                     Execute(conn, "VACUUM");
                 }
                 Progress(callback, "Pack", 100);
-                Logging.Info(Logging.LogCategoryPack, "Pack database", path);
+                if (Logging.LogNormal) Logging.Info(Logging.LogCategoryPack, "Pack database", path);
             }
             catch (Exception ex)
             {
@@ -283,7 +283,7 @@ namespace VistaDB.DDA
                         throw Error(0, "Database could not be repaired: " + check);
                 }
                 Progress(callback, "Repair", 100);
-                Logging.Info(Logging.LogCategoryStorage, "Repair database", path);
+                if (Logging.LogNormal) Logging.Info(Logging.LogCategoryStorage, "Repair database", path);
             }
             catch (Exception ex)
             {

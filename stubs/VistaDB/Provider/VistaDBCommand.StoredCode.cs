@@ -82,7 +82,7 @@ namespace VistaDB.Provider
                 if (tx != null)
                     tx.Commit();
             }
-            Logging.Info(Logging.LogCategoryEngine, verb + (function ? " FUNCTION" : " PROCEDURE"), name);
+            if (Logging.LogNormal) Logging.Info(Logging.LogCategoryEngine, verb + (function ? " FUNCTION" : " PROCEDURE"), name);
             result = 0;
             return true;
         }
