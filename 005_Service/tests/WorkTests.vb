@@ -17,7 +17,7 @@ Public Class WorkRun
             Dim mon As String = Path.Combine(.Dir, "mon", "run1")
             Directory.CreateDirectory(mon)
             File.Copy(Path.Combine(.Dir, "b.mgf"), Path.Combine(mon, "old.mgf"))
-            File.WriteAllText(Path.Combine(.Dir, "app", "Mascot_Daemon_PMF_stop_masses.txt"), "1163.63" & vbLf)
+            File.WriteAllText(Path.Combine(.Dir, "app", "Mascot_Daemon_PMF_stop_masses.txt"), "1163.63,1164.39" & vbLf)   ' mono,avg
             For Each f As String In {"daemon_di_utils.xml", "daemon_di_utils_1.xsd"}
                 File.Copy(Path.Combine(Rig.Bin, f), Path.Combine(.Dir, "app", f))
             Next
@@ -107,7 +107,8 @@ Public Class WorkTests
     <Fact>
     Public Sub StopMassesAreRemovedBeforeAPmfSearch()
         Assert.Contains("pmf,pmf.txt,Filtering out stop masses", R.Log())
-        Assert.Equal("SI_ALBU 20 " & Path.Combine(R.Dir, "pmf.txt"), Result(8))
+        ' 1163.63 is taken out of pmf.txt: one matched mass (10) is left of the two
+        Assert.Equal("SI_ALBU 10 " & Path.Combine(R.Dir, "pmf.txt"), Result(8))
     End Sub
 
     <Fact>
