@@ -140,6 +140,12 @@ namespace DBASampleTool.Tests
                     OpenAs(f, file, "secret", VistaDBDatabaseOpenMode.ExclusiveReadWrite);
                     Assert.True(Ui.Call(f, "get_ReadOnly") is bool ro && !ro);
                     Assert.Throws<VistaDBException>(() => dda.OpenDatabase(file, VistaDBDatabaseOpenMode.NonexclusiveReadOnly, "secret"));
+                    // ... and out of another process (a shared open there)
+                    string bin = Path.GetDirectoryName(typeof(VistaDBEngine).Assembly.Location), script = Path.Combine(dir, "open.cs");
+                    File.WriteAllText(script, "VistaDB.DDA.VistaDBEngine.Connections.OpenDDA().OpenDatabase(@\"" + file + "\", VistaDB.VistaDBDatabaseOpenMode.NonexclusiveReadWrite, \"secret\").Close();");
+                    using (var other = System.Diagnostics.Process.Start(new System.Diagnostics.ProcessStartInfo("csharp",
+                        "-r:" + bin + "/VistaDB.dll -r:" + bin + "/VistaDB.Diagnostic.dll " + script) { UseShellExecute = false, RedirectStandardOutput = true }))
+                        Assert.Contains("opened exclusively by another connection", other.StandardOutput.ReadToEnd());
 
                     // reopen from the recent list (its password is asked again)
                     Ui.Call(f, "ClearDatabase");

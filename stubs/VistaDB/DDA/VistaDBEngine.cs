@@ -66,9 +66,11 @@ namespace VistaDB.DDA
                 return Convert.ToBase64String(sha.ComputeHash(Encoding.UTF8.GetBytes(password)));
         }
 
+        // A file another process holds fails within a second; an open database then waits
+        // SQLite's usual 30 seconds for a lock.
         internal static SqliteConnection Connect(string path, bool readOnly)
         {
-            var conn = new SqliteConnection("Data Source=" + path + ";Version=3;Pooling=False" + (readOnly ? ";Read Only=True" : ""));
+            var conn = new SqliteConnection("Data Source=" + path + ";Version=3;Pooling=False;Default Timeout=1" + (readOnly ? ";Read Only=True" : ""));
             conn.Open();
             return conn;
         }
@@ -164,8 +166,14 @@ namespace VistaDB.DDA
                 SqliteConnection conn = null;
                 try
                 {
-                    conn = Connect(path, IsReadOnly(mode));
+                    conn = Connect(path, IsReadOnly(mode) && !IsExclusive(mode));
+                    // An exclusive open holds the file against other processes too: in SQLite's
+                    // exclusive locking mode the lock taken here stays until the close (read-only
+                    // through query_only).
+                    if (IsExclusive(mode))
+                        Execute(conn, "PRAGMA locking_mode = EXCLUSIVE; BEGIN EXCLUSIVE; COMMIT" + (IsReadOnly(mode) ? "; PRAGMA query_only = 1" : ""));
                     var meta = ReadMeta(conn);
+                    conn.DefaultTimeout = 30;
                     if (meta == null)
                         throw Error(ErrorFormatChanged, "Unable to update structures: the database format has changed, pack the database: " + path);
                     CheckPassword(meta, password, path);
@@ -180,9 +188,16 @@ namespace VistaDB.DDA
                 {
                     if (conn != null)
                         conn.Dispose();
-                    throw VistaDBException.From(ex, "Cannot open database " + path);
+                    throw VistaDBException.From(Held(ex, "Database is opened exclusively by another connection: " + path), "Cannot open database " + path);
                 }
             }
+        }
+
+        // SQLite's "database is locked" (busy): another process holds the file.
+        static Exception Held(Exception ex, string text)
+        {
+            var busy = ex as SqliteException;
+            return busy != null && busy.ErrorCode == SQLiteErrorCode.Busy ? Error(ErrorLocked, text) : ex;
         }
 
         internal static void Released(string path, VistaDBDatabaseOpenMode mode)
@@ -256,7 +271,7 @@ namespace VistaDB.DDA
             }
             catch (Exception ex)
             {
-                throw VistaDBException.From(ex, "Cannot pack database " + path);
+                throw VistaDBException.From(Held(ex, "Database is in use and cannot be packed: " + path), "Cannot pack database " + path);
             }
         }
 
