@@ -351,6 +351,15 @@ namespace DBASampleTool.Tests
                 {
                     f.Show();
                     string file = NewDatabase(f, dir, null);
+                    // the data view's row is kept when another node is shown
+                    RunSql(f, "CREATE TABLE D (A INT); INSERT INTO D VALUES (1), (2), (3)");
+                    Ui.Call(f, "FillTreeView");
+                    Tree(f).SelectedNode = Node(f, "new.vdb5", "Tables", "D", "Data");
+                    DataGridView grid = Ui.Get<DataForm>(f, "dataForm").Grid;
+                    grid.CurrentCell = grid.Rows[2].Cells[0];
+                    Tree(f).SelectedNode = Node(f, "new.vdb5", "Tables");
+                    Ui.Call(f, "saveConfigurationToolStripMenuItem_Click", null, EventArgs.Empty);
+                    Assert.Contains("<RecNo>2</RecNo>", File.ReadAllText(Path.ChangeExtension(file, "vdc5")));
                     DataBaseConfiguration config = Ui.Get<DataBaseConfiguration>(f, "dbConfig");
                     config["T"] = new TableConfigInfo { RecNo = 5, IndexName = "IX" };
                     Ui.Call(f, "saveConfigurationToolStripMenuItem_Click", null, EventArgs.Empty);

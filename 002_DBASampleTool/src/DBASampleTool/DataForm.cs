@@ -45,7 +45,8 @@ namespace DBASampleTool
             grid.CellPainting += GridCellPainting;
             grid.RowEnter += delegate(object sender, DataGridViewCellEventArgs e) { InsertNewRows(e.RowIndex); };
             // leaving the data view (another tree node, closing the database) writes a new row too
-            VisibleChanged += delegate { if (!Visible && Rows != null) { grid.EndEdit(); SaveChanges(); } };
+            // and keeps the current row
+            VisibleChanged += delegate { if (!Visible && Rows != null) { grid.EndEdit(); SaveChanges(); KeepCurrentRow(); } };
             ToolStrip toolStrip = new ToolStrip();
             addRowButton = new ToolStripButton("Add Row", null, delegate { AddRow(); });
             deleteRowButton = new ToolStripButton("Delete Row", null, delegate { DeleteRow(); });
@@ -78,14 +79,19 @@ namespace DBASampleTool
             {
                 grid.EndEdit();
                 SaveChanges();
-                if (dbConfig != null && grid.CurrentCell != null)
-                {
-                    TableConfigInfo info = dbConfig[tableName];
-                    info.RecNo = grid.CurrentCell.RowIndex;
-                    dbConfig[tableName] = info;
-                }
+                KeepCurrentRow();
             }
             grid.DataSource = null;
+        }
+
+        private void KeepCurrentRow()
+        {
+            if (dbConfig != null && grid.CurrentCell != null)
+            {
+                TableConfigInfo info = dbConfig[tableName];
+                info.RecNo = grid.CurrentCell.RowIndex;
+                dbConfig[tableName] = info;
+            }
         }
 
         public void SetDataSource(IVistaDBDatabase database, string tableName, bool isView, bool readOnly, bool optimisticLock,
