@@ -140,6 +140,12 @@ namespace DBASampleTool.Tests
                     OpenAs(f, file, "secret", VistaDBDatabaseOpenMode.ExclusiveReadWrite);
                     Assert.True(Ui.Call(f, "get_ReadOnly") is bool ro && !ro);
                     Assert.Throws<VistaDBException>(() => dda.OpenDatabase(file, VistaDBDatabaseOpenMode.NonexclusiveReadOnly, "secret"));
+                    // ... and out of another process (a shared open there)
+                    string bin = Path.GetDirectoryName(typeof(VistaDBEngine).Assembly.Location), script = Path.Combine(dir, "open.cs");
+                    File.WriteAllText(script, "VistaDB.DDA.VistaDBEngine.Connections.OpenDDA().OpenDatabase(@\"" + file + "\", VistaDB.VistaDBDatabaseOpenMode.NonexclusiveReadWrite, \"secret\").Close();");
+                    using (var other = System.Diagnostics.Process.Start(new System.Diagnostics.ProcessStartInfo("csharp",
+                        "-r:" + bin + "/VistaDB.dll -r:" + bin + "/VistaDB.Diagnostic.dll " + script) { UseShellExecute = false, RedirectStandardOutput = true }))
+                        Assert.Contains("opened exclusively by another connection", other.StandardOutput.ReadToEnd());
 
                     // reopen from the recent list (its password is asked again)
                     Ui.Call(f, "ClearDatabase");
@@ -345,6 +351,15 @@ namespace DBASampleTool.Tests
                 {
                     f.Show();
                     string file = NewDatabase(f, dir, null);
+                    // the data view's row is kept when another node is shown
+                    RunSql(f, "CREATE TABLE D (A INT); INSERT INTO D VALUES (1), (2), (3)");
+                    Ui.Call(f, "FillTreeView");
+                    Tree(f).SelectedNode = Node(f, "new.vdb5", "Tables", "D", "Data");
+                    DataGridView grid = Ui.Get<DataForm>(f, "dataForm").Grid;
+                    grid.CurrentCell = grid.Rows[2].Cells[0];
+                    Tree(f).SelectedNode = Node(f, "new.vdb5", "Tables");
+                    Ui.Call(f, "saveConfigurationToolStripMenuItem_Click", null, EventArgs.Empty);
+                    Assert.Contains("<RecNo>2</RecNo>", File.ReadAllText(Path.ChangeExtension(file, "vdc5")));
                     DataBaseConfiguration config = Ui.Get<DataBaseConfiguration>(f, "dbConfig");
                     config["T"] = new TableConfigInfo { RecNo = 5, IndexName = "IX" };
                     Ui.Call(f, "saveConfigurationToolStripMenuItem_Click", null, EventArgs.Empty);
