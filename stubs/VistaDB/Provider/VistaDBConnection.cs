@@ -75,6 +75,7 @@ namespace VistaDB.Provider
                 if (!File.Exists(file))
                     throw new FileNotFoundException("Database file not found: " + file, file);
                 sqlite = VistaDB.DDA.DirectDataAccess.Connect(file, false);
+                sqlite.DefaultTimeout = 30;
             }
             catch (Exception ex)
             {
