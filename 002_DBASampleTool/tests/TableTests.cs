@@ -236,28 +236,6 @@ namespace DBASampleTool.Tests
                 Modify(f, "Foreign Keys", "FK_T_P");
                 Assert.Equal(VistaDBReferentialIntegrity.Cascade, Db(f).Relationships["FK_T_P"].DeleteIntegrity);
 
-                Ui.Call(f, "FillTreeView");
-                Tree(f).SelectedNode = Node(f, "new.vdb5", "Tables", "T", "Foreign Keys", "FK_T_P");
-                d.Expect(Dialogs.Answer(DialogResult.Yes));
-                Ui.Call(f, "DropFK");
-                Assert.Null(Db(f).Relationships["FK_T_P"]);
-            });
-        }
-
-        [Fact]
-        public void ForeignKeysActAndKeepChildRowsWhenTheParentIsAltered()
-        {
-            WithTable((f, d) =>
-            {
-                RunSql(f, "CREATE TABLE P (Id INTEGER PRIMARY KEY); INSERT INTO P VALUES (1), (2)");
-                Ui.Call(f, "FillTreeView");
-                Tree(f).SelectedNode = Node(f, "new.vdb5", "Tables", "T");
-                d.Expect(Dialogs.With<RelationShipEditForm>(r =>
-                {
-                    r.RelName = "FK_T_P"; r.ForeignKey = "Id"; r.PrimaryTableName = "P"; r.DeleteIntegrity = VistaDBReferentialIntegrity.Cascade;
-                }));
-                Ui.Call(f, "CreateFK");
-
                 // the parent rebuilt inside a transaction keeps the child rows
                 Db(f).BeginTransaction();
                 Tree(f).SelectedNode = Table(f, "P");
@@ -269,7 +247,17 @@ namespace DBASampleTool.Tests
 
                 Assert.Equal("1 row(s) affected", RunSql(f, "DELETE FROM P WHERE Id = 1"));
                 Assert.Equal(1L, Db(f).OpenTable("T", false, true).RowCount);
+                // a database opened afresh enforces them too
+                string file = Db(f).Name;
+                Ui.Call(f, "ClearDatabase");
+                OpenAs(f, file, null, VistaDB.VistaDBDatabaseOpenMode.NonexclusiveReadWrite);
                 Assert.Contains("FOREIGN KEY constraint failed", RunSql(f, "INSERT INTO T VALUES (9, 'x')"));
+
+                Ui.Call(f, "FillTreeView");
+                Tree(f).SelectedNode = Node(f, "new.vdb5", "Tables", "T", "Foreign Keys", "FK_T_P");
+                d.Expect(Dialogs.Answer(DialogResult.Yes));
+                Ui.Call(f, "DropFK");
+                Assert.Null(Db(f).Relationships["FK_T_P"]);
             });
         }
     }
