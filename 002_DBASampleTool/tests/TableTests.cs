@@ -245,7 +245,16 @@ namespace DBASampleTool.Tests
                 Db(f).CommitTransaction();
                 Assert.Equal(2L, Db(f).OpenTable("T", false, true).RowCount);
 
-                Assert.Equal("1 row(s) affected", RunSql(f, "DELETE FROM P WHERE Id = 1"));
+                // renamed while the child holds rows, its keys act under the new name
+                Tree(f).SelectedNode = Table(f, "P");
+                form = OpenTableForm(f, "toolStripMenuItemAlterTbl");
+                form.TableName = "Q";
+                Assert.True(form.Save());
+                Tree(f).SelectedNode = Node(f, "new.vdb5", "Relationships");
+                Assert.Contains(Rows(f), r => r.Contains("FK_T_P") && r.Contains("|Q|"));
+                Assert.Equal(2L, Db(f).OpenTable("T", false, true).RowCount);
+
+                Assert.Equal("1 row(s) affected", RunSql(f, "DELETE FROM Q WHERE Id = 1"));
                 Assert.Equal(1L, Db(f).OpenTable("T", false, true).RowCount);
                 // a database opened afresh enforces them too
                 string file = Db(f).Name;

@@ -191,18 +191,26 @@ namespace VistaDB.DDA
                 throw DirectDataAccess.Error(DirectDataAccess.ErrorTableExists, "Table already exists: " + schema.Name);
             InSavepoint(db, () =>
             {
+                // a new name is given by SQLite's own rename first, which carries the references
+                // that other tables hold over to it (a change of letter case only is no rename to SQLite)
+                string from = oldName;
+                if (!string.Equals(oldName, schema.Name, StringComparison.OrdinalIgnoreCase))
+                {
+                    db.Execute("ALTER TABLE " + Q(oldName) + " RENAME TO " + Q(schema.Name));
+                    from = schema.Name;
+                }
                 db.Execute("DROP TABLE IF EXISTS " + Q(temp));
                 db.Execute(CreateTableSql(schema, temp));
                 var kept = schema.Columns.Where(c => c.OriginalName != null).ToList();
                 if (kept.Count > 0)
                     db.Execute("INSERT INTO " + Q(temp) + " (" + string.Join(", ", kept.Select(c => Q(c.Name))) + ") SELECT "
-                        + string.Join(", ", kept.Select(c => Q(c.OriginalName))) + " FROM " + Q(oldName));
+                        + string.Join(", ", kept.Select(c => Q(c.OriginalName))) + " FROM " + Q(from));
                 // no key acts while the table is dropped and made again (its children would lose
                 // their rows or refuse the drop); the keys that refer to it are checked after
                 ForeignKeys(db, false);
                 try
                 {
-                    db.Execute("DROP TABLE " + Q(oldName));
+                    db.Execute("DROP TABLE " + Q(from));
                     db.Execute("PRAGMA legacy_alter_table = ON");
                     db.Execute("ALTER TABLE " + Q(temp) + " RENAME TO " + Q(schema.Name));
                 }
