@@ -649,7 +649,7 @@ namespace DBStructure {
 				}
 
 				// HasPk() also sets pkIdx, so it must run before pkIdx is read. If no checked
-				// index is primary, pkIdx keeps whatever an earlier call stored.
+				// index is primary, pkIdx is null.
 				if (HasPk() || checkedConstraintCount > 0) {
 					sb.Append("ALTER");
 					sb.Append(' ');
@@ -689,6 +689,7 @@ namespace DBStructure {
 		}
 
 		private bool HasPk() {
+			pkIdx = null;
 			foreach (IndexStructure idx in indexes) {
 				if (!idx.Checked)
 					continue;

@@ -76,7 +76,8 @@ namespace DBStructure.Tests
 			var reader = new RowsReader(new object[] { 7, "it's", "1.234,5", true, "01.05.2024 13:45", new byte[] { 0x0A, 0xFF } },
 				new object[] { 8, null, 2m, false, new DateTime(2024, 5, 2), new byte[0] });
 
-			string script = Payments().GenerateSqlScript(true, reader, new CultureInfo("de-DE"));
+			TableStructure payments = Payments();
+			string script = payments.GenerateSqlScript(true, reader, new CultureInfo("de-DE"));
 
 			Assert.Contains("SET IDENTITY_INSERT [Payments] ON;" + NL
 				+ "INSERT [Payments] ([Id],[Name],[Amount],[Paid],[Created],[Scan]) VALUES (7,'it''s',1234.5,1,'2024-05-01 13:45:00.000',X'0AFF');" + NL
@@ -85,6 +86,11 @@ namespace DBStructure.Tests
 			Assert.Contains("ALTER TABLE [Payments]" + NL + "ADD" + NL + "CONSTRAINT [PK] PRIMARY KEY ([Id])," + NL + "CONSTRAINT [CK] CHECK (Amount >= 0);", script);
 			Assert.EndsWith("ALTER TABLE [Payments]" + NL + "ALTER COLUMN [Id] INT NOT NULL IDENTITY (1, 1);", script);
 			Assert.False(reader.Open);
+
+			// the key unchecked afterwards: the next script adds the check alone
+			payments.Indexes[0].Checked = false;
+			Assert.Contains("ALTER TABLE [Payments]" + NL + "ADD" + NL + "CONSTRAINT [CK] CHECK (Amount >= 0);",
+				payments.GenerateSqlScript(true, new RowsReader(), CultureInfo.InvariantCulture));
 		}
 
 		[Theory]
