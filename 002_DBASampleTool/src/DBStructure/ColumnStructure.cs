@@ -315,9 +315,10 @@ namespace DBStructure
 			int width, int codePage, bool identity, string stepExpr, 
 			string defaultValue, bool useDefaultInUpdate, bool allowNull, string description,
 			bool readOnly, bool compressed, bool encrypted, bool hidden) : 
-			this(columnName, caption,  width, codePage, identity, stepExpr, defaultValue, defaultValue,
+			this(columnName, caption,  width, codePage, identity, stepExpr, "1", defaultValue,
 			useDefaultInUpdate, allowNull, description, readOnly, compressed, encrypted, hidden)
 		{
+			// The source gives no identity seed, so an identity starts at 1.
 			// The enum value is used directly as an array index. A value outside 0..12 throws
 			// IndexOutOfRangeException.
 			this.type = vista20TypeMap[(int)type];

@@ -93,6 +93,17 @@ namespace DBStructure.Tests
 				payments.GenerateSqlScript(true, new RowsReader(), CultureInfo.InvariantCulture));
 		}
 
+		[Fact]
+		public void IdentityOfAnOlderEngineColumnWithADefaultStartsAtOne()
+		{
+			// the older engine's types are numbered 0..12 (8: its Int32); its columns give a step but no seed
+			var counter = new ColumnStructure("Id", null, (VistaDB.VistaDBType)8, 4, 0, true, "1", "0", false, false, null, false, false, false, false);
+			string script = new TableStructure(new[] { counter }, new IndexStructure[0], new ForeignKeyStructure[0], new ConstraintStructure[0], "Counters", null)
+				.Convert().GenerateSqlScript(false, null, CultureInfo.InvariantCulture);
+
+			Assert.Contains("[Id] INT NOT NULL DEFAULT '0' IDENTITY (1, 1)", script);
+		}
+
 		[Theory]
 		[InlineData(2, "12 apples")]
 		[InlineData(4, "next Monday")]
