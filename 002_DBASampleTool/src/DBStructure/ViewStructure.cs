@@ -39,8 +39,8 @@ namespace DBStructure
         }
 
         /// <summary>
-        /// Wraps the body in a CREATE VIEW header. This overwrites sqlStatement on this instance as
-        /// well as returning the result, so a second call would wrap it again.
+        /// Returns the body wrapped in a CREATE VIEW header. sqlStatement on this instance is left
+        /// as it is.
         /// </summary>
         private string ParseToSqlSyntax()
         {
@@ -54,8 +54,7 @@ namespace DBStructure
             }
             sb.Append("\r\nAS\r\n");
             sb.Append(sqlStatement);
-            this.sqlStatement = sb.ToString();
-            return sqlStatement;
+            return sb.ToString();
         }
 
 

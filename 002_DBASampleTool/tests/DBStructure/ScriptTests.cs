@@ -171,11 +171,14 @@ namespace DBStructure.Tests
 		[Fact]
 		public void ViewConvertsAndGeneratesItsScript()
 		{
-			var view = new ViewStructure("dbo.Paid Orders", "SELECT Id FROM Orders WHERE Paid = 1", "paid only")
-				.Convert((int)MigrationDataType.sqlServer);
+			var source = new ViewStructure("dbo.Paid Orders", "SELECT Id FROM Orders WHERE Paid = 1", "paid only");
+			ViewStructure view = source.Convert((int)MigrationDataType.sqlServer);
+			const string script = "CREATE VIEW [Paid Orders] DESCRIPTION [paid only]\r\nAS\r\nSELECT Id FROM Orders WHERE Paid = 1;";
 
 			Assert.Equal("Paid Orders", view.Name);
-			Assert.Equal("CREATE VIEW [Paid Orders] DESCRIPTION [paid only]\r\nAS\r\nSELECT Id FROM Orders WHERE Paid = 1;", view.GenerateSqlScript());
+			Assert.Equal(script, view.GenerateSqlScript());
+			// the source keeps its SELECT, so converting it again gives the same script
+			Assert.Equal(script, source.Convert((int)MigrationDataType.sqlServer).GenerateSqlScript());
 		}
 	}
 }
