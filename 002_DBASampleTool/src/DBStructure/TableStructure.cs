@@ -740,9 +740,11 @@ namespace DBStructure {
 					fullName.Append('[');
 					fullName.Append(schemaName);
 					fullName.Append("].[");
-					// Assumes tableName starts with schemaName plus one separator character, e.g.
-					// "sales.Orders" with schema "sales" gives "[sales].[Orders]".
-					fullName.Append(tableName.Substring(schemaName.Length + 1));
+					// Drops schemaName plus one separator character from the start of tableName, e.g.
+					// "sales.Orders" with schema "sales" gives "[sales].[Orders]". A name converted
+					// from "dbo.Orders" is "Orders", which has no schema to drop.
+					fullName.Append(tableName.StartsWith(schemaName + ".") || tableName.StartsWith(schemaName + "_")
+						? tableName.Substring(schemaName.Length + 1) : tableName);
 				}
 				else {
 					fullName.Append('[');
