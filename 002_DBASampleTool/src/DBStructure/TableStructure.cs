@@ -649,7 +649,7 @@ namespace DBStructure {
 				}
 
 				// HasPk() also sets pkIdx, so it must run before pkIdx is read. If no checked
-				// index is primary, pkIdx keeps whatever an earlier call stored.
+				// index is primary, pkIdx is null.
 				if (HasPk() || checkedConstraintCount > 0) {
 					sb.Append("ALTER");
 					sb.Append(' ');
@@ -689,6 +689,7 @@ namespace DBStructure {
 		}
 
 		private bool HasPk() {
+			pkIdx = null;
 			foreach (IndexStructure idx in indexes) {
 				if (!idx.Checked)
 					continue;
@@ -739,9 +740,11 @@ namespace DBStructure {
 					fullName.Append('[');
 					fullName.Append(schemaName);
 					fullName.Append("].[");
-					// Assumes tableName starts with schemaName plus one separator character, e.g.
-					// "sales.Orders" with schema "sales" gives "[sales].[Orders]".
-					fullName.Append(tableName.Substring(schemaName.Length + 1));
+					// Drops schemaName plus one separator character from the start of tableName, e.g.
+					// "sales.Orders" with schema "sales" gives "[sales].[Orders]". A name converted
+					// from "dbo.Orders" is "Orders", which has no schema to drop.
+					fullName.Append(tableName.StartsWith(schemaName + ".") || tableName.StartsWith(schemaName + "_")
+						? tableName.Substring(schemaName.Length + 1) : tableName);
 				}
 				else {
 					fullName.Append('[');

@@ -76,7 +76,8 @@ namespace DBStructure.Tests
 			var reader = new RowsReader(new object[] { 7, "it's", "1.234,5", true, "01.05.2024 13:45", new byte[] { 0x0A, 0xFF } },
 				new object[] { 8, null, 2m, false, new DateTime(2024, 5, 2), new byte[0] });
 
-			string script = Payments().GenerateSqlScript(true, reader, new CultureInfo("de-DE"));
+			TableStructure payments = Payments();
+			string script = payments.GenerateSqlScript(true, reader, new CultureInfo("de-DE"));
 
 			Assert.Contains("SET IDENTITY_INSERT [Payments] ON;" + NL
 				+ "INSERT [Payments] ([Id],[Name],[Amount],[Paid],[Created],[Scan]) VALUES (7,'it''s',1234.5,1,'2024-05-01 13:45:00.000',X'0AFF');" + NL
@@ -85,6 +86,22 @@ namespace DBStructure.Tests
 			Assert.Contains("ALTER TABLE [Payments]" + NL + "ADD" + NL + "CONSTRAINT [PK] PRIMARY KEY ([Id])," + NL + "CONSTRAINT [CK] CHECK (Amount >= 0);", script);
 			Assert.EndsWith("ALTER TABLE [Payments]" + NL + "ALTER COLUMN [Id] INT NOT NULL IDENTITY (1, 1);", script);
 			Assert.False(reader.Open);
+
+			// the key unchecked afterwards: the next script adds the check alone
+			payments.Indexes[0].Checked = false;
+			Assert.Contains("ALTER TABLE [Payments]" + NL + "ADD" + NL + "CONSTRAINT [CK] CHECK (Amount >= 0);",
+				payments.GenerateSqlScript(true, new RowsReader(), CultureInfo.InvariantCulture));
+		}
+
+		[Fact]
+		public void IdentityOfAnOlderEngineColumnWithADefaultStartsAtOne()
+		{
+			// the older engine's types are numbered 0..12 (8: its Int32); its columns give a step but no seed
+			var counter = new ColumnStructure("Id", null, (VistaDB.VistaDBType)8, 4, 0, true, "1", "0", false, false, null, false, false, false, false);
+			string script = new TableStructure(new[] { counter }, new IndexStructure[0], new ForeignKeyStructure[0], new ConstraintStructure[0], "Counters", null)
+				.Convert().GenerateSqlScript(false, null, CultureInfo.InvariantCulture);
+
+			Assert.Contains("[Id] INT NOT NULL DEFAULT '0' IDENTITY (1, 1)", script);
 		}
 
 		[Theory]
@@ -154,11 +171,14 @@ namespace DBStructure.Tests
 		[Fact]
 		public void ViewConvertsAndGeneratesItsScript()
 		{
-			var view = new ViewStructure("dbo.Paid Orders", "SELECT Id FROM Orders WHERE Paid = 1", "paid only")
-				.Convert((int)MigrationDataType.sqlServer);
+			var source = new ViewStructure("dbo.Paid Orders", "SELECT Id FROM Orders WHERE Paid = 1", "paid only");
+			ViewStructure view = source.Convert((int)MigrationDataType.sqlServer);
+			const string script = "CREATE VIEW [Paid Orders] DESCRIPTION [paid only]\r\nAS\r\nSELECT Id FROM Orders WHERE Paid = 1;";
 
 			Assert.Equal("Paid Orders", view.Name);
-			Assert.Equal("CREATE VIEW [Paid Orders] DESCRIPTION [paid only]\r\nAS\r\nSELECT Id FROM Orders WHERE Paid = 1;", view.GenerateSqlScript());
+			Assert.Equal(script, view.GenerateSqlScript());
+			// the source keeps its SELECT, so converting it again gives the same script
+			Assert.Equal(script, source.Convert((int)MigrationDataType.sqlServer).GenerateSqlScript());
 		}
 	}
 }
