@@ -203,6 +203,12 @@ namespace DBASampleTool.Tests
                 Assert.Equal("length(V) < 9", Db(f).TableSchema("T").Constraints["CK_V"].Expression);
                 Assert.Equal("1 row(s) affected", RunSql(f, "INSERT INTO T VALUES (3, 'toolong')"));
 
+                // a modify that the rows break shows the engine's error and keeps the constraint
+                d.Expect(Dialogs.With<ConstraintsEditForm>(c => c.ConstrExpression = "length(V) < 5"), Dialogs.Answer(DialogResult.OK));
+                Modify(f, "Constraints", "CK_V");
+                Assert.Contains("CHECK constraint failed", d.Seen.Last());
+                Assert.Equal("length(V) < 9", Db(f).TableSchema("T").Constraints["CK_V"].Expression);
+
                 Ui.Call(f, "FillTreeView");
                 Tree(f).SelectedNode = Node(f, "new.vdb5", "Tables", "T", "Constraints", "CK_V");
                 d.Expect(Dialogs.Answer(DialogResult.Yes));

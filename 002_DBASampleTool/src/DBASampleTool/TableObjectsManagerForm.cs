@@ -560,6 +560,7 @@ namespace DBASampleTool
 										// ROLLBACKS TRANSACTION
 										db.RollbackTransaction();
 										isRolledback = true;
+										throw;
 									}
 									finally
 									{
