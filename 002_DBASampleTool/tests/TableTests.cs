@@ -110,6 +110,14 @@ namespace DBASampleTool.Tests
                 Assert.False(form.Save());
                 Assert.Contains("Table already exists: T", d.Seen.Last());
                 Assert.Equal(2L, Db(f).OpenTable("T", false, true).RowCount);
+
+                // a copy under a name already taken adds no node
+                Tree(f).SelectedNode = Table(f, "T");
+                form = OpenTableForm(f, "cmCopyTblStruct");
+                d.Expect(Dialogs.Answer(DialogResult.OK));
+                Assert.False(form.Save());
+                Assert.Contains("Table already exists: T", d.Seen.Last());
+                Assert.Single(Node(f, "new.vdb5", "Tables").Nodes.Cast<TreeNode>(), n => n.Text == "T");
             });
         }
 

@@ -359,6 +359,7 @@ namespace DBASampleTool
 			// The old name is kept so a failed alter can put the schema's name back and reload the
 			// table as it was.
 			string oldTableName = tblSchema.Name;
+			bool copied = false;
 			try
 			{
 				if (newTblName != null)
@@ -370,6 +371,7 @@ namespace DBASampleTool
 					using (IVistaDBTable tbl = database.CreateTable(tblSchema, true, false))
 					{
 					}
+					copied = true;
 				}
 				else
 				{
@@ -393,8 +395,8 @@ namespace DBASampleTool
 				//reflect all changes done during the alter table or create table (copy of schema) operations in the tree
 				TreeNode tablesParent = mainTreeView.Nodes[0].Nodes[KeyTbls];
 				// The tree is updated in finally, so it also runs after a failed alter. In copy
-				// mode a node is added for newTblName whether or not the create worked.
-				if (copySchemaFlag)
+				// mode a node is added for newTblName only when the create worked.
+				if (copied)
 				{
 					LoadTableSchema(newTblName, true);
 					TreeNode tableNode = new TreeNode(newTblName, 5, 5);
@@ -405,7 +407,7 @@ namespace DBASampleTool
 					FillTreeViewNode(TypeOfInfo.Table, tableNode);
 					mainTreeView.SelectedNode = tableNode;
 				}
-				else
+				else if (!copySchemaFlag)
 				{
 					TreeNode tableNode = GetNodeByText(tablesParent.Nodes, oldTableName, database.Culture);
 					Debug.Assert(tableNode != null, "Cannot find table node");
