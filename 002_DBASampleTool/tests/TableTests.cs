@@ -71,6 +71,7 @@ namespace DBASampleTool.Tests
                 form.ColumnsGrid.Rows.Add("Age", "SmallInt", 0, true, "", "");
                 Assert.True(form.Save());
                 Assert.Equal(new[] { "Id", "FullName", "Born", "Age" }, ColumnNames(f, "Persons"));
+                Assert.Equal(ColumnNames(f, "Persons"), Node(f, "new.vdb5", "Tables", "Persons", "Columns").Nodes.Cast<TreeNode>().Select(n => n.Text));
                 Assert.Equal(VistaDB.VistaDBType.SmallDateTime, Db(f).TableSchema("Persons")["Born"].Type);
                 Assert.Equal("1 row(s) returned", RunSql(f, "SELECT * FROM Persons WHERE FullName = 'Ann'"));
 

@@ -419,6 +419,8 @@ namespace DBASampleTool
 						tablesParent.Nodes.Remove(tableNode);
 						int insertPos = GetAlphaBetickalNodePosition(tablesParent.Nodes, tableNode.Text, database.Culture);
 						tablesParent.Nodes.Insert(insertPos, tableNode);
+						// Removing the selected node selects another one, which loads that table's schema.
+						LoadTableSchema(tableNode.Text, false);
 					}
 					FillTreeViewNode(TypeOfInfo.Table, tableNode);
 					mainTreeView.SelectedNode = tableNode;
