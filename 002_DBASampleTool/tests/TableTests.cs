@@ -87,6 +87,14 @@ namespace DBASampleTool.Tests
                     Assert.Equal(0L, Db(f).OpenTable(copy[1], false, true).RowCount);
                 }
 
+                // a column altered after a copy alters the table itself
+                Tree(f).SelectedNode = Node(f, "new.vdb5", "Tables", "Persons", "Columns", "Age");
+                Ui.Call(f, "CreateColumnForm", Ui.Get<ToolStripItem>(f, "cmAlterColumn"), EventArgs.Empty);
+                form = Application.OpenForms.OfType<CreateTableForm>().Last();
+                form.ColumnsGrid.Rows[3].Cells["ColumnName"].Value = "Years";
+                Assert.True(form.Save());
+                Assert.Equal(new[] { "Id", "FullName", "Born", "Years" }, ColumnNames(f, "Persons"));
+
                 // delete all records, then drop the table
                 Tree(f).SelectedNode = Table(f, "Persons");
                 d.Expect(Dialogs.Answer(DialogResult.Yes));

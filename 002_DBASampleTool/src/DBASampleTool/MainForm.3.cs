@@ -701,6 +701,7 @@ namespace DBASampleTool
 		{
 			// Columns are edited through the table editor in alter mode. The form is then told
 			// which column to select; a null result means no form to work with.
+			copySchemaFlag = false;
 			CreateTableForm tableForm = CreateChildForm(TypeOfInfo.Table, true) as CreateTableForm;
 			if (tableForm == null)
 				return;

@@ -156,6 +156,7 @@ namespace DBASampleTool
         }
         private void cmAddColumn_Click(object sender, EventArgs e)
         {
+            copySchemaFlag = false;
             CreateTableForm ctForm = (CreateChildForm(TypeOfInfo.Table, true) as CreateTableForm);
             if (ctForm == null)
                 return;
