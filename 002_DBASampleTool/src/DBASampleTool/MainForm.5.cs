@@ -294,9 +294,10 @@ namespace DBASampleTool
 
             foreach (IVistaDBClrTriggerInformation triggerInformation in triggersCollection)
             {
-                // tableName is null only on the all-triggers path. There, a trigger is kept only
-                // when its AssemblyName equals the parent node's text exactly (ordinal CompareTo).
-                if ((tableName == null) && (triggerInformation.AssemblyName.CompareTo(parentNode.Text) != 0))
+                // tableName is null only on the all-triggers path. There, under a parent node, a
+                // trigger is kept only when its AssemblyName equals the parent node's text exactly
+                // (ordinal CompareTo).
+                if ((tableName == null) && (parentNode != null) && (triggerInformation.AssemblyName.CompareTo(parentNode.Text) != 0))
                     continue;
                 ListViewItem nameItem = this.listViewMain.Items.Add(triggerInformation.Name);
                 nameItem.Group = this.listViewMain.Groups[14];
