@@ -380,7 +380,7 @@ namespace DBASampleTool
             }
             catch (Exception e)
             {
-                Syst.Debug.Assert(true, "Unhandled exception in the DeleteAllRecords method");            
+                Syst.Debug.Assert(false, "Unhandled exception in the DeleteAllRecords method");            
             }
             finally
             {

@@ -350,7 +350,7 @@ namespace DBASampleTool
 			}
 			catch
 			{
-				Debug.Assert(true, "Unhandled Exception in the CreateTable method");
+				Debug.Assert(false, "Unhandled Exception in the CreateTable method");
 			}
 			return false;
 		}
@@ -500,7 +500,7 @@ namespace DBASampleTool
 			}
 			catch
 			{
-				Debug.Assert(true, "Unhandled exception raised in the CreateAssembly method");
+				Debug.Assert(false, "Unhandled exception raised in the CreateAssembly method");
 				return false;
 			}
 			finally
@@ -626,7 +626,7 @@ namespace DBASampleTool
 			}
 			catch
 			{
-				Debug.Assert(true, "Unhandled exception raised in the CreateCLRProcedure method");
+				Debug.Assert(false, "Unhandled exception raised in the CreateCLRProcedure method");
 			}
 			finally
 			{

@@ -574,7 +574,7 @@ namespace DBASampleTool
             }
             catch
             {
-                Debug.Assert(true, "Unhandled Exception in the GetViewColumnInformation method");
+                Debug.Assert(false, "Unhandled Exception in the GetViewColumnInformation method");
             }
         }
 
@@ -798,7 +798,7 @@ namespace DBASampleTool
             }
             catch
             {
-                Debug.Assert(true, "Unhandled exception raised in the GetAssemblyInformation method");
+                Debug.Assert(false, "Unhandled exception raised in the GetAssemblyInformation method");
             }
             finally
             {

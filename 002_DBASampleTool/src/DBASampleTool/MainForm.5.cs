@@ -350,13 +350,13 @@ namespace DBASampleTool
             }
             catch (VistaDBException ex)
             {
-                // Database errors are shown in the VistaDB error box. Any other exception is
-                // swallowed.
+                // Database errors are shown in the VistaDB error box. Any other exception ends in
+                // a debug assertion.
                 VistaDBErrorBox.Show(ex, "Load CLR Proc Information");
             }
             catch
             {
-                Debug.Assert(true, "Unhandled exception raised in the GetCLRProcInformation method");
+                Debug.Assert(false, "Unhandled exception raised in the GetCLRProcInformation method");
             }
         }
 
