@@ -856,7 +856,7 @@ namespace DBASampleTool
             toolStripDelConstraint.Enabled = false;
 
             toolStripMngFKButton.Enabled = false;
-            toolStripDelConstraint.Enabled = false;
+            toolStripDelFK.Enabled = false;
 
             toolStripButtonNewView.Enabled = false;
             toolStripButtonDropView.Enabled = false;
