@@ -242,6 +242,9 @@ namespace DBASampleTool
 
             // The snapshot is only needed while the preview is open; a later print captures a
             // fresh one.
+            memoryGraph.Dispose();
+            mainGraphics.Dispose();
+            memoryImage.Dispose();
             memoryImage = null;
             printPre.Close();
             printPre.Dispose();
