@@ -932,8 +932,9 @@ namespace DBASampleTool
 						return;
 					}
 				}
-				catch
+				catch (Exception ex)
 				{ 
+					Extra.VistaDBErrorBox.Show(ex, WindowTitle);
 					return;
                 }
 			}
