@@ -794,9 +794,7 @@ namespace DBASampleTool
                         break;
 
                     case TypeOfInfo.StoredProc:
-                        // This compares against StoredProcs, not StoredProc, unlike the other
-                        // cases.
-                        GetStoredProcInfo(currentInfo != TypeOfInfo.StoredProcs);
+                        GetStoredProcInfo(currentInfo != TypeOfInfo.StoredProc);
                         break;
 
                     case TypeOfInfo.Udf:
