@@ -315,35 +315,37 @@ namespace DBASampleTool
         {
             try
             {                
-                CreateDBForm createDB = new CreateDBForm();
-                if (createDB.ShowDialog() != DialogResult.OK)
-                    return;
+                using (CreateDBForm createDB = new CreateDBForm())
+                {
+                    if (createDB.ShowDialog() != DialogResult.OK)
+                        return;
          
-                ClearDatabase();
+                    ClearDatabase();
 
-                // Any existing file with the chosen name is deleted without asking again before
-                // the new database is created.
-                if (File.Exists(createDB.FileName))
-                    File.Delete(createDB.FileName);
+                    // Any existing file with the chosen name is deleted without asking again before
+                    // the new database is created.
+                    if (File.Exists(createDB.FileName))
+                        File.Delete(createDB.FileName);
 
-                string path = Path.GetFullPath(createDB.FileName);
-                string pwd = createDB.Password;
-                // A new database is created exclusive only when the selected access mode is
-                // ExclusiveReadWrite.
-                bool exclusive = AccessMode == VistaDBDatabaseOpenMode.ExclusiveReadWrite;
+                    string path = Path.GetFullPath(createDB.FileName);
+                    string pwd = createDB.Password;
+                    // A new database is created exclusive only when the selected access mode is
+                    // ExclusiveReadWrite.
+                    bool exclusive = AccessMode == VistaDBDatabaseOpenMode.ExclusiveReadWrite;
 
-                database = connection.CreateDatabase(path, exclusive, pwd, createDB.PageSize, createDB.LCID, createDB.CaseSensitive);
-                database.Description = createDB.Description;
-                // The name the engine reports is stored as fileName, not the typed value.
-                fileName = database.Name;
-                password = pwd;
+                    database = connection.CreateDatabase(path, exclusive, pwd, createDB.PageSize, createDB.LCID, createDB.CaseSensitive);
+                    database.Description = createDB.Description;
+                    // The name the engine reports is stored as fileName, not the typed value.
+                    fileName = database.Name;
+                    password = pwd;
 
-                OnDatabaseManipulation(true, ReadOnly);
+                    OnDatabaseManipulation(true, ReadOnly);
 
-                FillTreeView();
+                    FillTreeView();
 
-                Directory.SetCurrentDirectory(Path.GetDirectoryName(fileName));
-                UpdateLastPathsArray(fileName, true);
+                    Directory.SetCurrentDirectory(Path.GetDirectoryName(fileName));
+                    UpdateLastPathsArray(fileName, true);
+                }
             }
             catch (VistaDBException ex)
             {                
