@@ -915,12 +915,12 @@ namespace DBASampleTool
 
 								// RETURNS is seven characters, so the return type text starts
 								// right after it. It ends at the first line that begins with AS;
-								// only when no such line exists is the first bare "AS" anywhere
-								// used, which can also match inside other words.
+								// only when no such line exists is the first bare "AS" after
+								// RETURNS used, which can also match inside other words.
 								startPos = upperSpText.IndexOf("RETURNS") + 7;
 								int asPos = upperSpText.IndexOf(Environment.NewLine + "AS");
 								if (asPos < 0)
-									asPos = upperSpText.IndexOf("AS");
+									asPos = upperSpText.IndexOf("AS", startPos);
 								endPos = asPos - startPos;
 								using (VistaDBConnection conn = new VistaDBConnection(database))
 								{
