@@ -71,6 +71,7 @@ namespace DBASampleTool.Tests
                 form.ColumnsGrid.Rows.Add("Age", "SmallInt", 0, true, "", "");
                 Assert.True(form.Save());
                 Assert.Equal(new[] { "Id", "FullName", "Born", "Age" }, ColumnNames(f, "Persons"));
+                Assert.Equal(ColumnNames(f, "Persons"), Node(f, "new.vdb5", "Tables", "Persons", "Columns").Nodes.Cast<TreeNode>().Select(n => n.Text));
                 Assert.Equal(VistaDB.VistaDBType.SmallDateTime, Db(f).TableSchema("Persons")["Born"].Type);
                 Assert.Equal("1 row(s) returned", RunSql(f, "SELECT * FROM Persons WHERE FullName = 'Ann'"));
 
@@ -85,6 +86,14 @@ namespace DBASampleTool.Tests
                     Assert.Equal(ColumnNames(f, "Persons"), ColumnNames(f, copy[1]));
                     Assert.Equal(0L, Db(f).OpenTable(copy[1], false, true).RowCount);
                 }
+
+                // a column altered after a copy alters the table itself
+                Tree(f).SelectedNode = Node(f, "new.vdb5", "Tables", "Persons", "Columns", "Age");
+                Ui.Call(f, "CreateColumnForm", Ui.Get<ToolStripItem>(f, "cmAlterColumn"), EventArgs.Empty);
+                form = Application.OpenForms.OfType<CreateTableForm>().Last();
+                form.ColumnsGrid.Rows[3].Cells["ColumnName"].Value = "Years";
+                Assert.True(form.Save());
+                Assert.Equal(new[] { "Id", "FullName", "Born", "Years" }, ColumnNames(f, "Persons"));
 
                 // delete all records, then drop the table
                 Tree(f).SelectedNode = Table(f, "Persons");
@@ -110,6 +119,14 @@ namespace DBASampleTool.Tests
                 Assert.False(form.Save());
                 Assert.Contains("Table already exists: T", d.Seen.Last());
                 Assert.Equal(2L, Db(f).OpenTable("T", false, true).RowCount);
+
+                // a copy under a name already taken adds no node
+                Tree(f).SelectedNode = Table(f, "T");
+                form = OpenTableForm(f, "cmCopyTblStruct");
+                d.Expect(Dialogs.Answer(DialogResult.OK));
+                Assert.False(form.Save());
+                Assert.Contains("Table already exists: T", d.Seen.Last());
+                Assert.Single(Node(f, "new.vdb5", "Tables").Nodes.Cast<TreeNode>(), n => n.Text == "T");
             });
         }
 
@@ -202,6 +219,12 @@ namespace DBASampleTool.Tests
                 Modify(f, "Constraints", "CK_V");
                 Assert.Equal("length(V) < 9", Db(f).TableSchema("T").Constraints["CK_V"].Expression);
                 Assert.Equal("1 row(s) affected", RunSql(f, "INSERT INTO T VALUES (3, 'toolong')"));
+
+                // a modify that the rows break shows the engine's error and keeps the constraint
+                d.Expect(Dialogs.With<ConstraintsEditForm>(c => c.ConstrExpression = "length(V) < 5"), Dialogs.Answer(DialogResult.OK));
+                Modify(f, "Constraints", "CK_V");
+                Assert.Contains("CHECK constraint failed", d.Seen.Last());
+                Assert.Equal("length(V) < 9", Db(f).TableSchema("T").Constraints["CK_V"].Expression);
 
                 Ui.Call(f, "FillTreeView");
                 Tree(f).SelectedNode = Node(f, "new.vdb5", "Tables", "T", "Constraints", "CK_V");

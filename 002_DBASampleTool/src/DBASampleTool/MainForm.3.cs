@@ -350,7 +350,7 @@ namespace DBASampleTool
 			}
 			catch
 			{
-				Debug.Assert(true, "Unhandled Exception in the CreateTable method");
+				Debug.Assert(false, "Unhandled Exception in the CreateTable method");
 			}
 			return false;
 		}
@@ -359,6 +359,7 @@ namespace DBASampleTool
 			// The old name is kept so a failed alter can put the schema's name back and reload the
 			// table as it was.
 			string oldTableName = tblSchema.Name;
+			bool copied = false;
 			try
 			{
 				if (newTblName != null)
@@ -370,6 +371,7 @@ namespace DBASampleTool
 					using (IVistaDBTable tbl = database.CreateTable(tblSchema, true, false))
 					{
 					}
+					copied = true;
 				}
 				else
 				{
@@ -393,8 +395,8 @@ namespace DBASampleTool
 				//reflect all changes done during the alter table or create table (copy of schema) operations in the tree
 				TreeNode tablesParent = mainTreeView.Nodes[0].Nodes[KeyTbls];
 				// The tree is updated in finally, so it also runs after a failed alter. In copy
-				// mode a node is added for newTblName whether or not the create worked.
-				if (copySchemaFlag)
+				// mode a node is added for newTblName only when the create worked.
+				if (copied)
 				{
 					LoadTableSchema(newTblName, true);
 					TreeNode tableNode = new TreeNode(newTblName, 5, 5);
@@ -405,7 +407,7 @@ namespace DBASampleTool
 					FillTreeViewNode(TypeOfInfo.Table, tableNode);
 					mainTreeView.SelectedNode = tableNode;
 				}
-				else
+				else if (!copySchemaFlag)
 				{
 					TreeNode tableNode = GetNodeByText(tablesParent.Nodes, oldTableName, database.Culture);
 					Debug.Assert(tableNode != null, "Cannot find table node");
@@ -417,6 +419,8 @@ namespace DBASampleTool
 						tablesParent.Nodes.Remove(tableNode);
 						int insertPos = GetAlphaBetickalNodePosition(tablesParent.Nodes, tableNode.Text, database.Culture);
 						tablesParent.Nodes.Insert(insertPos, tableNode);
+						// Removing the selected node selects another one, which loads that table's schema.
+						LoadTableSchema(tableNode.Text, false);
 					}
 					FillTreeViewNode(TypeOfInfo.Table, tableNode);
 					mainTreeView.SelectedNode = tableNode;
@@ -496,7 +500,7 @@ namespace DBASampleTool
 			}
 			catch
 			{
-				Debug.Assert(true, "Unhandled exception raised in the CreateAssembly method");
+				Debug.Assert(false, "Unhandled exception raised in the CreateAssembly method");
 				return false;
 			}
 			finally
@@ -622,7 +626,7 @@ namespace DBASampleTool
 			}
 			catch
 			{
-				Debug.Assert(true, "Unhandled exception raised in the CreateCLRProcedure method");
+				Debug.Assert(false, "Unhandled exception raised in the CreateCLRProcedure method");
 			}
 			finally
 			{
@@ -697,6 +701,7 @@ namespace DBASampleTool
 		{
 			// Columns are edited through the table editor in alter mode. The form is then told
 			// which column to select; a null result means no form to work with.
+			copySchemaFlag = false;
 			CreateTableForm tableForm = CreateChildForm(TypeOfInfo.Table, true) as CreateTableForm;
 			if (tableForm == null)
 				return;
@@ -910,12 +915,12 @@ namespace DBASampleTool
 
 								// RETURNS is seven characters, so the return type text starts
 								// right after it. It ends at the first line that begins with AS;
-								// only when no such line exists is the first bare "AS" anywhere
-								// used, which can also match inside other words.
+								// only when no such line exists is the first bare "AS" after
+								// RETURNS used, which can also match inside other words.
 								startPos = upperSpText.IndexOf("RETURNS") + 7;
 								int asPos = upperSpText.IndexOf(Environment.NewLine + "AS");
 								if (asPos < 0)
-									asPos = upperSpText.IndexOf("AS");
+									asPos = upperSpText.IndexOf("AS", startPos);
 								endPos = asPos - startPos;
 								using (VistaDBConnection conn = new VistaDBConnection(database))
 								{

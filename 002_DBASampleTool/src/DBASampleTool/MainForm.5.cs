@@ -294,9 +294,10 @@ namespace DBASampleTool
 
             foreach (IVistaDBClrTriggerInformation triggerInformation in triggersCollection)
             {
-                // tableName is null only on the all-triggers path. There, a trigger is kept only
-                // when its AssemblyName equals the parent node's text exactly (ordinal CompareTo).
-                if ((tableName == null) && (triggerInformation.AssemblyName.CompareTo(parentNode.Text) != 0))
+                // tableName is null only on the all-triggers path. There, under a parent node, a
+                // trigger is kept only when its AssemblyName equals the parent node's text exactly
+                // (ordinal CompareTo).
+                if ((tableName == null) && (parentNode != null) && (triggerInformation.AssemblyName.CompareTo(parentNode.Text) != 0))
                     continue;
                 ListViewItem nameItem = this.listViewMain.Items.Add(triggerInformation.Name);
                 nameItem.Group = this.listViewMain.Groups[14];
@@ -349,13 +350,13 @@ namespace DBASampleTool
             }
             catch (VistaDBException ex)
             {
-                // Database errors are shown in the VistaDB error box. Any other exception is
-                // swallowed.
+                // Database errors are shown in the VistaDB error box. Any other exception ends in
+                // a debug assertion.
                 VistaDBErrorBox.Show(ex, "Load CLR Proc Information");
             }
             catch
             {
-                Debug.Assert(true, "Unhandled exception raised in the GetCLRProcInformation method");
+                Debug.Assert(false, "Unhandled exception raised in the GetCLRProcInformation method");
             }
         }
 

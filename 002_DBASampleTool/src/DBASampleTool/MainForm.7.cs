@@ -156,6 +156,7 @@ namespace DBASampleTool
         }
         private void cmAddColumn_Click(object sender, EventArgs e)
         {
+            copySchemaFlag = false;
             CreateTableForm ctForm = (CreateChildForm(TypeOfInfo.Table, true) as CreateTableForm);
             if (ctForm == null)
                 return;
@@ -241,6 +242,9 @@ namespace DBASampleTool
 
             // The snapshot is only needed while the preview is open; a later print captures a
             // fresh one.
+            memoryGraph.Dispose();
+            mainGraphics.Dispose();
+            memoryImage.Dispose();
             memoryImage = null;
             printPre.Close();
             printPre.Dispose();
