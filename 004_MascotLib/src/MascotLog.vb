@@ -431,8 +431,9 @@ Public Class MascotLog
             End If
 
         Catch ex As Exception
-            AddEvent(eEventLevel.eError, 0, "", "", _
-                     String.Format("(MDS1085) Failed to open Mascot Daemon log file for reading: {0}", ex.Message), True)
+            ' AddEvent refuses a log opened for reading, so the failure goes to the Windows event log.
+            CreateWindowsEventLogEntry( _
+                     String.Format("(MDS1085) Failed to open Mascot Daemon log file for reading: {0}", ex.Message), EventLogEntryType.Error)
         End Try
     End Sub
 

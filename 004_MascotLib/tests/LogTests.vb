@@ -40,6 +40,12 @@ Public Class LogTests
         Assert.EndsWith(",3,label,a b.raw,first line", lines(0))
         Assert.StartsWith("Event,", lines(1))
 
+        ' a log file another stream holds exclusively: nothing to read, no exception
+        Using locker As New FileStream(Path.Combine(sDir, "Mascot_Daemon_Event_Log.csv"), FileMode.Open, FileAccess.Read, FileShare.None)
+            reader.Open(FileAccess.Read)
+            Assert.True(reader.EndOfStream)
+        End Using
+
         Using conn As MascotDBConnection = Connect(sFile, iEngine)
             Dim events As New DaemonEventTable(conn)
             Assert.Equal(2, events.Reload())
