@@ -275,15 +275,21 @@ Public Module Utilities
 			Dim sMsg As String = String.Format("(MDS1054) : {0}", ex.Message)
 			Throw New MascotException(MascotLog.eEventLevel.eError, 0, " ", " ", sMsg)
 		End Try
-		' reading output here avoids deadlock condition. 
+		' reading output here avoids deadlock condition; stderr is read alongside stdout, so
+		' neither pipe fills while the other is read to its end.
+		Dim tStdErr As Task(Of String) = Nothing
+		If bStdErr Then
+			tStdErr = theProcess.StandardError.ReadToEndAsync()
+		End If
 		If bStdOut Then
 			sTextLine = theProcess.StandardOutput.ReadToEnd()
 		End If
 		If bStdErr Then
-			sTextLine += theProcess.StandardError.ReadToEnd()
+			sTextLine += tStdErr.Result
 		End If
 
 		theProcess.WaitForExit()
+		theProcess.Dispose()
 
 		Return sTextLine
 	End Function

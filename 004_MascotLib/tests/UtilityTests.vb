@@ -36,6 +36,11 @@ Public Class UtilityTests
     Public Sub CommandsAndExitCodes()
         Assert.Equal("hi" & vbLf, Utilities.GetCommandOutput("/bin/echo", "hi"))
         Assert.Equal("e" & vbLf, Utilities.GetCommandOutput("/bin/sh", "-c ""echo e >&2""", False, True))
+        ' a child that fills the stderr pipe before it writes to stdout
+        Dim both As Task(Of String) = Task.Run(Function() Utilities.GetCommandOutput("/bin/sh", "-c ""head -c 100000 /dev/zero >&2; echo out""", True, True))
+        Assert.True(both.Wait(30000))
+        Assert.StartsWith("out" & vbLf, both.Result)
+        Assert.Equal(100004, both.Result.Length)
         Assert.Throws(Of ApplicationException)(Function() Utilities.GetCommandOutput("/bin/echo", "", False, False))
         Assert.Equal(3, Utilities._ExecCmd("/bin/sh", "-c ""exit 3""", True, ProcessWindowStyle.Normal))
         Assert.Equal(1, Utilities._ExecCmd("/bin/sh", "-c ""exit 3""", False, ProcessWindowStyle.Normal))
