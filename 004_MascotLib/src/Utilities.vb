@@ -210,7 +210,7 @@ Public Module Utilities
 			If Not (pProc Is Nothing) Then
 				nExitCode = 1
 			End If
-			If WaitForFinish Then
+			If WaitForFinish AndAlso pProc IsNot Nothing Then
 				pProc.WaitForExit()
 				nExitCode = pProc.ExitCode
 			End If
