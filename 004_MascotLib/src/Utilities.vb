@@ -634,14 +634,15 @@ Public Class UtilXmlAccess
 					If IsNothing(NodeVal) Then
 						Return ""
 					Else
-						Dim enums As System.Xml.XmlNode = m_UtilXmlDoc.SelectSingleNode(String.Format(
-							"//ddiu:utility[@name='{0}']/ddiu:argument[@arg='{1}']/ddiu:enum",
+						Dim enums As System.Xml.XmlNodeList = m_UtilXmlDoc.SelectNodes(String.Format(
+							"//ddiu:utility[@name='{0}']/ddiu:argument[@arg='{1}']/ddiu:enum/ddiu:item",
 							name, FormatNode.InnerText), m_NsMgr)
 						For Each xn As System.Xml.XmlNode In enums
 							If xn.Attributes.GetNamedItem("value").Value = NodeVal.InnerText Then
 								Return xn.InnerText
 							End If
 						Next
+						Return ""
 					End If
 				End If
 			Else

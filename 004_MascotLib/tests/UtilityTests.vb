@@ -86,6 +86,12 @@ Public Class UtilityTests
         Dim reread As New UtilXmlAccess(sSaved, sXsd)
         Assert.Equal({"conv2", "changed"}, {reread.exe_name(U), reread.description(U)})
 
+        ' a comment among the format's enum items; an output format argument without enum items
+        File.WriteAllText(sSaved, File.ReadAllText(sXml).Replace("<ddiu:enum>", "<ddiu:enum><!-- formats -->"))
+        Assert.Equal("mzML", New UtilXmlAccess(sSaved, sXsd).GetFormat(U))
+        File.WriteAllText(sSaved, File.ReadAllText(sXml).Replace("<ddiu:type>combo</ddiu:type>", "<ddiu:type>string</ddiu:type>").Replace("<ddiu:enum>", "<!--").Replace("</ddiu:enum>", "-->"))
+        Assert.Equal("", New UtilXmlAccess(sSaved, sXsd).GetFormat(U))
+
         ' a file the schema refuses
         File.WriteAllText(sSaved, File.ReadAllText(sXml).Replace("<ddiu:exe_name>", "<ddiu:exe>").Replace("</ddiu:exe_name>", "</ddiu:exe>"))
         Assert.Throws(Of ApplicationException)(Function() New UtilXmlAccess(sSaved, sXsd))
