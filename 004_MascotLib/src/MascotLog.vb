@@ -387,11 +387,12 @@ Public Class MascotLog
 
         ' Write failures are swallowed too, so callers get no signal that the entry was lost.
         Try
-            Dim dbeventLog As New System.Diagnostics.EventLog
-            With dbeventLog
-                .Source = sAppDomainName
-                .WriteEntry(sText, type)
-            End With
+            Using dbeventLog As New System.Diagnostics.EventLog
+                With dbeventLog
+                    .Source = sAppDomainName
+                    .WriteEntry(sText, type)
+                End With
+            End Using
         Catch
         End Try
     End Sub
