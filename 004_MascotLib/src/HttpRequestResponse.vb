@@ -180,8 +180,9 @@ Public Class HttpRequestResponse
     End Function
 
     'use this when don't know what will return
-    Public Function SendRequestMime(ByVal sFilePath As String, ByVal sError As String) As Boolean
+    Public Function SendRequestMime(ByVal sFilePath As String, ByRef sError As String) As Boolean
         Dim blnStatus As Boolean = False
+        Dim iFileHandle As Short
         Dim NameValues As New NameValueCollection  'populate if collect any posts
         Dim httpClientBase As HttpBaseClass
 
@@ -197,7 +198,7 @@ Public Class HttpRequestResponse
             Dim ReadingStreamEncoding As Encoding = Encoding.GetEncoding(1252)
             Using ReadUsing As New StreamReader(HttpWebResponse.GetResponseStream(), ReadingStreamEncoding)
                 Dim sRead As String, sBoundary As String
-                Dim iPos As Integer, iFileHandle As Short, sFileName As String
+                Dim iPos As Integer, sFileName As String
 
                 sRead = ""
                 sBoundary = ""
@@ -239,7 +240,6 @@ Public Class HttpRequestResponse
                     PrintLine(iFileHandle, sRead)
                 Loop
                 ReadUsing.Close()
-                FileClose(iFileHandle)
             End Using
 
             blnStatus = CInt(HttpWebResponse.StatusCode) < 300
@@ -251,6 +251,7 @@ Public Class HttpRequestResponse
         Catch ex As Exception
             Throw New Exception(InlineAssignHelper(sError, ex.Message))
         Finally
+            If iFileHandle <> 0 Then FileClose(iFileHandle)
             httpClientBase = Nothing
         End Try
 
