@@ -387,11 +387,12 @@ Public Class MascotLog
 
         ' Write failures are swallowed too, so callers get no signal that the entry was lost.
         Try
-            Dim dbeventLog As New System.Diagnostics.EventLog
-            With dbeventLog
-                .Source = sAppDomainName
-                .WriteEntry(sText, type)
-            End With
+            Using dbeventLog As New System.Diagnostics.EventLog
+                With dbeventLog
+                    .Source = sAppDomainName
+                    .WriteEntry(sText, type)
+                End With
+            End Using
         Catch
         End Try
     End Sub
@@ -431,8 +432,9 @@ Public Class MascotLog
             End If
 
         Catch ex As Exception
-            AddEvent(eEventLevel.eError, 0, "", "", _
-                     String.Format("(MDS1085) Failed to open Mascot Daemon log file for reading: {0}", ex.Message), True)
+            ' AddEvent refuses a log opened for reading, so the failure goes to the Windows event log.
+            CreateWindowsEventLogEntry( _
+                     String.Format("(MDS1085) Failed to open Mascot Daemon log file for reading: {0}", ex.Message), EventLogEntryType.Error)
         End Try
     End Sub
 

@@ -210,7 +210,7 @@ Public Module Utilities
 			If Not (pProc Is Nothing) Then
 				nExitCode = 1
 			End If
-			If WaitForFinish Then
+			If WaitForFinish AndAlso pProc IsNot Nothing Then
 				pProc.WaitForExit()
 				nExitCode = pProc.ExitCode
 			End If
@@ -275,15 +275,21 @@ Public Module Utilities
 			Dim sMsg As String = String.Format("(MDS1054) : {0}", ex.Message)
 			Throw New MascotException(MascotLog.eEventLevel.eError, 0, " ", " ", sMsg)
 		End Try
-		' reading output here avoids deadlock condition. 
+		' reading output here avoids deadlock condition; stderr is read alongside stdout, so
+		' neither pipe fills while the other is read to its end.
+		Dim tStdErr As Task(Of String) = Nothing
+		If bStdErr Then
+			tStdErr = theProcess.StandardError.ReadToEndAsync()
+		End If
 		If bStdOut Then
 			sTextLine = theProcess.StandardOutput.ReadToEnd()
 		End If
 		If bStdErr Then
-			sTextLine += theProcess.StandardError.ReadToEnd()
+			sTextLine += tStdErr.Result
 		End If
 
 		theProcess.WaitForExit()
+		theProcess.Dispose()
 
 		Return sTextLine
 	End Function
@@ -628,14 +634,15 @@ Public Class UtilXmlAccess
 					If IsNothing(NodeVal) Then
 						Return ""
 					Else
-						Dim enums As System.Xml.XmlNode = m_UtilXmlDoc.SelectSingleNode(String.Format(
-							"//ddiu:utility[@name='{0}']/ddiu:argument[@arg='{1}']/ddiu:enum",
+						Dim enums As System.Xml.XmlNodeList = m_UtilXmlDoc.SelectNodes(String.Format(
+							"//ddiu:utility[@name='{0}']/ddiu:argument[@arg='{1}']/ddiu:enum/ddiu:item",
 							name, FormatNode.InnerText), m_NsMgr)
 						For Each xn As System.Xml.XmlNode In enums
 							If xn.Attributes.GetNamedItem("value").Value = NodeVal.InnerText Then
 								Return xn.InnerText
 							End If
 						Next
+						Return ""
 					End If
 				End If
 			Else
