@@ -512,7 +512,7 @@ caught_error:
                             oJob.parameter_set = sParamSet
                         End If
                         oJob.schedule_type = Task.schedule_type
-                        oJob.start_time = Task.start_time
+                        oJob.start_time = GetFieldOrDefault(Task.start_time, Date.MinValue)
                         oJob.Status = sStatus
                         oJob.task_label = sLabel
                         oJob.uID = iUID
@@ -877,7 +877,7 @@ CaughtError:
             End If
 
             oJob.schedule_type = .schedule_type
-            oJob.start_time = .start_time.Value
+            oJob.start_time = TaskStartTime
 
             oJob.Status = .task_status
             oJob.task_label = .task_label

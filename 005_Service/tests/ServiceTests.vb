@@ -81,6 +81,19 @@ Public Class ServiceTests
     End Sub
 
     <Fact>
+    Public Sub TasksWithoutStartTimeRunAndResume()
+        Using r As New Rig()
+            r.AddTask(1, "new", "new", "Run", "std", "now", "--- None ---", "a.mgf")
+            r.AddTask(2, "resumed", "running", "", "std", "now", "--- None ---", "b.mgf")
+            r.Sql("UPDATE Mascot_Daemon_Tasks SET start_time = NULL")
+            r.Start()
+            Assert.True(Rig.WaitFor(Function() r.Task(1, "action_response") <> ""))
+            Assert.Equal("OK", r.Task(1, "action_response"))
+            Assert.True(Rig.WaitFor(Function() r.Task(1, "task_status") = "completed" AndAlso r.Task(2, "task_status") = "completed", 200))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub TimedTaskUsesItsParameterFile()
         Using r As New Rig()
             r.Prefs("ParametersFromFile", "1")
