@@ -464,6 +464,8 @@ caught_error:
                             If Not System.IO.Directory.Exists(IO.Path.Combine(peak_list_root, iUID & " " & sLabel)) Then
                                 ' mark error condition
                                 Task.task_status = "cancelled"
+                                sStatus = Task.task_status
+                                g_TaskList.Update(Task)
                                 g_Log.AddEvent(MascotLog.eEventLevel.Error, iUID, sLabel, " ", "(MDS1174) Unable to create peak list cache folder " & IO.Path.Combine(peak_list_root, iUID & " " & sLabel), False)
                             End If
                         End If

@@ -94,6 +94,19 @@ Public Class ServiceTests
     End Sub
 
     <Fact>
+    Public Sub RunningTaskWithoutPeakListFolderIsCancelled()
+        Using r As New Rig()
+            Directory.CreateDirectory(Path.Combine(r.Dir, "app", "MGF"))
+            File.WriteAllText(Path.Combine(r.Dir, "app", "MGF", "1 blocked"), "")   ' a file where the folder goes
+            r.AddTask(1, "blocked", "running", "", "std", "now", "--- None ---", "a.mgf")
+            r.Start()
+            Assert.True(Rig.WaitFor(Function() r.Task(1, "task_status") <> "running"))
+            Assert.Equal("cancelled", r.Task(1, "task_status"))
+            Assert.DoesNotContain("Resuming running task", r.Log())
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub TimedTaskUsesItsParameterFile()
         Using r As New Rig()
             r.Prefs("ParametersFromFile", "1")
