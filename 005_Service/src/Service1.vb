@@ -406,7 +406,7 @@ masked_error:
         ' throw away any secondary error number
         On Error Resume Next
 
-        If sDBVersion > "0.0" Then
+        If sDBVersion > "0.0" And sDBVersion <> "2.5.0.2" Then
             sErr = "Task database requires updating. Refer to the Daemon documentation for instructions."
         Else
             sErr = "Cannot retrieve data from current task database. Modify the connection settings or create a new database. Error number " & Hex(errnum) & errdesc
