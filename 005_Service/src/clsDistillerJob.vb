@@ -182,10 +182,10 @@ Friend Class clsDistillerJob
 
             CurrentDistillerSample = FirstDistillerSample
 
+            If IsNothing(objDistiller) Then
+                objDistiller = New Distiller
+            End If
             If Val(sDistillerVersion) >= 2.3 Then
-                If IsNothing(objDistiller) Then
-                    objDistiller = New Distiller
-                End If
                 Try
                     objDistiller.Session = objAM
                 Catch ex As Exception
