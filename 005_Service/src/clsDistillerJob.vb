@@ -493,8 +493,11 @@ DistillNotOK:
                     Dim oStream As Object = CreateObject("MatrixSci.FileIOStream")
                     Dim iOpenType As Integer = 22
                     oStream.Open(MungFilePath(my_data_path, Extension), iOpenType)
-                    objPklCol.ExportPeakLists(oStream, objPklFmtOpts)
-                    oStream.Close()
+                    Try
+                        objPklCol.ExportPeakLists(oStream, objPklFmtOpts)
+                    Finally
+                        oStream.Close()
+                    End Try
                     oStream = Nothing
                     If Val(aFilters(10)) = 1 Then
                         rover_path = MungFilePath(my_data_path, "rov")
@@ -538,20 +541,22 @@ DistillNotOK:
                     ' file, followed by a blank line.
                     iOutFile = FreeFile()
                     FileOpen(iOutFile, MungFilePath(my_data_path, Extension), OpenMode.Append)
-                    If objPklCol.Count > 0 Then
-                        Dim objMGF() As Object = objPklCol.MergeFormattedPeakData(objPklFmtOpts)
-                        For iIndex = LBound(objMGF) To UBound(objMGF)
-                            PrintLine(iOutFile, objMGF(iIndex))
-                        Next
-                        PrintLine(iOutFile) 'add a line break for prettyness
-                    End If
-                    FileClose(iOutFile)
+                    Try
+                        If objPklCol.Count > 0 Then
+                            Dim objMGF() As Object = objPklCol.MergeFormattedPeakData(objPklFmtOpts)
+                            For iIndex = LBound(objMGF) To UBound(objMGF)
+                                PrintLine(iOutFile, objMGF(iIndex))
+                            Next
+                            PrintLine(iOutFile) 'add a line break for prettyness
+                        End If
+                    Finally
+                        FileClose(iOutFile)
+                    End Try
 
                 End If
 
             ElseIf objPklCol.Status = mdroProcessingStatus_e.mdroProcessingStatusError Then
-                objPklCol.GetLastError()
-                g_Log.AddEvent(MascotLog.eEventLevel.ERRORLEVEL, uID, task_label, my_data_file, "(MDS1120) mdroProcessingStatusError " & Err.Number & ": " & Err.Description)
+                g_Log.AddEvent(MascotLog.eEventLevel.ERRORLEVEL, uID, task_label, my_data_file, "(MDS1120) mdroProcessingStatusError " & objPklCol.GetLastError())
 
             ElseIf objPklCol.Status = mdroProcessingStatus_e.mdroProcessingStatusCancelled Then
                 g_Log.AddEvent(MascotLog.eEventLevel.ERRORLEVEL, uID, task_label, my_data_file, "(MDS1121) mdroProcessingStatusCancelled")
@@ -638,7 +643,7 @@ DistillNotOK:
             strErrMsg = "(MDS1067) " & ex.Message
             lJobError = Err.Number
             g_Log.AddEvent(MascotLog.eEventLevel.ERRORLEVEL, uID, task_label, my_data_file, strErrMsg)
-            objPklCol.CancelProcessing()
+            If objPklCol IsNot Nothing Then objPklCol.CancelProcessing()
             DestroyDistillerObjects()
             my_job_processing = False
             ' Only this error code reschedules the file after no_data_delay. Every other exception
@@ -1076,6 +1081,7 @@ bad:
             If Not objProject.ControllerId = mdroProjectCtlrId_e.mdroProjectCtlrIdDaemon Then
                 Dim strErrMsg As String = "(MDS1138) Mascot Daemon is not the owner of Mascot Distiller project file " & rover_path
                 g_Log.AddEvent(MascotLog.eEventLevel.ERRORLEVEL, uID, task_label, my_data_file, strErrMsg)
+                objProject.Close()
                 Exit Function
             End If
 
@@ -1114,6 +1120,7 @@ bad:
             If Not Err.Number = 0 Then
                 Dim strErrMsg As String = "(MDS1139) " & Err.Number & " " & Err.Description & " when trying to add status to Mascot Distiller project file " & rover_path
                 g_Log.AddEvent(MascotLog.eEventLevel.ERRORLEVEL, uID, task_label, my_data_file, strErrMsg)
+                objProject.Close()
                 Exit Function
             End If
 
