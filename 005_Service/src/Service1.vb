@@ -406,7 +406,7 @@ masked_error:
         ' throw away any secondary error number
         On Error Resume Next
 
-        If sDBVersion > "0.0" Then
+        If sDBVersion > "0.0" And sDBVersion <> "2.5.0.2" Then
             sErr = "Task database requires updating. Refer to the Daemon documentation for instructions."
         Else
             sErr = "Cannot retrieve data from current task database. Modify the connection settings or create a new database. Error number " & Hex(errnum) & errdesc
@@ -464,6 +464,8 @@ caught_error:
                             If Not System.IO.Directory.Exists(IO.Path.Combine(peak_list_root, iUID & " " & sLabel)) Then
                                 ' mark error condition
                                 Task.task_status = "cancelled"
+                                sStatus = Task.task_status
+                                g_TaskList.Update(Task)
                                 g_Log.AddEvent(MascotLog.eEventLevel.Error, iUID, sLabel, " ", "(MDS1174) Unable to create peak list cache folder " & IO.Path.Combine(peak_list_root, iUID & " " & sLabel), False)
                             End If
                         End If
@@ -512,7 +514,7 @@ caught_error:
                             oJob.parameter_set = sParamSet
                         End If
                         oJob.schedule_type = Task.schedule_type
-                        oJob.start_time = Task.start_time
+                        oJob.start_time = GetFieldOrDefault(Task.start_time, Date.MinValue)
                         oJob.Status = sStatus
                         oJob.task_label = sLabel
                         oJob.uID = iUID
@@ -877,7 +879,7 @@ CaughtError:
             End If
 
             oJob.schedule_type = .schedule_type
-            oJob.start_time = .start_time.Value
+            oJob.start_time = TaskStartTime
 
             oJob.Status = .task_status
             oJob.task_label = .task_label
