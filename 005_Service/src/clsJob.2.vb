@@ -64,7 +64,7 @@ Partial Class clsJob
                         ' The split count of 2 keeps any "=" inside the value, so "COM=a=b" gives
                         ' "COM" and "a=b". Lines without "=" yield one field and are skipped.
                         fields = strLine.Split("=".ToCharArray(), 2)
-                        If IsArray(fields) Then
+                        If UBound(fields) = 1 Then
                             ' QUANTITATION is remembered and still sent as a form part.
                             If fields.Length = 2 And fields(0) = "QUANTITATION" Then
                                 quant_method = fields(1)
