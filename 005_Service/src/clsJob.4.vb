@@ -455,6 +455,8 @@ L0:
                     If File.Exists(rover_path) = False Then
                         rover_path = ""
                     End If
+                Else
+                    rover_path = ""
                 End If
             Else
                 rover_path = ""

@@ -21,7 +21,7 @@ Partial Class clsJob
 
         System.Console.WriteLine(Now() & " " & uID & " Enter MergeDataFiles")
         'Assume this failed
-        On Error Resume Next
+        On Error GoTo MergeDataFiles_Err
         result = False
         OutputFilename = Path.Combine(my_peak_list_cache, "mascot_daemon_merge.mgf")
         ' Any earlier merge file is overwritten, and the output is written as UTF-8.
@@ -155,6 +155,9 @@ Partial Class clsJob
         result = True
         Return result
 
+MergeDataFiles_Err:
+        g_Log.AddEvent(MascotLog.eEventLevel.Error, uID, task_label, "", "(MDS1189) " & Err.Number & ": " & Err.Description, False)
+        Return result
     End Function
 
     ''' <summary>

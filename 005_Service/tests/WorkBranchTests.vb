@@ -6,7 +6,7 @@ Imports Xunit
 ''' One engine run with the branches of the other kinds of work that WorkRun leaves out: a monitor
 ''' without sub-folders and not only new files, a repeat search after one of each interval unit,
 ''' user commands that cannot start, whose failure is not to halt or whose executable is quoted,
-''' and a merge of Sequest files.
+''' a merge of Sequest files, a merge that cannot write its output, and peak lists in and out of the cache.
 ''' </summary>
 Public Class WorkBranchRun
     Implements IDisposable
@@ -57,11 +57,23 @@ Public Class WorkBranchRun
             .Sql("INSERT INTO Mascot_Daemon_Parameters (parameter_set_label, DB, SEARCH, MASS, TOL, TOLU, ITOL, ITOLU, FORMAT) VALUES ('dta', 'SwissProt', 'MIS', 'Monoisotopic', 1.2, 'Da', 0.6, 'Da', 'Sequest (.DTA)')")
             .AddTask(10, "merge", "new", "Run", "dta", "now", "--- None ---", "0.dta", "1.dta")
             .Sql("UPDATE Mascot_Daemon_Tasks SET merge_data_files = 1 WHERE task_UID = 10")
+            ' a merge whose output cannot be written: a folder stands at its name
+            .AddTask(12, "merge blocked", "new", "Run", "std", "now", "--- None ---", "a.mgf", "b.mgf")
+            .Sql("UPDATE Mascot_Daemon_Tasks SET merge_data_files = 1 WHERE task_UID = 12")
+            Directory.CreateDirectory(Path.Combine(.Dir, "app", "MGF", "12 merge blocked", "mascot_daemon_merge.mgf"))
+            ' a peak list in the cache with a Distiller project beside it, then one outside the cache
+            Dim cache As String = Path.Combine(.Dir, "app", "MGF", "13 rover")
+            Directory.CreateDirectory(cache)
+            File.Copy(Path.Combine(.Dir, "a.mgf"), Path.Combine(cache, "p.mgf"))
+            File.WriteAllText(Path.Combine(cache, "p.rov"), "project")
+            .AddTask(13, "rover", "new", "Run", "std", "now", "--- None ---", "a.mgf", "b.mgf")
+            .Sql("UPDATE Mascot_Daemon_Files SET peak_list = '" & Path.Combine(cache, "p.mgf") & "' WHERE task_UID = 13 AND file_name LIKE '%a.mgf'")
+            .Sql("UPDATE Mascot_Daemon_Files SET peak_list = file_name, next_action = '2026-01-01 00:00:01' WHERE task_UID = 13 AND file_name LIKE '%b.mgf'")
             .Start()
             Rig.WaitFor(Function() CInt(.Sql("SELECT COUNT(*) FROM Mascot_Daemon_Files WHERE task_UID = 1")) = 1)
             File.Copy(Path.Combine(.Dir, "b.mgf"), Path.Combine(.Dir, "mon", "new.mgf"))
             ' the minutes task searches again a minute after its first search
-            Rig.WaitFor(Function() CInt(.Sql("SELECT COUNT(*) FROM Mascot_Daemon_Tasks WHERE task_status = 'completed'")) = 4 AndAlso
+            Rig.WaitFor(Function() CInt(.Sql("SELECT COUNT(*) FROM Mascot_Daemon_Tasks WHERE task_status = 'completed'")) = 6 AndAlso
                                    CInt(.Sql("SELECT COUNT(*) FROM Mascot_Daemon_Results WHERE task_UID IN (1, 2)")) = 4, 400)
             .StopEngine()   ' the checks read a state that no longer moves
         End With
@@ -114,7 +126,13 @@ Public Class WorkBranchTests
     End Sub
 
     <Fact>
-    Public Sub SequestFilesAreMergedIntoOnePeakList()
+    Public Sub SequestFilesAreMergedIntoOnePeakListAndAFailedMergeIsReported()
         Assert.Equal("SI_ALBU 115 app/MGF/10 merge/mascot_daemon_merge.mgf", Results(10))
+        Assert.Contains("merge blocked,,(MDS1189)", R.Log())
+    End Sub
+
+    <Fact>
+    Public Sub DistillerProjectIsRecordedOnlyForThePeakListBesideIt()
+        Assert.Equal("a.mgf app/MGF/13 rover/p.rov, b.mgf", Convert.ToString(R.Sql("SELECT group_concat(substr(input_data_file, " & R.Dir.Length + 2 & ") || ifnull(' ' || substr(distiller_project, " & R.Dir.Length + 2 & "), ''), ', ') FROM (SELECT * FROM Mascot_Daemon_Results WHERE task_UID = 13 ORDER BY result_number)")))
     End Sub
 End Class
