@@ -331,7 +331,7 @@ ERR_HANDLER:
       Loop
       ' Reads the lines as groups of three: title, then peak height, then peptide score. i
       ' advances by 3 for each group.
-      While i + 2 < UBound(result.lines)
+      While i + 2 <= UBound(result.lines)
         query_title = ""
         If InStr(result.lines(i), "=") > 0 Then
           v = Split(result.lines(i), "=", 2)

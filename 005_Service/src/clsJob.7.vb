@@ -520,7 +520,7 @@ AbandonSearchCleanup:
         Catch ex As Exception
             sMessage = "(MDS1066) " & ex.Message
             g_Log.AddEvent(MascotLog.eEventLevel.WARNING_MSG, uID, task_label, filename, sMessage, False)
-            Return size_test
+            Return -size_test
         End Try
 LoopExit:
         ' When any file fails to open, the size is negated. A zero-size target therefore returns 0

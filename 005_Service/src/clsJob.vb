@@ -191,6 +191,7 @@ InitFail:
             End If
             If Interlocked.CompareExchange(m_iSyncPoint, 1, 0) <> 0 Then
                 Console.WriteLine(Now & " " & uID & " FirstTime: Attempt to Take_Action blocked by m_iSyncPoint")
+                Interlocked.Exchange(m_iSharedSyncPoint, 0)
                 Exit Sub
             End If
             Try
@@ -515,7 +516,7 @@ start_search:
                     upload_path = ""
                 End If
                 'Carefully treat files with the peak list embedded
-                If upload_content > "" And Not upload_content.Contains("BEGIN IONS") Then FilterOutStopMasses(upload_content)
+                If upload_content > "" AndAlso Not upload_content.Contains("BEGIN IONS") Then FilterOutStopMasses(upload_content)
             End If
         End If
 
