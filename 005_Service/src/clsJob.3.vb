@@ -23,6 +23,7 @@ Partial Friend Class clsJob
     response = New HttpRequestResponse("", task_mascot_url & cgicmd)
     Try
       ok = response.SendRequestMime(MungFilePath(my_data_path, "export"), errText)
+      If Not ok Then Utilities.g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, "(MDS1181) Export of search results failed: " & errText)
     Catch ex As Exception
       ' SendRequestMime may already have filled errText, and that text is kept over the exception
       ' message.

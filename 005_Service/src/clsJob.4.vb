@@ -285,6 +285,7 @@ cleanup:
                         ' recorded in the dirent before the file is fully transfered.
                         m_CurrentFile.file_size = Math.Abs(file_status2)
                         If Not TryToUpdate(m_Filelist) Then
+                            MonitorPrep = False
                             GoTo finished
                         End If
                     End If
@@ -471,8 +472,8 @@ L0:
             If File.Exists(my_data_path) Then
                 my_data_file = (System.IO.Path.GetFileName(my_data_path))
             ElseIf Directory.Exists(my_data_path) Then
-                ' For a folder this holds its parent directory path, not the folder's own name.
-                my_data_file = (System.IO.Path.GetDirectoryName(my_data_path))
+                ' For a folder this holds the folder's own name.
+                my_data_file = (System.IO.Path.GetFileName(my_data_path.TrimEnd(DirSepChar)))
             End If
             On Error GoTo L0
 

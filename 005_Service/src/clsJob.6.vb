@@ -180,7 +180,7 @@ Partial Friend Class clsJob
                 ' executable. For example, in `"C:\p q\x.exe" -v` (length 17) the closing quote is
                 ' at 14, start is 15, and the arguments are the last 2 characters, "-v".
                 start = InStr(2, exec_cmd, """", CompareMethod.Text) + 1
-                If (start > 0) And (start < Len(exec_cmd)) Then
+                If (start > 1) And (start < Len(exec_cmd)) Then
                     sExe = Trim(Left(exec_cmd, start))
                     sParams = Trim(Right(exec_cmd, Len(exec_cmd) - start))
                     ' When nothing follows the closing quote, the whole trimmed command is passed
@@ -192,7 +192,7 @@ Partial Friend Class clsJob
                 End If
             ElseIf Left(exec_cmd, 1) = "'" Then
                 start = InStr(2, exec_cmd, "'", CompareMethod.Text) + 1
-                If (start > 0) And (start < Len(exec_cmd)) Then
+                If (start > 1) And (start < Len(exec_cmd)) Then
                     sModExe = Trim(Left(exec_cmd, start))
                     sModParams = Trim(Right(exec_cmd, Len(exec_cmd) - start))
                     If Len(sModParams) > 0 Then

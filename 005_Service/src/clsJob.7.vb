@@ -37,6 +37,12 @@ Partial Friend Class clsJob
         ' Perform finishing work on .dta cache
         '
         Me.upload_path = ""
+        If Me.SaveStdOut Then
+            ' The output writer is released only after the process has exited.
+            Me.m_StdOut.Flush()
+            Me.m_StdOut.Close()
+            Me.m_StdOut = Nothing
+        End If
 
         '
         ' Check if the process exited normally
@@ -69,12 +75,6 @@ Partial Friend Class clsJob
                     Kill(Path.Combine(Me.my_peak_list_cache, "*.DTA"))
                 Catch ex As Exception
                 End Try
-            End If
-            If Me.SaveStdOut Then
-                ' The output writer is released only after the process has exited.
-                Me.m_StdOut.Flush()
-                Me.m_StdOut.Close()
-                Me.m_StdOut = Nothing
             End If
             If File.Exists(Me.MungFilePath(My_Data_Path, import_filter_output_extension)) Then
                 ' Output of 3 bytes or fewer is treated as zero length.
@@ -410,7 +410,7 @@ FindFileError:
     End Function
 
     Protected Function DataFileIsFolder() As Boolean
-        On Error Resume Next
+        On Error GoTo DataFileIsFolderExit
 
         Dim sList() As String
 
@@ -425,6 +425,7 @@ FindFileError:
             End If
         End If
 
+DataFileIsFolderExit:
     End Function
 
     Protected Sub AbandonSearch()

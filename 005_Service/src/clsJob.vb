@@ -546,6 +546,7 @@ ErrorHandler:
 
         MakeTags() 'Prepare output filename tag infomation
         'retrieve records from search "file list" and "parameter set" tables
+        If TaskDBConn IsNot Nothing Then TaskDBConn.Close()
         TaskDBConn = New MascotDataAccess.MascotDBConnection(strADOConnect, iOdbcDbEngine)
         m_Filelist = New MascotLib.DaemonFileTable(TaskDBConn, uID)
         m_Filelist.SortString = "next_action asc"
