@@ -23,6 +23,7 @@ Partial Friend Class clsJob
     response = New HttpRequestResponse("", task_mascot_url & cgicmd)
     Try
       ok = response.SendRequestMime(MungFilePath(my_data_path, "export"), errText)
+      If Not ok Then Utilities.g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, "(MDS1181) Export of search results failed: " & errText)
     Catch ex As Exception
       ' SendRequestMime may already have filled errText, and that text is kept over the exception
       ' message.
@@ -331,7 +332,7 @@ ERR_HANDLER:
       Loop
       ' Reads the lines as groups of three: title, then peak height, then peptide score. i
       ' advances by 3 for each group.
-      While i + 2 < UBound(result.lines)
+      While i + 2 <= UBound(result.lines)
         query_title = ""
         If InStr(result.lines(i), "=") > 0 Then
           v = Split(result.lines(i), "=", 2)
