@@ -86,7 +86,7 @@ namespace VistaDB.Diagnostic
                 bool removed = Loggers.Remove(loggingTarget);
 
                 // logging stays on only while at least one target remains
-                s_HasLogger = (Loggers.Count > 0) ? true : false;
+                s_HasLogger = Loggers.Count > 0;
 
                 // the sole logger is only set when exactly one logging target remains
                 SoleLogger = (Loggers.Count == 1) ? Loggers[0] : null;
