@@ -647,9 +647,9 @@ namespace VistaDB.Diagnostic
 
                 // A target that throws does not stop the later targets in the copy from receiving
                 // the message.
-                foreach (ILog i in listeners)
+                foreach (ILog listener in listeners)
                 {
-                    try { i.WriteMessage(severity, skipFrames + 1, exception, detailsXml, category, caption, description); }
+                    try { listener.WriteMessage(severity, skipFrames + 1, exception, detailsXml, category, caption, description); }
                     catch (Exception) { }
                 }
             }
