@@ -86,7 +86,7 @@ namespace VistaDB.Diagnostic
                 bool removed = Loggers.Remove(loggingTarget);
 
                 // logging stays on only while at least one target remains
-                s_HasLogger = (Loggers.Count > 0) ? true : false;
+                s_HasLogger = Loggers.Count > 0;
 
                 // the sole logger is only set when exactly one logging target remains
                 SoleLogger = (Loggers.Count == 1) ? Loggers[0] : null;
@@ -647,9 +647,9 @@ namespace VistaDB.Diagnostic
 
                 // A target that throws does not stop the later targets in the copy from receiving
                 // the message.
-                foreach (ILog i in listeners)
+                foreach (ILog listener in listeners)
                 {
-                    try { i.WriteMessage(severity, skipFrames + 1, exception, detailsXml, category, caption, description); }
+                    try { listener.WriteMessage(severity, skipFrames + 1, exception, detailsXml, category, caption, description); }
                     catch (Exception) { }
                 }
             }
