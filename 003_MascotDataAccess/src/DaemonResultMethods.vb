@@ -41,9 +41,9 @@ Public Class DaemonResultMethods
 		Dim cmd As Object
 
 		If (m_conn.DbEngine = DBEngine.SQL_CE) Then
-			cmd = New VistaDBCommand(String.Format("select * from Mascot_Daemon_Results where result_number = {0}", CInt(iResultNumber)))
+			cmd = New VistaDBCommand(String.Format("select * from Mascot_Daemon_Results where result_number = {0}", iResultNumber))
 		Else
-			cmd = New OdbcCommand(String.Format("select * from Mascot_Daemon_Results where result_number = {0}", CInt(iResultNumber)))
+			cmd = New OdbcCommand(String.Format("select * from Mascot_Daemon_Results where result_number = {0}", iResultNumber))
 		End If
 
 		cmd.CommandType = CommandType.Text
@@ -79,7 +79,7 @@ Public Class DaemonResultMethods
 	''' </summary>
 	Public Function GetResultsForTask(ByVal iTaskID As Int32) As DataSet
 		Dim cmd As Object
-		Dim sbCmd As StringBuilder = New StringBuilder(String.Format("select * FROM Mascot_Daemon_Results WHERE task_UID = {0}", CInt(iTaskID)))
+		Dim sbCmd As StringBuilder = New StringBuilder(String.Format("select * FROM Mascot_Daemon_Results WHERE task_UID = {0}", iTaskID))
 
 		If Not String.IsNullOrEmpty(Me.SortString) Then sbCmd.AppendFormat(" order by {0}", Me.SortString)
 
