@@ -3,7 +3,7 @@ Imports Xunit
 
 Public Class DataAccessTests
 
-    <Theory, InlineData(5), InlineData(TestDb.ODBC)>
+    <Theory, InlineData(DBEngine.SQL_CE), InlineData(TestDb.ODBC)>
     Public Sub GetDBVersionReadsTheSchemaVersionOrGivesZero(ByVal iEngine As Integer)
         Using conn As MascotDBConnection = Connect(NewFile(), iEngine)
             Assert.Equal("2.5.0.2", conn.GetDBVersion())
@@ -18,7 +18,7 @@ Public Class DataAccessTests
     End Sub
 
     ' AddNew and Update write each field type and nulls; a query with no row still gives a table.
-    <Theory, InlineData(5), InlineData(TestDb.ODBC)>
+    <Theory, InlineData(DBEngine.SQL_CE), InlineData(TestDb.ODBC)>
     Public Sub AddNewUpdateAndDeleteWriteEveryFieldType(ByVal iEngine As Integer)
         Using conn As MascotDBConnection = Connect(NewFile(), iEngine)
             Dim tasks As New DaemonTaskMethods(conn)
@@ -54,7 +54,7 @@ Public Class DataAccessTests
 
     <Fact>
     Public Sub DeleteOfARecordWithoutItsKeyIsRefused()
-        Using conn As MascotDBConnection = Connect(NewFile(), 5)
+        Using conn As MascotDBConnection = Connect(NewFile(), DBEngine.SQL_CE)
             Dim ex = Assert.Throws(Of ApplicationException)(Sub() Call New DaemonTaskMethods(conn).Delete(New DaemonDataRecord))
             Assert.Equal("Task not found when deleting", ex.Message)
         End Using
