@@ -20,7 +20,7 @@ Public Class MascotLog
     'private file pointers
     Private m_twLogFile As TextWriter = Nothing
     Private m_fsLogFile As FileStream = Nothing
-    Private m_swEventLog As StreamReader = Nothing
+    Private m_srEventLog As StreamReader = Nothing
     Private m_Log2Table As Boolean = False
     Private m_strADOConnect As String
     Private m_iOdbcDbEngine As Integer
@@ -72,10 +72,10 @@ Public Class MascotLog
             If Not m_AccessType = FileAccess.Read Then
                 Throw New System.ApplicationException("MascotLog not opened in read mode")
             End If
-            If m_swEventLog Is Nothing Then
+            If m_srEventLog Is Nothing Then
                 Me.OpenForReading()
             End If
-            Return m_swEventLog Is Nothing OrElse m_swEventLog.EndOfStream
+            Return m_srEventLog Is Nothing OrElse m_srEventLog.EndOfStream
         End Get
     End Property
 
@@ -157,11 +157,11 @@ Public Class MascotLog
             End Try
         End If
 
-        If m_swEventLog IsNot Nothing Then
+        If m_srEventLog IsNot Nothing Then
             Try
-                m_swEventLog.Close()
+                m_srEventLog.Close()
             Finally
-                m_swEventLog = Nothing
+                m_srEventLog = Nothing
             End Try
         End If
 
@@ -346,12 +346,12 @@ Public Class MascotLog
             Throw New System.ApplicationException("Mascot Daemon log file not opened in read mode")
         End If
 
-        If m_swEventLog Is Nothing Then
+        If m_srEventLog Is Nothing Then
             OpenForReading()
         End If
 
-        If m_swEventLog IsNot Nothing Then
-            Return m_swEventLog.ReadLine()
+        If m_srEventLog IsNot Nothing Then
+            Return m_srEventLog.ReadLine()
         Else
             Return Nothing
         End If
@@ -387,8 +387,8 @@ Public Class MascotLog
 
         ' Write failures are swallowed too, so callers get no signal that the entry was lost.
         Try
-            Using dbeventLog As New System.Diagnostics.EventLog
-                With dbeventLog
+            Using winEventLog As New System.Diagnostics.EventLog
+                With winEventLog
                     .Source = sAppDomainName
                     .WriteEntry(sText, type)
                 End With
@@ -413,8 +413,8 @@ Public Class MascotLog
                 m_fsLogFile = New System.IO.FileStream( _
                     sNameMascotDaemonEventlog, System.IO.FileMode.Open, _
                     System.IO.FileAccess.Read, System.IO.FileShare.ReadWrite)
-                m_swEventLog = New System.IO.StreamReader(m_fsLogFile)
-                m_swEventLog.ReadLine() 'skip the header
+                m_srEventLog = New System.IO.StreamReader(m_fsLogFile)
+                m_srEventLog.ReadLine() 'skip the header
 
                 'if the file is large, read only the final events
                 Dim fiEventlog As New System.IO.FileInfo(sNameMascotDaemonEventlog)
@@ -423,11 +423,11 @@ Public Class MascotLog
                 ' needed after the seek, or the reader returns text buffered from the old
                 ' position.
                 If fiEventlog.Length > 2048L Then
-                    m_swEventLog.BaseStream.Seek(-1536L, SeekOrigin.End)
-                    m_swEventLog.DiscardBufferedData()
+                    m_srEventLog.BaseStream.Seek(-1536L, SeekOrigin.End)
+                    m_srEventLog.DiscardBufferedData()
                     ' The seek usually lands mid-line, so the first line read from there is
                     ' dropped. The header was already consumed before the seek.
-                    m_swEventLog.ReadLine() 'discard the first partial line from this seek point
+                    m_srEventLog.ReadLine() 'discard the first partial line from this seek point
                 End If
             End If
 
