@@ -216,9 +216,9 @@ Public Class MascotLog
             ' NUL, LF and CR become spaces so every event stays on one CSV line and the
             ' line-based tail read in OpenForReading still lines up with events.
             SBMessage = New StringBuilder(sMessage)
-            SBMessage.Replace(ChrW(0), " ")
-            SBMessage.Replace(ChrW(10), " ")
-            SBMessage.Replace(ChrW(13), " ")
+            SBMessage.Replace(vbNullChar, " ")
+            SBMessage.Replace(vbLf, " ")
+            SBMessage.Replace(vbCr, " ")
             ' These parameters are ByRef, so the caller's own variables receive the cleaned
             ' message and data file.
             sMessage = SBMessage.ToString()
