@@ -39,7 +39,7 @@ Public Module Utilities
 	Public InetTimeOut As Integer
 	Public InetAccessType As Short
 	Public InetProtocolMinor As Integer
-	Public Items As ManagementObjectCollection = Nothing
+	Public LocalShares As ManagementObjectCollection = Nothing
 
 
 	Public Function Encrypt(ByRef varPass As String) As String
@@ -201,12 +201,12 @@ Public Module Utilities
 		Try
 			Dim nExitCode As Integer = 0
 
-			Dim cpPaser As New ProcessStartInfo(CmdLine)
-			cpPaser.WindowStyle = WindowType
+			Dim psiCmd As New ProcessStartInfo(CmdLine)
+			psiCmd.WindowStyle = WindowType
 			If Not String.IsNullOrEmpty(Args) Then
-				cpPaser.Arguments = Args
+				psiCmd.Arguments = Args
 			End If
-			Dim pProc As Process = Process.Start(cpPaser)
+			Dim pProc As Process = Process.Start(psiCmd)
 			If Not (pProc Is Nothing) Then
 				nExitCode = 1
 			End If
@@ -330,14 +330,14 @@ Public Module Utilities
 		End If
 
 
-		If Items Is Nothing Then
+		If LocalShares Is Nothing Then
 			Try
 				Dim theScope As New ManagementScope(DirSepChar & DirSepChar & "." & DirSepChar & "root" & DirSepChar & "cimv2")
 				Dim theSearcher As New System.Management.ManagementObjectSearcher("select Name, Path, Type from win32_share WHERE Type='0'")
 				theSearcher.Scope = theScope
 				theScope.Connect()
 
-				Items = theSearcher.Get()
+				LocalShares = theSearcher.Get()
 			Catch ex As Exception
 				Return FolderPath
 			End Try
@@ -345,7 +345,7 @@ Public Module Utilities
 		End If
 
 		Try
-			For Each item As System.Management.ManagementObject In Items
+			For Each item As System.Management.ManagementObject In LocalShares
 				Dim NetName As String = DirSepChar & DirSepChar &
 						Environment.MachineName & DirSepChar & item("Name")
 				If UCase(Left(FolderPath, Len(NetName))) = UCase(NetName) Then
