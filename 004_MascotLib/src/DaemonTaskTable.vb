@@ -1,4 +1,3 @@
-Imports MascotLib.ModuleConstants.MascotGeneralErrorCodes
 Imports MascotDataAccess
 
 ''' <summary>
