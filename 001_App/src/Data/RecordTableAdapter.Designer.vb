@@ -52,7 +52,7 @@ Public Class RecordTableAdapter
             Dim i As Integer = 0
             Do While (i < Me.CommandCollection.Length)
                 If (Not (Me.CommandCollection(i)) Is Nothing) Then
-                    CType(Me.CommandCollection(i),Global.VistaDB.Provider.VistaDBCommand).Connection = value
+                    Me.CommandCollection(i).Connection = value
                 End If
                 i = (i + 1)
             Loop
@@ -227,8 +227,7 @@ Public Class RecordTableAdapter
         If (Me.ClearBeforeFill = true) Then
             dataTable.Clear
         End If
-        Dim returnValue As Integer = Me.DataAdapter.Fill(dataTable)
-        Return returnValue
+        Return Me.DataAdapter.Fill(dataTable)
     End Function
     
     <Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
@@ -276,17 +275,16 @@ Public Class RecordTableAdapter
      Global.System.ComponentModel.DataObjectMethodAttribute(Global.System.ComponentModel.DataObjectMethodType.Delete, true)>  _
     Public Overloads Overridable Function Delete(ByVal Original_ID As Integer, ByVal Original_EmailID As String, ByVal Original_FileName As String) As Integer
         Me.DataAdapter.DeleteCommand = Me.CommandCollection(1)
-        Me.DataAdapter.DeleteCommand.Parameters(0).Value = CType(Original_ID,Integer)
-        Me.DataAdapter.DeleteCommand.Parameters(1).Value = CType(Original_EmailID,String)
-        Me.DataAdapter.DeleteCommand.Parameters(2).Value = CType(Original_FileName,String)
+        Me.DataAdapter.DeleteCommand.Parameters(0).Value = Original_ID
+        Me.DataAdapter.DeleteCommand.Parameters(1).Value = Original_EmailID
+        Me.DataAdapter.DeleteCommand.Parameters(2).Value = Original_FileName
         Dim previousConnectionState As Global.System.Data.ConnectionState = Me.DataAdapter.DeleteCommand.Connection.State
         If ((Me.DataAdapter.DeleteCommand.Connection.State And Global.System.Data.ConnectionState.Open)  _
                     <> Global.System.Data.ConnectionState.Open) Then
             Me.DataAdapter.DeleteCommand.Connection.Open
         End If
         Try 
-            Dim returnValue As Integer = Me.DataAdapter.DeleteCommand.ExecuteNonQuery
-            Return returnValue
+            Return Me.DataAdapter.DeleteCommand.ExecuteNonQuery
         Finally
             If (previousConnectionState = Global.System.Data.ConnectionState.Closed) Then
                 Me.DataAdapter.DeleteCommand.Connection.Close
@@ -300,12 +298,12 @@ Public Class RecordTableAdapter
      Global.System.ComponentModel.DataObjectMethodAttribute(Global.System.ComponentModel.DataObjectMethodType.Insert, true)>  _
     Public Overloads Overridable Function Insert(ByVal EmailID As String, ByVal FileName As String, ByVal AttachmentID As Object) As Integer
         Me.DataAdapter.InsertCommand = Me.CommandCollection(2)
-        Me.DataAdapter.InsertCommand.Parameters(0).Value = CType(EmailID,String)
-        Me.DataAdapter.InsertCommand.Parameters(1).Value = CType(FileName,String)
+        Me.DataAdapter.InsertCommand.Parameters(0).Value = EmailID
+        Me.DataAdapter.InsertCommand.Parameters(1).Value = FileName
         If (AttachmentID Is Nothing) Then
             Me.DataAdapter.InsertCommand.Parameters(2).Value = Global.System.DBNull.Value
         Else
-            Me.DataAdapter.InsertCommand.Parameters(2).Value = CType(AttachmentID,Object)
+            Me.DataAdapter.InsertCommand.Parameters(2).Value = AttachmentID
         End If
         Dim previousConnectionState As Global.System.Data.ConnectionState = Me.DataAdapter.InsertCommand.Connection.State
         If ((Me.DataAdapter.InsertCommand.Connection.State And Global.System.Data.ConnectionState.Open)  _
@@ -313,8 +311,7 @@ Public Class RecordTableAdapter
             Me.DataAdapter.InsertCommand.Connection.Open
         End If
         Try 
-            Dim returnValue As Integer = Me.DataAdapter.InsertCommand.ExecuteNonQuery
-            Return returnValue
+            Return Me.DataAdapter.InsertCommand.ExecuteNonQuery
         Finally
             If (previousConnectionState = Global.System.Data.ConnectionState.Closed) Then
                 Me.DataAdapter.InsertCommand.Connection.Close
@@ -328,24 +325,23 @@ Public Class RecordTableAdapter
      Global.System.ComponentModel.DataObjectMethodAttribute(Global.System.ComponentModel.DataObjectMethodType.Update, true)>  _
     Public Overloads Overridable Function Update(ByVal EmailID As String, ByVal FileName As String, ByVal AttachmentID As Object, ByVal Original_ID As Integer, ByVal Original_EmailID As String, ByVal Original_FileName As String) As Integer
         Me.DataAdapter.UpdateCommand = Me.CommandCollection(3)
-        Me.DataAdapter.UpdateCommand.Parameters(0).Value = CType(EmailID,String)
-        Me.DataAdapter.UpdateCommand.Parameters(1).Value = CType(FileName,String)
+        Me.DataAdapter.UpdateCommand.Parameters(0).Value = EmailID
+        Me.DataAdapter.UpdateCommand.Parameters(1).Value = FileName
         If (AttachmentID Is Nothing) Then
             Me.DataAdapter.UpdateCommand.Parameters(2).Value = Global.System.DBNull.Value
         Else
-            Me.DataAdapter.UpdateCommand.Parameters(2).Value = CType(AttachmentID,Object)
+            Me.DataAdapter.UpdateCommand.Parameters(2).Value = AttachmentID
         End If
-        Me.DataAdapter.UpdateCommand.Parameters(3).Value = CType(Original_ID,Integer)
-        Me.DataAdapter.UpdateCommand.Parameters(4).Value = CType(Original_EmailID,String)
-        Me.DataAdapter.UpdateCommand.Parameters(5).Value = CType(Original_FileName,String)
+        Me.DataAdapter.UpdateCommand.Parameters(3).Value = Original_ID
+        Me.DataAdapter.UpdateCommand.Parameters(4).Value = Original_EmailID
+        Me.DataAdapter.UpdateCommand.Parameters(5).Value = Original_FileName
         Dim previousConnectionState As Global.System.Data.ConnectionState = Me.DataAdapter.UpdateCommand.Connection.State
         If ((Me.DataAdapter.UpdateCommand.Connection.State And Global.System.Data.ConnectionState.Open)  _
                     <> Global.System.Data.ConnectionState.Open) Then
             Me.DataAdapter.UpdateCommand.Connection.Open
         End If
         Try 
-            Dim returnValue As Integer = Me.DataAdapter.UpdateCommand.ExecuteNonQuery
-            Return returnValue
+            Return Me.DataAdapter.UpdateCommand.ExecuteNonQuery
         Finally
             If (previousConnectionState = Global.System.Data.ConnectionState.Closed) Then
                 Me.DataAdapter.UpdateCommand.Connection.Close
