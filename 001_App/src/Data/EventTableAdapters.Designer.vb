@@ -63,7 +63,7 @@ Namespace Data
                 Dim i As Integer = 0
                 Do While (i < Me.CommandCollection.Length)
                     If (Not (Me.CommandCollection(i)) Is Nothing) Then
-                        CType(Me.CommandCollection(i),Global.VistaDB.Provider.VistaDBCommand).Connection = value
+                        Me.CommandCollection(i).Connection = value
                     End If
                     i = (i + 1)
                 Loop
@@ -206,8 +206,7 @@ Namespace Data
             If (Me.ClearBeforeFill = true) Then
                 dataTable.Clear
             End If
-            Dim returnValue As Integer = Me.Adapter.Fill(dataTable)
-            Return returnValue
+            Return Me.Adapter.Fill(dataTable)
         End Function
         
         <Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
@@ -255,16 +254,15 @@ Namespace Data
          Global.System.ComponentModel.DataObjectMethodAttribute(Global.System.ComponentModel.DataObjectMethodType.Delete, true)>  _
         Public Overloads Overridable Function Delete(ByVal Original_firstValue As Integer, ByVal Original_secondValue As Integer) As Integer
             Me.Adapter.DeleteCommand = Me.CommandCollection(1)
-            Me.Adapter.DeleteCommand.Parameters(0).Value = CType(Original_firstValue,Integer)
-            Me.Adapter.DeleteCommand.Parameters(1).Value = CType(Original_secondValue,Integer)
+            Me.Adapter.DeleteCommand.Parameters(0).Value = Original_firstValue
+            Me.Adapter.DeleteCommand.Parameters(1).Value = Original_secondValue
             Dim previousConnectionState As Global.System.Data.ConnectionState = Me.Adapter.DeleteCommand.Connection.State
             If ((Me.Adapter.DeleteCommand.Connection.State And Global.System.Data.ConnectionState.Open)  _
                         <> Global.System.Data.ConnectionState.Open) Then
                 Me.Adapter.DeleteCommand.Connection.Open
             End If
             Try 
-                Dim returnValue As Integer = Me.Adapter.DeleteCommand.ExecuteNonQuery
-                Return returnValue
+                Return Me.Adapter.DeleteCommand.ExecuteNonQuery
             Finally
                 If (previousConnectionState = Global.System.Data.ConnectionState.Closed) Then
                     Me.Adapter.DeleteCommand.Connection.Close
@@ -278,16 +276,15 @@ Namespace Data
          Global.System.ComponentModel.DataObjectMethodAttribute(Global.System.ComponentModel.DataObjectMethodType.Insert, true)>  _
         Public Overloads Overridable Function Insert(ByVal firstValue As Integer, ByVal secondValue As Integer) As Integer
             Me.Adapter.InsertCommand = Me.CommandCollection(2)
-            Me.Adapter.InsertCommand.Parameters(0).Value = CType(firstValue,Integer)
-            Me.Adapter.InsertCommand.Parameters(1).Value = CType(secondValue,Integer)
+            Me.Adapter.InsertCommand.Parameters(0).Value = firstValue
+            Me.Adapter.InsertCommand.Parameters(1).Value = secondValue
             Dim previousConnectionState As Global.System.Data.ConnectionState = Me.Adapter.InsertCommand.Connection.State
             If ((Me.Adapter.InsertCommand.Connection.State And Global.System.Data.ConnectionState.Open)  _
                         <> Global.System.Data.ConnectionState.Open) Then
                 Me.Adapter.InsertCommand.Connection.Open
             End If
             Try 
-                Dim returnValue As Integer = Me.Adapter.InsertCommand.ExecuteNonQuery
-                Return returnValue
+                Return Me.Adapter.InsertCommand.ExecuteNonQuery
             Finally
                 If (previousConnectionState = Global.System.Data.ConnectionState.Closed) Then
                     Me.Adapter.InsertCommand.Connection.Close
@@ -301,18 +298,17 @@ Namespace Data
          Global.System.ComponentModel.DataObjectMethodAttribute(Global.System.ComponentModel.DataObjectMethodType.Update, true)>  _
         Public Overloads Overridable Function Update(ByVal firstValue As Integer, ByVal secondValue As Integer, ByVal Original_firstValue As Integer, ByVal Original_secondValue As Integer) As Integer
             Me.Adapter.UpdateCommand = Me.CommandCollection(3)
-            Me.Adapter.UpdateCommand.Parameters(0).Value = CType(firstValue,Integer)
-            Me.Adapter.UpdateCommand.Parameters(1).Value = CType(secondValue,Integer)
-            Me.Adapter.UpdateCommand.Parameters(2).Value = CType(Original_firstValue,Integer)
-            Me.Adapter.UpdateCommand.Parameters(3).Value = CType(Original_secondValue,Integer)
+            Me.Adapter.UpdateCommand.Parameters(0).Value = firstValue
+            Me.Adapter.UpdateCommand.Parameters(1).Value = secondValue
+            Me.Adapter.UpdateCommand.Parameters(2).Value = Original_firstValue
+            Me.Adapter.UpdateCommand.Parameters(3).Value = Original_secondValue
             Dim previousConnectionState As Global.System.Data.ConnectionState = Me.Adapter.UpdateCommand.Connection.State
             If ((Me.Adapter.UpdateCommand.Connection.State And Global.System.Data.ConnectionState.Open)  _
                         <> Global.System.Data.ConnectionState.Open) Then
                 Me.Adapter.UpdateCommand.Connection.Open
             End If
             Try 
-                Dim returnValue As Integer = Me.Adapter.UpdateCommand.ExecuteNonQuery
-                Return returnValue
+                Return Me.Adapter.UpdateCommand.ExecuteNonQuery
             Finally
                 If (previousConnectionState = Global.System.Data.ConnectionState.Closed) Then
                     Me.Adapter.UpdateCommand.Connection.Close
@@ -397,7 +393,7 @@ Namespace Data
                 Dim i As Integer = 0
                 Do While (i < Me.CommandCollection.Length)
                     If (Not (Me.CommandCollection(i)) Is Nothing) Then
-                        CType(Me.CommandCollection(i),Global.VistaDB.Provider.VistaDBCommand).Connection = value
+                        Me.CommandCollection(i).Connection = value
                     End If
                     i = (i + 1)
                 Loop
@@ -820,8 +816,7 @@ Namespace Data
             If (Me.ClearBeforeFill = true) Then
                 dataTable.Clear
             End If
-            Dim returnValue As Integer = Me.Adapter.Fill(dataTable)
-            Return returnValue
+            Return Me.Adapter.Fill(dataTable)
         End Function
         
         <Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
@@ -869,63 +864,62 @@ Namespace Data
          Global.System.ComponentModel.DataObjectMethodAttribute(Global.System.ComponentModel.DataObjectMethodType.Delete, true)>  _
         Public Overloads Overridable Function Delete(ByVal Original_ID As Integer, ByVal Original_firstText As String, ByVal Original_startDate As Date, ByVal Original_endDate As Date, ByVal Original_secondText As String, ByVal Original_MasterEventID As Global.System.Nullable(Of Integer), ByVal Original_thirdText As String, ByVal Original_fourthText As String, ByVal Original_BackgroundID As Global.System.Nullable(Of Integer), ByVal Original_StatusID As Global.System.Nullable(Of Integer), ByVal Original_ParentID As Global.System.Nullable(Of Integer), ByVal Original_fifthText As String, ByVal Original_flag As Boolean) As Integer
             Me.Adapter.DeleteCommand = Me.CommandCollection(1)
-            Me.Adapter.DeleteCommand.Parameters(0).Value = CType(Original_ID,Integer)
+            Me.Adapter.DeleteCommand.Parameters(0).Value = Original_ID
             If (Original_firstText Is Nothing) Then
                 Me.Adapter.DeleteCommand.Parameters(1).Value = Global.System.DBNull.Value
             Else
-                Me.Adapter.DeleteCommand.Parameters(1).Value = CType(Original_firstText,String)
+                Me.Adapter.DeleteCommand.Parameters(1).Value = Original_firstText
             End If
-            Me.Adapter.DeleteCommand.Parameters(2).Value = CType(Original_startDate,Date)
-            Me.Adapter.DeleteCommand.Parameters(3).Value = CType(Original_endDate,Date)
+            Me.Adapter.DeleteCommand.Parameters(2).Value = Original_startDate
+            Me.Adapter.DeleteCommand.Parameters(3).Value = Original_endDate
             If (Original_secondText Is Nothing) Then
                 Me.Adapter.DeleteCommand.Parameters(4).Value = Global.System.DBNull.Value
             Else
-                Me.Adapter.DeleteCommand.Parameters(4).Value = CType(Original_secondText,String)
+                Me.Adapter.DeleteCommand.Parameters(4).Value = Original_secondText
             End If
             If (Original_MasterEventID.HasValue = true) Then
-                Me.Adapter.DeleteCommand.Parameters(5).Value = CType(Original_MasterEventID.Value,Integer)
+                Me.Adapter.DeleteCommand.Parameters(5).Value = Original_MasterEventID.Value
             Else
                 Me.Adapter.DeleteCommand.Parameters(5).Value = Global.System.DBNull.Value
             End If
             If (Original_thirdText Is Nothing) Then
                 Me.Adapter.DeleteCommand.Parameters(6).Value = Global.System.DBNull.Value
             Else
-                Me.Adapter.DeleteCommand.Parameters(6).Value = CType(Original_thirdText,String)
+                Me.Adapter.DeleteCommand.Parameters(6).Value = Original_thirdText
             End If
             If (Original_fourthText Is Nothing) Then
                 Me.Adapter.DeleteCommand.Parameters(7).Value = Global.System.DBNull.Value
             Else
-                Me.Adapter.DeleteCommand.Parameters(7).Value = CType(Original_fourthText,String)
+                Me.Adapter.DeleteCommand.Parameters(7).Value = Original_fourthText
             End If
             If (Original_BackgroundID.HasValue = true) Then
-                Me.Adapter.DeleteCommand.Parameters(8).Value = CType(Original_BackgroundID.Value,Integer)
+                Me.Adapter.DeleteCommand.Parameters(8).Value = Original_BackgroundID.Value
             Else
                 Me.Adapter.DeleteCommand.Parameters(8).Value = Global.System.DBNull.Value
             End If
             If (Original_StatusID.HasValue = true) Then
-                Me.Adapter.DeleteCommand.Parameters(9).Value = CType(Original_StatusID.Value,Integer)
+                Me.Adapter.DeleteCommand.Parameters(9).Value = Original_StatusID.Value
             Else
                 Me.Adapter.DeleteCommand.Parameters(9).Value = Global.System.DBNull.Value
             End If
             If (Original_ParentID.HasValue = true) Then
-                Me.Adapter.DeleteCommand.Parameters(10).Value = CType(Original_ParentID.Value,Integer)
+                Me.Adapter.DeleteCommand.Parameters(10).Value = Original_ParentID.Value
             Else
                 Me.Adapter.DeleteCommand.Parameters(10).Value = Global.System.DBNull.Value
             End If
             If (Original_fifthText Is Nothing) Then
                 Me.Adapter.DeleteCommand.Parameters(11).Value = Global.System.DBNull.Value
             Else
-                Me.Adapter.DeleteCommand.Parameters(11).Value = CType(Original_fifthText,String)
+                Me.Adapter.DeleteCommand.Parameters(11).Value = Original_fifthText
             End If
-            Me.Adapter.DeleteCommand.Parameters(12).Value = CType(Original_flag,Boolean)
+            Me.Adapter.DeleteCommand.Parameters(12).Value = Original_flag
             Dim previousConnectionState As Global.System.Data.ConnectionState = Me.Adapter.DeleteCommand.Connection.State
             If ((Me.Adapter.DeleteCommand.Connection.State And Global.System.Data.ConnectionState.Open)  _
                         <> Global.System.Data.ConnectionState.Open) Then
                 Me.Adapter.DeleteCommand.Connection.Open
             End If
             Try 
-                Dim returnValue As Integer = Me.Adapter.DeleteCommand.ExecuteNonQuery
-                Return returnValue
+                Return Me.Adapter.DeleteCommand.ExecuteNonQuery
             Finally
                 If (previousConnectionState = Global.System.Data.ConnectionState.Closed) Then
                     Me.Adapter.DeleteCommand.Connection.Close
@@ -942,59 +936,58 @@ Namespace Data
             If (firstText Is Nothing) Then
                 Me.Adapter.InsertCommand.Parameters(0).Value = Global.System.DBNull.Value
             Else
-                Me.Adapter.InsertCommand.Parameters(0).Value = CType(firstText,String)
+                Me.Adapter.InsertCommand.Parameters(0).Value = firstText
             End If
-            Me.Adapter.InsertCommand.Parameters(1).Value = CType(startDate,Date)
-            Me.Adapter.InsertCommand.Parameters(2).Value = CType(endDate,Date)
+            Me.Adapter.InsertCommand.Parameters(1).Value = startDate
+            Me.Adapter.InsertCommand.Parameters(2).Value = endDate
             If (secondText Is Nothing) Then
                 Me.Adapter.InsertCommand.Parameters(3).Value = Global.System.DBNull.Value
             Else
-                Me.Adapter.InsertCommand.Parameters(3).Value = CType(secondText,String)
+                Me.Adapter.InsertCommand.Parameters(3).Value = secondText
             End If
             If (MasterEventID.HasValue = true) Then
-                Me.Adapter.InsertCommand.Parameters(4).Value = CType(MasterEventID.Value,Integer)
+                Me.Adapter.InsertCommand.Parameters(4).Value = MasterEventID.Value
             Else
                 Me.Adapter.InsertCommand.Parameters(4).Value = Global.System.DBNull.Value
             End If
             If (thirdText Is Nothing) Then
                 Me.Adapter.InsertCommand.Parameters(5).Value = Global.System.DBNull.Value
             Else
-                Me.Adapter.InsertCommand.Parameters(5).Value = CType(thirdText,String)
+                Me.Adapter.InsertCommand.Parameters(5).Value = thirdText
             End If
             If (fourthText Is Nothing) Then
                 Me.Adapter.InsertCommand.Parameters(6).Value = Global.System.DBNull.Value
             Else
-                Me.Adapter.InsertCommand.Parameters(6).Value = CType(fourthText,String)
+                Me.Adapter.InsertCommand.Parameters(6).Value = fourthText
             End If
             If (BackgroundID.HasValue = true) Then
-                Me.Adapter.InsertCommand.Parameters(7).Value = CType(BackgroundID.Value,Integer)
+                Me.Adapter.InsertCommand.Parameters(7).Value = BackgroundID.Value
             Else
                 Me.Adapter.InsertCommand.Parameters(7).Value = Global.System.DBNull.Value
             End If
             If (StatusID.HasValue = true) Then
-                Me.Adapter.InsertCommand.Parameters(8).Value = CType(StatusID.Value,Integer)
+                Me.Adapter.InsertCommand.Parameters(8).Value = StatusID.Value
             Else
                 Me.Adapter.InsertCommand.Parameters(8).Value = Global.System.DBNull.Value
             End If
             If (ParentID.HasValue = true) Then
-                Me.Adapter.InsertCommand.Parameters(9).Value = CType(ParentID.Value,Integer)
+                Me.Adapter.InsertCommand.Parameters(9).Value = ParentID.Value
             Else
                 Me.Adapter.InsertCommand.Parameters(9).Value = Global.System.DBNull.Value
             End If
             If (fifthText Is Nothing) Then
                 Me.Adapter.InsertCommand.Parameters(10).Value = Global.System.DBNull.Value
             Else
-                Me.Adapter.InsertCommand.Parameters(10).Value = CType(fifthText,String)
+                Me.Adapter.InsertCommand.Parameters(10).Value = fifthText
             End If
-            Me.Adapter.InsertCommand.Parameters(11).Value = CType(flag,Boolean)
+            Me.Adapter.InsertCommand.Parameters(11).Value = flag
             Dim previousConnectionState As Global.System.Data.ConnectionState = Me.Adapter.InsertCommand.Connection.State
             If ((Me.Adapter.InsertCommand.Connection.State And Global.System.Data.ConnectionState.Open)  _
                         <> Global.System.Data.ConnectionState.Open) Then
                 Me.Adapter.InsertCommand.Connection.Open
             End If
             Try 
-                Dim returnValue As Integer = Me.Adapter.InsertCommand.ExecuteNonQuery
-                Return returnValue
+                Return Me.Adapter.InsertCommand.ExecuteNonQuery
             Finally
                 If (previousConnectionState = Global.System.Data.ConnectionState.Closed) Then
                     Me.Adapter.InsertCommand.Connection.Close
@@ -1011,108 +1004,107 @@ Namespace Data
             If (firstText Is Nothing) Then
                 Me.Adapter.UpdateCommand.Parameters(0).Value = Global.System.DBNull.Value
             Else
-                Me.Adapter.UpdateCommand.Parameters(0).Value = CType(firstText,String)
+                Me.Adapter.UpdateCommand.Parameters(0).Value = firstText
             End If
-            Me.Adapter.UpdateCommand.Parameters(1).Value = CType(startDate,Date)
-            Me.Adapter.UpdateCommand.Parameters(2).Value = CType(endDate,Date)
+            Me.Adapter.UpdateCommand.Parameters(1).Value = startDate
+            Me.Adapter.UpdateCommand.Parameters(2).Value = endDate
             If (secondText Is Nothing) Then
                 Me.Adapter.UpdateCommand.Parameters(3).Value = Global.System.DBNull.Value
             Else
-                Me.Adapter.UpdateCommand.Parameters(3).Value = CType(secondText,String)
+                Me.Adapter.UpdateCommand.Parameters(3).Value = secondText
             End If
             If (MasterEventID.HasValue = true) Then
-                Me.Adapter.UpdateCommand.Parameters(4).Value = CType(MasterEventID.Value,Integer)
+                Me.Adapter.UpdateCommand.Parameters(4).Value = MasterEventID.Value
             Else
                 Me.Adapter.UpdateCommand.Parameters(4).Value = Global.System.DBNull.Value
             End If
             If (thirdText Is Nothing) Then
                 Me.Adapter.UpdateCommand.Parameters(5).Value = Global.System.DBNull.Value
             Else
-                Me.Adapter.UpdateCommand.Parameters(5).Value = CType(thirdText,String)
+                Me.Adapter.UpdateCommand.Parameters(5).Value = thirdText
             End If
             If (fourthText Is Nothing) Then
                 Me.Adapter.UpdateCommand.Parameters(6).Value = Global.System.DBNull.Value
             Else
-                Me.Adapter.UpdateCommand.Parameters(6).Value = CType(fourthText,String)
+                Me.Adapter.UpdateCommand.Parameters(6).Value = fourthText
             End If
             If (BackgroundID.HasValue = true) Then
-                Me.Adapter.UpdateCommand.Parameters(7).Value = CType(BackgroundID.Value,Integer)
+                Me.Adapter.UpdateCommand.Parameters(7).Value = BackgroundID.Value
             Else
                 Me.Adapter.UpdateCommand.Parameters(7).Value = Global.System.DBNull.Value
             End If
             If (StatusID.HasValue = true) Then
-                Me.Adapter.UpdateCommand.Parameters(8).Value = CType(StatusID.Value,Integer)
+                Me.Adapter.UpdateCommand.Parameters(8).Value = StatusID.Value
             Else
                 Me.Adapter.UpdateCommand.Parameters(8).Value = Global.System.DBNull.Value
             End If
             If (ParentID.HasValue = true) Then
-                Me.Adapter.UpdateCommand.Parameters(9).Value = CType(ParentID.Value,Integer)
+                Me.Adapter.UpdateCommand.Parameters(9).Value = ParentID.Value
             Else
                 Me.Adapter.UpdateCommand.Parameters(9).Value = Global.System.DBNull.Value
             End If
             If (fifthText Is Nothing) Then
                 Me.Adapter.UpdateCommand.Parameters(10).Value = Global.System.DBNull.Value
             Else
-                Me.Adapter.UpdateCommand.Parameters(10).Value = CType(fifthText,String)
+                Me.Adapter.UpdateCommand.Parameters(10).Value = fifthText
             End If
-            Me.Adapter.UpdateCommand.Parameters(11).Value = CType(flag,Boolean)
-            Me.Adapter.UpdateCommand.Parameters(12).Value = CType(Original_ID,Integer)
+            Me.Adapter.UpdateCommand.Parameters(11).Value = flag
+            Me.Adapter.UpdateCommand.Parameters(12).Value = Original_ID
             If (Original_firstText Is Nothing) Then
                 Me.Adapter.UpdateCommand.Parameters(13).Value = Global.System.DBNull.Value
             Else
-                Me.Adapter.UpdateCommand.Parameters(13).Value = CType(Original_firstText,String)
+                Me.Adapter.UpdateCommand.Parameters(13).Value = Original_firstText
             End If
-            Me.Adapter.UpdateCommand.Parameters(14).Value = CType(Original_startDate,Date)
-            Me.Adapter.UpdateCommand.Parameters(15).Value = CType(Original_endDate,Date)
+            Me.Adapter.UpdateCommand.Parameters(14).Value = Original_startDate
+            Me.Adapter.UpdateCommand.Parameters(15).Value = Original_endDate
             If (Original_secondText Is Nothing) Then
                 Me.Adapter.UpdateCommand.Parameters(16).Value = Global.System.DBNull.Value
             Else
-                Me.Adapter.UpdateCommand.Parameters(16).Value = CType(Original_secondText,String)
+                Me.Adapter.UpdateCommand.Parameters(16).Value = Original_secondText
             End If
             If (Original_MasterEventID.HasValue = true) Then
-                Me.Adapter.UpdateCommand.Parameters(17).Value = CType(Original_MasterEventID.Value,Integer)
+                Me.Adapter.UpdateCommand.Parameters(17).Value = Original_MasterEventID.Value
             Else
                 Me.Adapter.UpdateCommand.Parameters(17).Value = Global.System.DBNull.Value
             End If
             If (Original_thirdText Is Nothing) Then
                 Me.Adapter.UpdateCommand.Parameters(18).Value = Global.System.DBNull.Value
             Else
-                Me.Adapter.UpdateCommand.Parameters(18).Value = CType(Original_thirdText,String)
+                Me.Adapter.UpdateCommand.Parameters(18).Value = Original_thirdText
             End If
             If (Original_fourthText Is Nothing) Then
                 Me.Adapter.UpdateCommand.Parameters(19).Value = Global.System.DBNull.Value
             Else
-                Me.Adapter.UpdateCommand.Parameters(19).Value = CType(Original_fourthText,String)
+                Me.Adapter.UpdateCommand.Parameters(19).Value = Original_fourthText
             End If
             If (Original_BackgroundID.HasValue = true) Then
-                Me.Adapter.UpdateCommand.Parameters(20).Value = CType(Original_BackgroundID.Value,Integer)
+                Me.Adapter.UpdateCommand.Parameters(20).Value = Original_BackgroundID.Value
             Else
                 Me.Adapter.UpdateCommand.Parameters(20).Value = Global.System.DBNull.Value
             End If
             If (Original_StatusID.HasValue = true) Then
-                Me.Adapter.UpdateCommand.Parameters(21).Value = CType(Original_StatusID.Value,Integer)
+                Me.Adapter.UpdateCommand.Parameters(21).Value = Original_StatusID.Value
             Else
                 Me.Adapter.UpdateCommand.Parameters(21).Value = Global.System.DBNull.Value
             End If
             If (Original_ParentID.HasValue = true) Then
-                Me.Adapter.UpdateCommand.Parameters(22).Value = CType(Original_ParentID.Value,Integer)
+                Me.Adapter.UpdateCommand.Parameters(22).Value = Original_ParentID.Value
             Else
                 Me.Adapter.UpdateCommand.Parameters(22).Value = Global.System.DBNull.Value
             End If
             If (Original_fifthText Is Nothing) Then
                 Me.Adapter.UpdateCommand.Parameters(23).Value = Global.System.DBNull.Value
             Else
-                Me.Adapter.UpdateCommand.Parameters(23).Value = CType(Original_fifthText,String)
+                Me.Adapter.UpdateCommand.Parameters(23).Value = Original_fifthText
             End If
-            Me.Adapter.UpdateCommand.Parameters(24).Value = CType(Original_flag,Boolean)
+            Me.Adapter.UpdateCommand.Parameters(24).Value = Original_flag
             Dim previousConnectionState As Global.System.Data.ConnectionState = Me.Adapter.UpdateCommand.Connection.State
             If ((Me.Adapter.UpdateCommand.Connection.State And Global.System.Data.ConnectionState.Open)  _
                         <> Global.System.Data.ConnectionState.Open) Then
                 Me.Adapter.UpdateCommand.Connection.Open
             End If
             Try 
-                Dim returnValue As Integer = Me.Adapter.UpdateCommand.ExecuteNonQuery
-                Return returnValue
+                Return Me.Adapter.UpdateCommand.ExecuteNonQuery
             Finally
                 If (previousConnectionState = Global.System.Data.ConnectionState.Closed) Then
                     Me.Adapter.UpdateCommand.Connection.Close
