@@ -51,9 +51,7 @@ Public Class CalendarExporter
     End Sub
 
     Private Function ProcessResources(ByVal resourceIds As ObservableCollection(Of EventId)) As String
-        Dim resourceString As String = Nothing
-
-        Return resourceString
+        Return Nothing
     End Function
 End Class
 End Namespace
