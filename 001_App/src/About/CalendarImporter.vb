@@ -11,9 +11,9 @@ Namespace About
 ''' </summary>
 Public Class CalendarImporter
     Inherits SchedulerICalendarImporter
-    Protected Overrides Sub GetAppointments(ByVal e As CalObject, ByVal collection As ICollection(Of IEvent))
-        If e.CalComponents.Count > 0 Then
-            For Each calComponent As CalComponent In e.CalComponents
+    Protected Overrides Sub GetAppointments(ByVal calendar As CalObject, ByVal collection As ICollection(Of IEvent))
+        If calendar.CalComponents.Count > 0 Then
+            For Each calComponent As CalComponent In calendar.CalComponents
                 Dim appointmentName As String = "Name"
                 Dim appointmentDescription As String = "Subject"
                 Dim appointmentStartTime As String = "DTSTART"
@@ -68,17 +68,17 @@ Public Class CalendarImporter
     ''' Runs once for each added appointment and walks every property, including those
     ''' GetAppointments already mapped.
     ''' </summary>
-    Protected Overrides Sub ApplyAdditionalData(ByVal e As IEvent, ByVal calComponent As CalObject)
-        If e IsNot Nothing AndAlso calComponent IsNot Nothing Then
+    Protected Overrides Sub ApplyAdditionalData(ByVal appointment As IEvent, ByVal calComponent As CalObject)
+        If appointment IsNot Nothing AndAlso calComponent IsNot Nothing Then
             If calComponent.CalProperties.Count > 0 Then
                 For Each calProperty As CalProperty In calComponent.CalProperties
-                    ApplyAdditionalProperty(calProperty, e)
+                    ApplyAdditionalProperty(calProperty, appointment)
                 Next
             End If
         End If
     End Sub
 
-    Private Sub ApplyAdditionalProperty(ByVal calProperty As CalProperty, ByVal e As IEvent)
+    Private Sub ApplyAdditionalProperty(ByVal calProperty As CalProperty, ByVal appointment As IEvent)
         Select Case calProperty.Name
             Case "MYPROPERTY"
 
