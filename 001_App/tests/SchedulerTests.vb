@@ -78,7 +78,7 @@ Public Class SchedulerTests
     Public Sub NewAppointmentIsAddedOnlyOnOk()
         Using form As SchedulerForm = NewForm()
             OnceEditorShown(Sub(editor) editor.Close())
-            form.RadButtonElement5.PerformClick()
+            form.NewAppointmentButton.PerformClick()
             Assert.Empty(form.RadScheduler1.Appointments)
 
             OnceEditorShown(Sub(editor)
@@ -88,7 +88,7 @@ Public Class SchedulerTests
                                 editor.RadTextBox2.Text = "Room 4"
                                 CType(editor.Controls("okRadButton"), Button).PerformClick()
                             End Sub)
-            form.RadButtonElement5.PerformClick()
+            form.NewAppointmentButton.PerformClick()
             Dim added As EventBase = CType(form.RadScheduler1.Appointments.Single(), EventBase)
             Assert.Equal("Review", added.Text)
             Assert.Equal("Quarterly review", added.Description)

@@ -25,10 +25,10 @@ Partial Public Class SchedulerForm
         Me.RadRibbonBar1 = New Telerik.WinControls.UI.RadRibbonBar()
         Me.RibbonTab1 = New Telerik.WinControls.UI.RibbonTab()
         Me.RadRibbonBarGroup1 = New Telerik.WinControls.UI.RadRibbonBarGroup()
-        Me.RadButtonElement5 = New Telerik.WinControls.UI.RadButtonElement()
-        Me.RadButtonElement6 = New Telerik.WinControls.UI.RadButtonElement()
-        Me.RadButtonElement7 = New Telerik.WinControls.UI.RadButtonElement()
-        Me.RadButtonElement31 = New Telerik.WinControls.UI.RadButtonElement()
+        Me.NewAppointmentButton = New Telerik.WinControls.UI.RadButtonElement()
+        Me.ImportButton = New Telerik.WinControls.UI.RadButtonElement()
+        Me.ExportButton = New Telerik.WinControls.UI.RadButtonElement()
+        Me.AboutButton = New Telerik.WinControls.UI.RadButtonElement()
         Me.RadPageView1 = New Telerik.WinControls.UI.RadPageView()
         Me.RadPageViewPage1 = New Telerik.WinControls.UI.RadPageViewPage()
         Me.RadSchedulerNavigator1 = New Telerik.WinControls.UI.RadSchedulerNavigator()
@@ -77,29 +77,29 @@ Partial Public Class SchedulerForm
         '
         'RadRibbonBarGroup1
         '
-        Me.RadRibbonBarGroup1.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.RadButtonElement5, Me.RadButtonElement6, Me.RadButtonElement7, Me.RadButtonElement31})
+        Me.RadRibbonBarGroup1.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.NewAppointmentButton, Me.ImportButton, Me.ExportButton, Me.AboutButton})
         Me.RadRibbonBarGroup1.Name = "RadRibbonBarGroup1"
         Me.RadRibbonBarGroup1.Text = "Calendar"
         '
-        'RadButtonElement5
+        'NewAppointmentButton
         '
-        Me.RadButtonElement5.Name = "RadButtonElement5"
-        Me.RadButtonElement5.Text = "New Appointment"
+        Me.NewAppointmentButton.Name = "NewAppointmentButton"
+        Me.NewAppointmentButton.Text = "New Appointment"
         '
-        'RadButtonElement6
+        'ImportButton
         '
-        Me.RadButtonElement6.Name = "RadButtonElement6"
-        Me.RadButtonElement6.Text = "Import"
+        Me.ImportButton.Name = "ImportButton"
+        Me.ImportButton.Text = "Import"
         '
-        'RadButtonElement7
+        'ExportButton
         '
-        Me.RadButtonElement7.Name = "RadButtonElement7"
-        Me.RadButtonElement7.Text = "Export"
+        Me.ExportButton.Name = "ExportButton"
+        Me.ExportButton.Text = "Export"
         '
-        'RadButtonElement31
+        'AboutButton
         '
-        Me.RadButtonElement31.Name = "RadButtonElement31"
-        Me.RadButtonElement31.Text = "About"
+        Me.AboutButton.Name = "AboutButton"
+        Me.AboutButton.Text = "About"
         '
         'RadPageView1
         '

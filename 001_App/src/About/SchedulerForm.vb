@@ -224,10 +224,10 @@ Partial Public Class SchedulerForm
     Friend WithEvents RadButtonElement4 As Telerik.WinControls.UI.RadButtonElement
     Friend WithEvents RibbonTab1 As Telerik.WinControls.UI.RibbonTab
     Friend WithEvents RadRibbonBarGroup1 As Telerik.WinControls.UI.RadRibbonBarGroup
-    Friend WithEvents RadButtonElement5 As Telerik.WinControls.UI.RadButtonElement
-    Friend WithEvents RadButtonElement6 As Telerik.WinControls.UI.RadButtonElement
-    Friend WithEvents RadButtonElement7 As Telerik.WinControls.UI.RadButtonElement
-    Friend WithEvents RadButtonElement31 As Telerik.WinControls.UI.RadButtonElement
+    Friend WithEvents NewAppointmentButton As Telerik.WinControls.UI.RadButtonElement
+    Friend WithEvents ImportButton As Telerik.WinControls.UI.RadButtonElement
+    Friend WithEvents ExportButton As Telerik.WinControls.UI.RadButtonElement
+    Friend WithEvents AboutButton As Telerik.WinControls.UI.RadButtonElement
     Friend WithEvents RadButtonElement9 As Telerik.WinControls.UI.RadButtonElement
     Friend WithEvents RadButtonElement11 As Telerik.WinControls.UI.RadButtonElement
     Friend WithEvents RibbonTab3 As Telerik.WinControls.UI.RibbonTab
@@ -542,7 +542,7 @@ Partial Public Class SchedulerForm
         Me.Sheet1BindingSource.ResetBindings(False)
     End Sub
 
-    Private Sub RadButtonElement5_Click(ByVal sender As Object, ByVal e As EventArgs) Handles RadButtonElement5.Click
+    Private Sub NewAppointmentButton_Click(ByVal sender As Object, ByVal e As EventArgs) Handles NewAppointmentButton.Click
         ' The edit form has no end box (GetEventEnd gives Nothing): the appointment then lasts an hour.
         Using editor As New AppointmentEditForm()
             If editor.ShowDialog(Me) = DialogResult.OK Then
@@ -561,7 +561,7 @@ Partial Public Class SchedulerForm
         End Using
     End Sub
 
-    Private Sub RadButtonElement6_Click(ByVal sender As Object, ByVal e As EventArgs) Handles RadButtonElement6.Click
+    Private Sub ImportButton_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ImportButton.Click
         Using dialog As New OpenFileDialog()
             dialog.Filter = "iCalendar files (*.ics)|*.ics|All files (*.*)|*.*"
             If dialog.ShowDialog(Me) = DialogResult.OK Then
@@ -574,7 +574,7 @@ Partial Public Class SchedulerForm
         End Using
     End Sub
 
-    Private Sub RadButtonElement7_Click(ByVal sender As Object, ByVal e As EventArgs) Handles RadButtonElement7.Click
+    Private Sub ExportButton_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ExportButton.Click
         Using dialog As New SaveFileDialog()
             dialog.Filter = "iCalendar files (*.ics)|*.ics"
             If dialog.ShowDialog(Me) = DialogResult.OK Then
@@ -583,7 +583,7 @@ Partial Public Class SchedulerForm
         End Using
     End Sub
 
-    Private Sub RadButtonElement31_Click(ByVal sender As Object, ByVal e As EventArgs) Handles RadButtonElement31.Click
+    Private Sub AboutButton_Click(ByVal sender As Object, ByVal e As EventArgs) Handles AboutButton.Click
         Using about As New AboutDialog()
             about.ShowDialog(Me)
         End Using
