@@ -46,7 +46,7 @@ Partial Public Class SchedulerForm
         Me.Sheet1BindingNavigator = New System.Windows.Forms.BindingNavigator(True)
         Me.Sheet1BindingNavigatorSaveItem = New System.Windows.Forms.ToolStripButton()
         Me.Sheet1BindingSource = New System.Windows.Forms.BindingSource(Me.components)
-        Me.DataSet2 = New Global.App.About.RecordSet()
+        Me.ContactsDataSet = New Global.App.About.RecordSet()
         Me.Sheet1TableAdapter = New Global.DataAccess.VistaDbTableAdapter()
         Me.TableAdapterManager = New Global.DataAccess.TableAdapterManager()
         CType(Me.SchedulerDataSet, System.ComponentModel.ISupportInitialize).BeginInit()
@@ -54,7 +54,7 @@ Partial Public Class SchedulerForm
         CType(Me.RadGridView1, System.ComponentModel.ISupportInitialize).BeginInit()
         CType(Me.Sheet1BindingNavigator, System.ComponentModel.ISupportInitialize).BeginInit()
         CType(Me.Sheet1BindingSource, System.ComponentModel.ISupportInitialize).BeginInit()
-        CType(Me.DataSet2, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.ContactsDataSet, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.RadRibbonBar1.SuspendLayout()
         Me.RibbonTab1.SuspendLayout()
         Me.RadPageView1.SuspendLayout()
@@ -212,11 +212,11 @@ Partial Public Class SchedulerForm
         'Sheet1BindingSource
         '
         Me.Sheet1BindingSource.DataMember = "Sheet1"
-        Me.Sheet1BindingSource.DataSource = Me.DataSet2
+        Me.Sheet1BindingSource.DataSource = Me.ContactsDataSet
         '
-        'DataSet2
+        'ContactsDataSet
         '
-        Me.DataSet2.DataSetName = "RecordSet"
+        Me.ContactsDataSet.DataSetName = "RecordSet"
         '
         'Sheet1TableAdapter
         '
@@ -248,7 +248,7 @@ Partial Public Class SchedulerForm
         Me.Sheet1BindingNavigator.ResumeLayout(False)
         Me.Sheet1BindingNavigator.PerformLayout()
         CType(Me.Sheet1BindingSource, System.ComponentModel.ISupportInitialize).EndInit()
-        CType(Me.DataSet2, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.ContactsDataSet, System.ComponentModel.ISupportInitialize).EndInit()
         Me.ResumeLayout(False)
 
     End Sub

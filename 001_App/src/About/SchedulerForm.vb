@@ -21,7 +21,7 @@ Partial Public Class SchedulerForm
     ''' every Handles clause and every reference that still spells the old name.
     ''' </summary>
     Friend WithEvents BindingSource1 As System.Windows.Forms.BindingSource
-    Friend WithEvents DataSet2 As RecordSet
+    Friend WithEvents ContactsDataSet As RecordSet
     Friend WithEvents BindingSource2 As System.Windows.Forms.BindingSource
     Friend WithEvents SchedulerDataSet As EventDataSet
     Friend WithEvents Sheet1BindingSource As System.Windows.Forms.BindingSource
@@ -515,7 +515,7 @@ Partial Public Class SchedulerForm
 
     Private Sub SchedulerForm_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
         Me.AppointmentsTableAdapter.Fill(Me.SchedulerDataSet.Appointments)
-        Me.Sheet1TableAdapter.Fill(Me.DataSet2.Sheet1)
+        Me.Sheet1TableAdapter.Fill(Me.ContactsDataSet.Sheet1)
         AddHandler Me.Sheet1BindingNavigator.AddNewItem.Click, AddressOf Sheet1BindingNavigatorAddNewItem_Click
     End Sub
 
@@ -528,7 +528,7 @@ Partial Public Class SchedulerForm
         ' Validate commits the grid's open cell edit on .NET; Mono's does not, so the grid ends it here.
         Me.RadGridView1.EndEdit()
         Me.Sheet1BindingSource.EndEdit()
-        Me.TableAdapterManager.UpdateAll(Me.DataSet2)
+        Me.TableAdapterManager.UpdateAll(Me.ContactsDataSet)
         Me.Sheet1BindingSource.ResetBindings(False)
     End Sub
 
