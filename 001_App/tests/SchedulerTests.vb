@@ -82,10 +82,10 @@ Public Class SchedulerTests
             Assert.Empty(form.RadScheduler1.Appointments)
 
             OnceEditorShown(Sub(editor)
-                                editor.RadTextBox1.Text = "Review"
+                                editor.radTextBoxTitle.Text = "Review"
                                 editor.Controls("radTextBoxDescription").Text = "Quarterly review"
-                                editor.RadTextBox3.Text = "2030-05-06 10:30"
-                                editor.RadTextBox2.Text = "Room 4"
+                                editor.radTextBoxStart.Text = "2030-05-06 10:30"
+                                editor.radTextBoxNotes.Text = "Room 4"
                                 CType(editor.Controls("okRadButton"), Button).PerformClick()
                             End Sub)
             form.NewAppointmentButton.PerformClick()

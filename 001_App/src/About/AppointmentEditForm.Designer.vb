@@ -25,17 +25,17 @@ Partial Class AppointmentEditForm
         Me.RadLabel2 = New Telerik.WinControls.UI.RadLabel
         Me.RadLabel1 = New Telerik.WinControls.UI.RadLabel
         Me.RadLabel3 = New Telerik.WinControls.UI.RadLabel
-        Me.RadTextBox1 = New Telerik.WinControls.UI.RadTextBox
-        Me.RadTextBox2 = New Telerik.WinControls.UI.RadTextBox
-        Me.RadTextBox3 = New Telerik.WinControls.UI.RadTextBox
+        Me.radTextBoxTitle = New Telerik.WinControls.UI.RadTextBox
+        Me.radTextBoxNotes = New Telerik.WinControls.UI.RadTextBox
+        Me.radTextBoxStart = New Telerik.WinControls.UI.RadTextBox
         CType(Me.radTextBoxDescription, System.ComponentModel.ISupportInitialize).BeginInit()
         CType(Me.okRadButton, System.ComponentModel.ISupportInitialize).BeginInit()
         CType(Me.RadLabel2, System.ComponentModel.ISupportInitialize).BeginInit()
         CType(Me.RadLabel1, System.ComponentModel.ISupportInitialize).BeginInit()
         CType(Me.RadLabel3, System.ComponentModel.ISupportInitialize).BeginInit()
-        CType(Me.RadTextBox1, System.ComponentModel.ISupportInitialize).BeginInit()
-        CType(Me.RadTextBox2, System.ComponentModel.ISupportInitialize).BeginInit()
-        CType(Me.RadTextBox3, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.radTextBoxTitle, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.radTextBoxNotes, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.radTextBoxStart, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.SuspendLayout()
         '
         'radTextBoxDescription
@@ -82,35 +82,35 @@ Partial Class AppointmentEditForm
         Me.RadLabel3.TabIndex = 5
         Me.RadLabel3.Text = "Notes"
         '
-        'RadTextBox1
+        'radTextBoxTitle
         '
-        Me.RadTextBox1.Location = New System.Drawing.Point(87, 35)
-        Me.RadTextBox1.Name = "RadTextBox1"
-        Me.RadTextBox1.Size = New System.Drawing.Size(225, 20)
-        Me.RadTextBox1.TabIndex = 6
+        Me.radTextBoxTitle.Location = New System.Drawing.Point(87, 35)
+        Me.radTextBoxTitle.Name = "radTextBoxTitle"
+        Me.radTextBoxTitle.Size = New System.Drawing.Size(225, 20)
+        Me.radTextBoxTitle.TabIndex = 6
         '
-        'RadTextBox2
+        'radTextBoxNotes
         '
-        Me.RadTextBox2.Location = New System.Drawing.Point(87, 170)
-        Me.RadTextBox2.Multiline = True
-        Me.RadTextBox2.Name = "RadTextBox2"
-        Me.RadTextBox2.Size = New System.Drawing.Size(225, 50)
-        Me.RadTextBox2.TabIndex = 7
+        Me.radTextBoxNotes.Location = New System.Drawing.Point(87, 170)
+        Me.radTextBoxNotes.Multiline = True
+        Me.radTextBoxNotes.Name = "radTextBoxNotes"
+        Me.radTextBoxNotes.Size = New System.Drawing.Size(225, 50)
+        Me.radTextBoxNotes.TabIndex = 7
         '
-        'RadTextBox3
+        'radTextBoxStart
         '
-        Me.RadTextBox3.Location = New System.Drawing.Point(87, 98)
-        Me.RadTextBox3.Multiline = True
-        Me.RadTextBox3.Name = "RadTextBox3"
-        Me.RadTextBox3.Size = New System.Drawing.Size(225, 50)
-        Me.RadTextBox3.TabIndex = 8
+        Me.radTextBoxStart.Location = New System.Drawing.Point(87, 98)
+        Me.radTextBoxStart.Multiline = True
+        Me.radTextBoxStart.Name = "radTextBoxStart"
+        Me.radTextBoxStart.Size = New System.Drawing.Size(225, 50)
+        Me.radTextBoxStart.TabIndex = 8
         '
         'NewForm
         '
         Me.ClientSize = New System.Drawing.Size(322, 345)
-        Me.Controls.Add(Me.RadTextBox3)
-        Me.Controls.Add(Me.RadTextBox2)
-        Me.Controls.Add(Me.RadTextBox1)
+        Me.Controls.Add(Me.radTextBoxStart)
+        Me.Controls.Add(Me.radTextBoxNotes)
+        Me.Controls.Add(Me.radTextBoxTitle)
         Me.Controls.Add(Me.RadLabel3)
         Me.Controls.Add(Me.RadLabel1)
         Me.Controls.Add(Me.RadLabel2)
@@ -123,9 +123,9 @@ Partial Class AppointmentEditForm
         CType(Me.RadLabel2, System.ComponentModel.ISupportInitialize).EndInit()
         CType(Me.RadLabel1, System.ComponentModel.ISupportInitialize).EndInit()
         CType(Me.RadLabel3, System.ComponentModel.ISupportInitialize).EndInit()
-        CType(Me.RadTextBox1, System.ComponentModel.ISupportInitialize).EndInit()
-        CType(Me.RadTextBox2, System.ComponentModel.ISupportInitialize).EndInit()
-        CType(Me.RadTextBox3, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.radTextBoxTitle, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.radTextBoxNotes, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.radTextBoxStart, System.ComponentModel.ISupportInitialize).EndInit()
         Me.ResumeLayout(False)
 
     End Sub
@@ -134,8 +134,8 @@ Partial Class AppointmentEditForm
     Friend WithEvents RadLabel2 As Telerik.WinControls.UI.RadLabel
     Friend WithEvents RadLabel1 As Telerik.WinControls.UI.RadLabel
     Friend WithEvents RadLabel3 As Telerik.WinControls.UI.RadLabel
-    Friend WithEvents RadTextBox1 As Telerik.WinControls.UI.RadTextBox
-    Friend WithEvents RadTextBox2 As Telerik.WinControls.UI.RadTextBox
-    Friend WithEvents RadTextBox3 As Telerik.WinControls.UI.RadTextBox
+    Friend WithEvents radTextBoxTitle As Telerik.WinControls.UI.RadTextBox
+    Friend WithEvents radTextBoxNotes As Telerik.WinControls.UI.RadTextBox
+    Friend WithEvents radTextBoxStart As Telerik.WinControls.UI.RadTextBox
 End Class
 End Namespace

@@ -11,15 +11,15 @@ Public Class AppointmentEditForm
     Inherits RadForm
 
     Public Function GetEventSubject() As String
-        Return RadTextBox1.Text
+        Return radTextBoxTitle.Text
     End Function
 
     Public Function GetEventLocation() As String
-        Return RadTextBox2.Text
+        Return radTextBoxNotes.Text
     End Function
 
     Public Function GetEventStart() As String
-        Return RadTextBox3.Text
+        Return radTextBoxStart.Text
     End Function
 
     Public Function GetEventEnd() As String
