@@ -78,17 +78,17 @@ Public Class SchedulerTests
     Public Sub NewAppointmentIsAddedOnlyOnOk()
         Using form As SchedulerForm = NewForm()
             OnceEditorShown(Sub(editor) editor.Close())
-            form.RadButtonElement5.PerformClick()
+            form.NewAppointmentButton.PerformClick()
             Assert.Empty(form.RadScheduler1.Appointments)
 
             OnceEditorShown(Sub(editor)
-                                editor.RadTextBox1.Text = "Review"
+                                editor.radTextBoxTitle.Text = "Review"
                                 editor.Controls("radTextBoxDescription").Text = "Quarterly review"
-                                editor.RadTextBox3.Text = "2030-05-06 10:30"
-                                editor.RadTextBox2.Text = "Room 4"
+                                editor.radTextBoxStart.Text = "2030-05-06 10:30"
+                                editor.radTextBoxNotes.Text = "Room 4"
                                 CType(editor.Controls("okRadButton"), Button).PerformClick()
                             End Sub)
-            form.RadButtonElement5.PerformClick()
+            form.NewAppointmentButton.PerformClick()
             Dim added As EventBase = CType(form.RadScheduler1.Appointments.Single(), EventBase)
             Assert.Equal("Review", added.Text)
             Assert.Equal("Quarterly review", added.Description)

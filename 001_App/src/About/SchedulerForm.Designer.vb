@@ -25,10 +25,10 @@ Partial Public Class SchedulerForm
         Me.RadRibbonBar1 = New Telerik.WinControls.UI.RadRibbonBar()
         Me.RibbonTab1 = New Telerik.WinControls.UI.RibbonTab()
         Me.RadRibbonBarGroup1 = New Telerik.WinControls.UI.RadRibbonBarGroup()
-        Me.RadButtonElement5 = New Telerik.WinControls.UI.RadButtonElement()
-        Me.RadButtonElement6 = New Telerik.WinControls.UI.RadButtonElement()
-        Me.RadButtonElement7 = New Telerik.WinControls.UI.RadButtonElement()
-        Me.RadButtonElement31 = New Telerik.WinControls.UI.RadButtonElement()
+        Me.NewAppointmentButton = New Telerik.WinControls.UI.RadButtonElement()
+        Me.ImportButton = New Telerik.WinControls.UI.RadButtonElement()
+        Me.ExportButton = New Telerik.WinControls.UI.RadButtonElement()
+        Me.AboutButton = New Telerik.WinControls.UI.RadButtonElement()
         Me.RadPageView1 = New Telerik.WinControls.UI.RadPageView()
         Me.RadPageViewPage1 = New Telerik.WinControls.UI.RadPageViewPage()
         Me.RadSchedulerNavigator1 = New Telerik.WinControls.UI.RadSchedulerNavigator()
@@ -46,7 +46,7 @@ Partial Public Class SchedulerForm
         Me.Sheet1BindingNavigator = New System.Windows.Forms.BindingNavigator(True)
         Me.Sheet1BindingNavigatorSaveItem = New System.Windows.Forms.ToolStripButton()
         Me.Sheet1BindingSource = New System.Windows.Forms.BindingSource(Me.components)
-        Me.DataSet2 = New Global.App.About.RecordSet()
+        Me.ContactsDataSet = New Global.App.About.RecordSet()
         Me.Sheet1TableAdapter = New Global.DataAccess.VistaDbTableAdapter()
         Me.TableAdapterManager = New Global.DataAccess.TableAdapterManager()
         CType(Me.SchedulerDataSet, System.ComponentModel.ISupportInitialize).BeginInit()
@@ -54,7 +54,7 @@ Partial Public Class SchedulerForm
         CType(Me.RadGridView1, System.ComponentModel.ISupportInitialize).BeginInit()
         CType(Me.Sheet1BindingNavigator, System.ComponentModel.ISupportInitialize).BeginInit()
         CType(Me.Sheet1BindingSource, System.ComponentModel.ISupportInitialize).BeginInit()
-        CType(Me.DataSet2, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.ContactsDataSet, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.RadRibbonBar1.SuspendLayout()
         Me.RibbonTab1.SuspendLayout()
         Me.RadPageView1.SuspendLayout()
@@ -77,29 +77,29 @@ Partial Public Class SchedulerForm
         '
         'RadRibbonBarGroup1
         '
-        Me.RadRibbonBarGroup1.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.RadButtonElement5, Me.RadButtonElement6, Me.RadButtonElement7, Me.RadButtonElement31})
+        Me.RadRibbonBarGroup1.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.NewAppointmentButton, Me.ImportButton, Me.ExportButton, Me.AboutButton})
         Me.RadRibbonBarGroup1.Name = "RadRibbonBarGroup1"
         Me.RadRibbonBarGroup1.Text = "Calendar"
         '
-        'RadButtonElement5
+        'NewAppointmentButton
         '
-        Me.RadButtonElement5.Name = "RadButtonElement5"
-        Me.RadButtonElement5.Text = "New Appointment"
+        Me.NewAppointmentButton.Name = "NewAppointmentButton"
+        Me.NewAppointmentButton.Text = "New Appointment"
         '
-        'RadButtonElement6
+        'ImportButton
         '
-        Me.RadButtonElement6.Name = "RadButtonElement6"
-        Me.RadButtonElement6.Text = "Import"
+        Me.ImportButton.Name = "ImportButton"
+        Me.ImportButton.Text = "Import"
         '
-        'RadButtonElement7
+        'ExportButton
         '
-        Me.RadButtonElement7.Name = "RadButtonElement7"
-        Me.RadButtonElement7.Text = "Export"
+        Me.ExportButton.Name = "ExportButton"
+        Me.ExportButton.Text = "Export"
         '
-        'RadButtonElement31
+        'AboutButton
         '
-        Me.RadButtonElement31.Name = "RadButtonElement31"
-        Me.RadButtonElement31.Text = "About"
+        Me.AboutButton.Name = "AboutButton"
+        Me.AboutButton.Text = "About"
         '
         'RadPageView1
         '
@@ -212,11 +212,11 @@ Partial Public Class SchedulerForm
         'Sheet1BindingSource
         '
         Me.Sheet1BindingSource.DataMember = "Sheet1"
-        Me.Sheet1BindingSource.DataSource = Me.DataSet2
+        Me.Sheet1BindingSource.DataSource = Me.ContactsDataSet
         '
-        'DataSet2
+        'ContactsDataSet
         '
-        Me.DataSet2.DataSetName = "RecordSet"
+        Me.ContactsDataSet.DataSetName = "RecordSet"
         '
         'Sheet1TableAdapter
         '
@@ -248,7 +248,7 @@ Partial Public Class SchedulerForm
         Me.Sheet1BindingNavigator.ResumeLayout(False)
         Me.Sheet1BindingNavigator.PerformLayout()
         CType(Me.Sheet1BindingSource, System.ComponentModel.ISupportInitialize).EndInit()
-        CType(Me.DataSet2, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.ContactsDataSet, System.ComponentModel.ISupportInitialize).EndInit()
         Me.ResumeLayout(False)
 
     End Sub
