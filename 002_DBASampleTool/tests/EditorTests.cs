@@ -267,20 +267,20 @@ namespace DBASampleTool.Tests
                     Tree(f).SelectedNode = Node(f, "new.vdb5", "Tables", "T");
                     ToolStripLabel level = Ui.Get<ToolStripLabel>(f, "toolStripLabelTransLevel");
 
-                    Ui.Call(f, "toolStripButton2_Click_1", null, EventArgs.Empty);
-                    Ui.Call(f, "toolStripButton2_Click_1", null, EventArgs.Empty);
+                    Ui.Call(f, "toolStripButtonStart_Click", null, EventArgs.Empty);
+                    Ui.Call(f, "toolStripButtonStart_Click", null, EventArgs.Empty);
                     Assert.Equal("2", level.Text);
                     d.Expect(Dialogs.Answer(DialogResult.Yes));
                     f.DeleteAllRecords();
                     Assert.Equal(0L, Db(f).OpenTable("T", false, true).RowCount);
-                    Ui.Call(f, "toolStripButton4_Click_1", null, EventArgs.Empty);
+                    Ui.Call(f, "toolStripButtonRollBack_Click", null, EventArgs.Empty);
                     Assert.Equal("1", level.Text);
                     Assert.Equal(2L, Db(f).OpenTable("T", false, true).RowCount);
 
                     Tree(f).SelectedNode = Node(f, "new.vdb5", "Tables", "T");
                     d.Expect(Dialogs.Answer(DialogResult.Yes));
                     f.DeleteAllRecords();
-                    Ui.Call(f, "toolStripButton3_Click_1", null, EventArgs.Empty);
+                    Ui.Call(f, "toolStripButtonCommit_Click", null, EventArgs.Empty);
                     Assert.Equal("0", level.Text);
                     Assert.False(Ui.Get<ToolStripButton>(f, "toolStripButtonCommit").Enabled);
                     Assert.Equal(0L, Db(f).OpenTable("T", false, true).RowCount);

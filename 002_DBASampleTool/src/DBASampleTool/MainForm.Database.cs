@@ -881,7 +881,7 @@ namespace DBASampleTool
             SaveSettinsToRegister();
         }
 
-        private void toolStripButton1_Click(object sender, EventArgs e)
+        private void toolStripButtonNewDatabase_Click(object sender, EventArgs e)
         {
             CreateDatabase();
         }
@@ -891,7 +891,7 @@ namespace DBASampleTool
             this.OpenDatabase(true);
         }
 
-        private void toolStripButton3_Click(object sender, EventArgs e)
+        private void toolStripClose_Click(object sender, EventArgs e)
         {
             this.ClearDatabase();
         }
@@ -972,7 +972,7 @@ namespace DBASampleTool
             }
         }
 
-        private void toolStripMenuItem7_Click(object sender, EventArgs e)
+        private void cmDropTbl_Click(object sender, EventArgs e)
         {
             if (DropTable())
             {

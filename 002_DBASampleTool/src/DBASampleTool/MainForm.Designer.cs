@@ -153,7 +153,7 @@ namespace DBASampleTool
 			this.toolStripSeparator17 = new System.Windows.Forms.ToolStripSeparator();
 			this.toolStripMain = new System.Windows.Forms.ToolStrip();
 			this.toolStripSeparator15 = new System.Windows.Forms.ToolStripSeparator();
-			this.toolStripButton1 = new System.Windows.Forms.ToolStripButton();
+			this.toolStripButtonNewDatabase = new System.Windows.Forms.ToolStripButton();
 			this.toolStripSplitButtonOpen = new System.Windows.Forms.ToolStripSplitButton();
 			this.toolStripClose = new System.Windows.Forms.ToolStripButton();
 			this.toolStripSeparator14 = new System.Windows.Forms.ToolStripSeparator();
@@ -359,7 +359,7 @@ namespace DBASampleTool
 			this.cmDropTbl.Size = new System.Drawing.Size(202, 22);
 			this.cmDropTbl.Text = "Drop Table";
 			this.cmDropTbl.Visible = false;
-			this.cmDropTbl.Click += new System.EventHandler(this.toolStripMenuItem7_Click);
+			this.cmDropTbl.Click += new System.EventHandler(this.cmDropTbl_Click);
 			// 
 			// cmSep2
 			// 
@@ -415,7 +415,7 @@ namespace DBASampleTool
 			this.cmCreateIdx.Size = new System.Drawing.Size(202, 22);
 			this.cmCreateIdx.Text = "New Index";
 			this.cmCreateIdx.Visible = false;
-			this.cmCreateIdx.Click += new System.EventHandler(this.toolStripMenuItem8_Click);
+			this.cmCreateIdx.Click += new System.EventHandler(this.cmCreateIdx_Click);
 			// 
 			// cmAlterIdx
 			// 
@@ -449,7 +449,7 @@ namespace DBASampleTool
 			this.cmCreateConstr.Size = new System.Drawing.Size(202, 22);
 			this.cmCreateConstr.Text = "Create Constraint";
 			this.cmCreateConstr.Visible = false;
-			this.cmCreateConstr.Click += new System.EventHandler(this.toolStripMenuItem11_Click);
+			this.cmCreateConstr.Click += new System.EventHandler(this.cmCreateConstr_Click);
 			// 
 			// cmAlterConstr
 			// 
@@ -1300,7 +1300,7 @@ namespace DBASampleTool
 			this.toolStripMain.GripStyle = System.Windows.Forms.ToolStripGripStyle.Hidden;
 			this.toolStripMain.Items.AddRange(new System.Windows.Forms.ToolStripItem[] {
             this.toolStripSeparator15,
-            this.toolStripButton1,
+            this.toolStripButtonNewDatabase,
             this.toolStripSplitButtonOpen,
             this.toolStripClose,
             this.toolStripSeparator14,
@@ -1346,16 +1346,16 @@ namespace DBASampleTool
 			this.toolStripSeparator15.Name = "toolStripSeparator15";
 			this.toolStripSeparator15.Size = new System.Drawing.Size(6, 25);
 			// 
-			// toolStripButton1
+			// toolStripButtonNewDatabase
 			// 
-			this.toolStripButton1.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image;
-			this.toolStripButton1.Image = global::DBASampleTool.Properties.Resources.v_new_database;
-			this.toolStripButton1.ImageTransparentColor = System.Drawing.Color.Magenta;
-			this.toolStripButton1.Name = "toolStripButton1";
-			this.toolStripButton1.Size = new System.Drawing.Size(23, 22);
-			this.toolStripButton1.Text = "toolStripButton1";
-			this.toolStripButton1.ToolTipText = "New Database";
-			this.toolStripButton1.Click += new System.EventHandler(this.toolStripButton1_Click);
+			this.toolStripButtonNewDatabase.DisplayStyle = System.Windows.Forms.ToolStripItemDisplayStyle.Image;
+			this.toolStripButtonNewDatabase.Image = global::DBASampleTool.Properties.Resources.v_new_database;
+			this.toolStripButtonNewDatabase.ImageTransparentColor = System.Drawing.Color.Magenta;
+			this.toolStripButtonNewDatabase.Name = "toolStripButtonNewDatabase";
+			this.toolStripButtonNewDatabase.Size = new System.Drawing.Size(23, 22);
+			this.toolStripButtonNewDatabase.Text = "toolStripButton1";
+			this.toolStripButtonNewDatabase.ToolTipText = "New Database";
+			this.toolStripButtonNewDatabase.Click += new System.EventHandler(this.toolStripButtonNewDatabase_Click);
 			// 
 			// toolStripSplitButtonOpen
 			// 
@@ -1377,7 +1377,7 @@ namespace DBASampleTool
 			this.toolStripClose.Size = new System.Drawing.Size(23, 22);
 			this.toolStripClose.Text = "toolStripButton3";
 			this.toolStripClose.ToolTipText = "Close Database";
-			this.toolStripClose.Click += new System.EventHandler(this.toolStripButton3_Click);
+			this.toolStripClose.Click += new System.EventHandler(this.toolStripClose_Click);
 			// 
 			// toolStripSeparator14
 			// 
@@ -1627,7 +1627,7 @@ namespace DBASampleTool
 			this.toolStripButtonStart.Name = "toolStripButtonStart";
 			this.toolStripButtonStart.Size = new System.Drawing.Size(23, 22);
 			this.toolStripButtonStart.Text = "Start Transaction";
-			this.toolStripButtonStart.Click += new System.EventHandler(this.toolStripButton2_Click_1);
+			this.toolStripButtonStart.Click += new System.EventHandler(this.toolStripButtonStart_Click);
 			// 
 			// toolStripButtonCommit
 			// 
@@ -1638,7 +1638,7 @@ namespace DBASampleTool
 			this.toolStripButtonCommit.Name = "toolStripButtonCommit";
 			this.toolStripButtonCommit.Size = new System.Drawing.Size(23, 22);
 			this.toolStripButtonCommit.Text = "Commit Transaction";
-			this.toolStripButtonCommit.Click += new System.EventHandler(this.toolStripButton3_Click_1);
+			this.toolStripButtonCommit.Click += new System.EventHandler(this.toolStripButtonCommit_Click);
 			// 
 			// toolStripButtonRollBack
 			// 
@@ -1649,7 +1649,7 @@ namespace DBASampleTool
 			this.toolStripButtonRollBack.Name = "toolStripButtonRollBack";
 			this.toolStripButtonRollBack.Size = new System.Drawing.Size(23, 22);
 			this.toolStripButtonRollBack.Text = "Rollback Transaction";
-			this.toolStripButtonRollBack.Click += new System.EventHandler(this.toolStripButton4_Click_1);
+			this.toolStripButtonRollBack.Click += new System.EventHandler(this.toolStripButtonRollBack_Click);
 			// 
 			// toolStripLabel1
 			// 

@@ -36,7 +36,7 @@ namespace DBASampleTool
                 sqlForm.SaveQuery();
         }
 
-        private void toolStripButton2_Click_1(object sender, EventArgs e)
+        private void toolStripButtonStart_Click(object sender, EventArgs e)
         {
             if (database == null)
                 return;
@@ -65,7 +65,7 @@ namespace DBASampleTool
             toolStripButtonCommit.Enabled   = level != 0;
         }
 
-        private void toolStripButton3_Click_1(object sender, EventArgs e)
+        private void toolStripButtonCommit_Click(object sender, EventArgs e)
         {
             if (database == null)
                 return;
@@ -80,7 +80,7 @@ namespace DBASampleTool
             }
         }
 
-        private void toolStripButton4_Click_1(object sender, EventArgs e)
+        private void toolStripButtonRollBack_Click(object sender, EventArgs e)
         {
             if (database == null)
                 return;

@@ -48,7 +48,7 @@ namespace DBASampleTool
 		#endregion
 		#region table tool strip
 		
-		private void toolStripMenuItem8_Click(object sender, EventArgs e)
+		private void cmCreateIdx_Click(object sender, EventArgs e)
 		{
 			CreateIndex();
 		}
@@ -57,7 +57,7 @@ namespace DBASampleTool
 			DropIndex();
 		}
 
-		private void toolStripMenuItem11_Click(object sender, EventArgs e)
+		private void cmCreateConstr_Click(object sender, EventArgs e)
 		{
 			CreateConstraint();
 		}

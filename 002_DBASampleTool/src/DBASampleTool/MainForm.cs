@@ -201,7 +201,7 @@ namespace DBASampleTool
 		private ToolStripMenuItem exitToolStripMenuItem;
 		private ToolStrip toolStripMain;
 		private ToolTip toolTip1;
-		private ToolStripButton toolStripButton1;
+		private ToolStripButton toolStripButtonNewDatabase;
 		private ToolStripButton toolStripClose;
 		private ToolStripSeparator toolStripSeparator2;
 		private ImageList imageListDBIcons;
@@ -611,7 +611,7 @@ namespace DBASampleTool
 			mainTreeView.Enabled			= false;
 
 			menuStrip1.Enabled				= false;
-			toolStripButton1.Enabled		= false;
+			toolStripButtonNewDatabase.Enabled		= false;
 			toolStripSplitButtonOpen.Enabled= false;
 			toolStripClose.Enabled			= false;
 			toolStripButtonNewQuery.Enabled	= false;
@@ -632,7 +632,7 @@ namespace DBASampleTool
 			mainTreeView.Enabled			= true;
 
 			menuStrip1.Enabled				= true;
-			toolStripButton1.Enabled		= true;
+			toolStripButtonNewDatabase.Enabled		= true;
 			toolStripSplitButtonOpen.Enabled= true;
 			toolStripClose.Enabled			= true;
 			toolStripButtonNewQuery.Enabled	= true;
