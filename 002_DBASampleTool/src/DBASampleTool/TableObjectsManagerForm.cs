@@ -43,9 +43,9 @@ namespace DBASampleTool
 		private System.ComponentModel.IContainer components = null;
 
 		private ContextMenuStrip contextMenuStrip1;
-		private ToolStripMenuItem firstToolStripMenuItem;
-		private ToolStripMenuItem secondToolStripMenuItem;
-		private ToolStripMenuItem thirdToolStripMenuItem;
+		private ToolStripMenuItem addToolStripMenuItem;
+		private ToolStripMenuItem modifyToolStripMenuItem;
+		private ToolStripMenuItem dropToolStripMenuItem;
 
 		public TableObjectsManagerForm()
 		{
@@ -84,29 +84,29 @@ namespace DBASampleTool
 			{
 				case TypeOfInfo.Indexes:
 					buttonAdd.Text = "Add Index";
-					firstToolStripMenuItem.Text = "Add Index";
+					addToolStripMenuItem.Text = "Add Index";
 					buttonDel.Text = "Drop Index";
-					thirdToolStripMenuItem.Text = "Drop Index";
+					dropToolStripMenuItem.Text = "Drop Index";
 					buttonMod.Text = "Modify Index";
-					secondToolStripMenuItem.Text = "Modify Index";
+					modifyToolStripMenuItem.Text = "Modify Index";
 					break;
 
 				case TypeOfInfo.Constraints:
 					buttonAdd.Text = "Add Constraint";
-					firstToolStripMenuItem.Text = "Add Constraint";
+					addToolStripMenuItem.Text = "Add Constraint";
 					buttonDel.Text = "Drop Constraint";
-					thirdToolStripMenuItem.Text = "Drop Constraint";
+					dropToolStripMenuItem.Text = "Drop Constraint";
 					buttonMod.Text = "Modify Constraint";
-					secondToolStripMenuItem.Text = "Modify Constraint";
+					modifyToolStripMenuItem.Text = "Modify Constraint";
 					break;
 
 				case TypeOfInfo.ForeignKeys:
 					buttonAdd.Text = "Add Foreign Key";
-					firstToolStripMenuItem.Text = "Add Foreign Key";
+					addToolStripMenuItem.Text = "Add Foreign Key";
 					buttonDel.Text = "Drop Foreign Key";
-					thirdToolStripMenuItem.Text = "Drop Foreign Key";
+					dropToolStripMenuItem.Text = "Drop Foreign Key";
 					buttonMod.Text = "Modify Foreign Key";
-					secondToolStripMenuItem.Text = "Modify Foreign Key";
+					modifyToolStripMenuItem.Text = "Modify Foreign Key";
 					break;
 			}
 
@@ -716,7 +716,7 @@ namespace DBASampleTool
 		/// </summary>
 		/// <param name="sender"></param>
 		/// <param name="e"></param>
-		private void button3_Click(object sender, EventArgs e)
+		private void buttonMod_Click(object sender, EventArgs e)
 		{
 			Modify();
 		}
@@ -732,15 +732,15 @@ namespace DBASampleTool
 			{
 				buttonDel.Enabled = true;
 				buttonMod.Enabled = true;
-				secondToolStripMenuItem.Enabled = true;
-				thirdToolStripMenuItem.Enabled = true;
+				modifyToolStripMenuItem.Enabled = true;
+				dropToolStripMenuItem.Enabled = true;
 			}
 			else
 			{
 				buttonDel.Enabled = false;
 				buttonMod.Enabled = false;
-				secondToolStripMenuItem.Enabled = false;
-				thirdToolStripMenuItem.Enabled = false;
+				modifyToolStripMenuItem.Enabled = false;
+				dropToolStripMenuItem.Enabled = false;
 			}
 		}
 
@@ -749,7 +749,7 @@ namespace DBASampleTool
 		/// </summary>
 		/// <param name="sender"></param>
 		/// <param name="e"></param>
-		private void button1_Click(object sender, EventArgs e)
+		private void buttonAdd_Click(object sender, EventArgs e)
 		{
 			Add();
 		}
@@ -759,22 +759,22 @@ namespace DBASampleTool
 		/// </summary>
 		/// <param name="sender"></param>
 		/// <param name="e"></param>
-		private void button2_Click(object sender, EventArgs e)
+		private void buttonDel_Click(object sender, EventArgs e)
 		{
 			Delete(null);
 		}
 
-		private void firstToolStripMenuItem_Click(object sender, EventArgs e)
+		private void addToolStripMenuItem_Click(object sender, EventArgs e)
 		{
 			Add();
 		}
 
-		private void secondToolStripMenuItem_Click(object sender, EventArgs e)
+		private void modifyToolStripMenuItem_Click(object sender, EventArgs e)
 		{
 			Modify();
 		}
 
-		private void thirdToolStripMenuItem_Click(object sender, EventArgs e)
+		private void dropToolStripMenuItem_Click(object sender, EventArgs e)
 		{
 			Delete(null);
 		}
@@ -821,9 +821,9 @@ namespace DBASampleTool
 			System.Windows.Forms.ListViewGroup listViewGroup3 = new System.Windows.Forms.ListViewGroup("Relationships Information:", System.Windows.Forms.HorizontalAlignment.Left);
 			this.listViewObjects = new System.Windows.Forms.ListView();
 			this.contextMenuStrip1 = new System.Windows.Forms.ContextMenuStrip(this.components);
-			this.firstToolStripMenuItem = new System.Windows.Forms.ToolStripMenuItem();
-			this.secondToolStripMenuItem = new System.Windows.Forms.ToolStripMenuItem();
-			this.thirdToolStripMenuItem = new System.Windows.Forms.ToolStripMenuItem();
+			this.addToolStripMenuItem = new System.Windows.Forms.ToolStripMenuItem();
+			this.modifyToolStripMenuItem = new System.Windows.Forms.ToolStripMenuItem();
+			this.dropToolStripMenuItem = new System.Windows.Forms.ToolStripMenuItem();
 			this.buttonMod = new System.Windows.Forms.Button();
 			this.buttonDel = new System.Windows.Forms.Button();
 			this.buttonAdd = new System.Windows.Forms.Button();
@@ -862,37 +862,37 @@ namespace DBASampleTool
 			// contextMenuStrip1
 			// 
 			this.contextMenuStrip1.Items.AddRange(new System.Windows.Forms.ToolStripItem[] {
-            this.firstToolStripMenuItem,
-            this.secondToolStripMenuItem,
-            this.thirdToolStripMenuItem});
+            this.addToolStripMenuItem,
+            this.modifyToolStripMenuItem,
+            this.dropToolStripMenuItem});
 			this.contextMenuStrip1.Name = "contextMenuStrip1";
 			this.contextMenuStrip1.Size = new System.Drawing.Size(121, 70);
 			// 
-			// firstToolStripMenuItem
+			// addToolStripMenuItem
 			// 
-			this.firstToolStripMenuItem.Image = global::DBASampleTool.Properties.Resources.add3;
-			this.firstToolStripMenuItem.Name = "firstToolStripMenuItem";
-			this.firstToolStripMenuItem.Size = new System.Drawing.Size(120, 22);
-			this.firstToolStripMenuItem.Text = "First";
-			this.firstToolStripMenuItem.Click += new System.EventHandler(this.firstToolStripMenuItem_Click);
+			this.addToolStripMenuItem.Image = global::DBASampleTool.Properties.Resources.add3;
+			this.addToolStripMenuItem.Name = "addToolStripMenuItem";
+			this.addToolStripMenuItem.Size = new System.Drawing.Size(120, 22);
+			this.addToolStripMenuItem.Text = "First";
+			this.addToolStripMenuItem.Click += new System.EventHandler(this.addToolStripMenuItem_Click);
 			// 
-			// secondToolStripMenuItem
+			// modifyToolStripMenuItem
 			// 
-			this.secondToolStripMenuItem.Enabled = false;
-			this.secondToolStripMenuItem.Image = global::DBASampleTool.Properties.Resources.refresh;
-			this.secondToolStripMenuItem.Name = "secondToolStripMenuItem";
-			this.secondToolStripMenuItem.Size = new System.Drawing.Size(120, 22);
-			this.secondToolStripMenuItem.Text = "Second";
-			this.secondToolStripMenuItem.Click += new System.EventHandler(this.secondToolStripMenuItem_Click);
+			this.modifyToolStripMenuItem.Enabled = false;
+			this.modifyToolStripMenuItem.Image = global::DBASampleTool.Properties.Resources.refresh;
+			this.modifyToolStripMenuItem.Name = "modifyToolStripMenuItem";
+			this.modifyToolStripMenuItem.Size = new System.Drawing.Size(120, 22);
+			this.modifyToolStripMenuItem.Text = "Second";
+			this.modifyToolStripMenuItem.Click += new System.EventHandler(this.modifyToolStripMenuItem_Click);
 			// 
-			// thirdToolStripMenuItem
+			// dropToolStripMenuItem
 			// 
-			this.thirdToolStripMenuItem.Enabled = false;
-			this.thirdToolStripMenuItem.Image = global::DBASampleTool.Properties.Resources.remove;
-			this.thirdToolStripMenuItem.Name = "thirdToolStripMenuItem";
-			this.thirdToolStripMenuItem.Size = new System.Drawing.Size(120, 22);
-			this.thirdToolStripMenuItem.Text = "Third";
-			this.thirdToolStripMenuItem.Click += new System.EventHandler(this.thirdToolStripMenuItem_Click);
+			this.dropToolStripMenuItem.Enabled = false;
+			this.dropToolStripMenuItem.Image = global::DBASampleTool.Properties.Resources.remove;
+			this.dropToolStripMenuItem.Name = "dropToolStripMenuItem";
+			this.dropToolStripMenuItem.Size = new System.Drawing.Size(120, 22);
+			this.dropToolStripMenuItem.Text = "Third";
+			this.dropToolStripMenuItem.Click += new System.EventHandler(this.dropToolStripMenuItem_Click);
 			// 
 			// buttonMod
 			// 
@@ -907,7 +907,7 @@ namespace DBASampleTool
 			this.buttonMod.Text = "Modify Constraint";
 			this.buttonMod.TextAlign = System.Drawing.ContentAlignment.MiddleLeft;
 			this.buttonMod.UseVisualStyleBackColor = true;
-			this.buttonMod.Click += new System.EventHandler(this.button3_Click);
+			this.buttonMod.Click += new System.EventHandler(this.buttonMod_Click);
 			// 
 			// buttonDel
 			// 
@@ -922,7 +922,7 @@ namespace DBASampleTool
 			this.buttonDel.Text = "Drop Constraint";
 			this.buttonDel.TextAlign = System.Drawing.ContentAlignment.MiddleLeft;
 			this.buttonDel.UseVisualStyleBackColor = true;
-			this.buttonDel.Click += new System.EventHandler(this.button2_Click);
+			this.buttonDel.Click += new System.EventHandler(this.buttonDel_Click);
 			// 
 			// buttonAdd
 			// 
@@ -936,7 +936,7 @@ namespace DBASampleTool
 			this.buttonAdd.Text = "Add Constraint";
 			this.buttonAdd.TextAlign = System.Drawing.ContentAlignment.MiddleLeft;
 			this.buttonAdd.UseVisualStyleBackColor = true;
-			this.buttonAdd.Click += new System.EventHandler(this.button1_Click);
+			this.buttonAdd.Click += new System.EventHandler(this.buttonAdd_Click);
 			// 
 			// TableObjectsManagerForm
 			// 
