@@ -226,7 +226,7 @@ namespace DBASampleTool
                         UpdateAccessModeComboBox();
                         this.Text = Path.GetFileName(fileName) + " - VistaDB Table Editor";
 
-                        ((IVistaDBTable)database).SetDDAEventDelegate(eventHandler);
+                        database.SetDDAEventDelegate(eventHandler);
 
                         ShowTransactionLevel();
 
@@ -922,7 +922,7 @@ namespace DBASampleTool
                 if (database == null)
                     return;
 
-                if (!((IVistaDBTable) database).IsClosed)
+                if (!database.IsClosed)
                     prevMode = database.Mode;
 
                 // Changing the mode needs a close and a reopen with the new mode, because the mode

@@ -160,7 +160,6 @@ namespace DBASampleTool
             CreateTableForm ctForm = (CreateChildForm(TypeOfInfo.Table, true) as CreateTableForm);
             if (ctForm == null)
                 return;
-            string tableName = this.mainTreeView.SelectedNode.Text;
             ctForm.AddColumn();
         }
 
@@ -265,7 +264,6 @@ namespace DBASampleTool
             TreeNode node          = mainTreeView.SelectedNode;
             if (node == null)
                 return;
-            string viewName        = node.Text;
             node.BeginEdit(); 
         }
 

@@ -472,8 +472,6 @@ namespace DBASampleTool
 		#region Manage assemblies and CLR stored procedures
 		private void CreateAssemblyForm(object sender, EventArgs e)
 		{
-			ToolStripItem mItem = sender as ToolStripItem;
-
 			if (database == null)
 				return;
 			try
@@ -882,9 +880,8 @@ namespace DBASampleTool
 								int endPos = spText.ToUpper().LastIndexOf("END") - startPos;
 								ArrayList parameters = new ArrayList();
 								IList spParams = EnumStoredObjectParams(procName, true);
-								foreach (object spParam in spParams)
+								foreach (string paramName in spParams)
 								{
-									string paramName = (string)spParam;
 									parameters.Add(ReadSPparameterInfo(procName, paramName, true));
 								}
 								createProc.SetSpAttributes(parameters, spText.Substring(startPos, endPos).Trim());
@@ -906,9 +903,8 @@ namespace DBASampleTool
 								int endPos = upperSpText.LastIndexOf("END") - startPos;
 								ArrayList parameters = new ArrayList();
 								IList spParams = EnumStoredObjectParams(procName, false);
-								foreach (object spParam in spParams)
+								foreach (string paramName in spParams)
 								{
-									string paramName = (string)spParam;
 									parameters.Add(ReadSPparameterInfo(procName, paramName, false));
 								}
 								createUdf.SetSpAttributes(parameters, spText.Substring(startPos, endPos).Trim());

@@ -137,9 +137,8 @@ namespace DBASampleTool
 						}
 						break;
 					case TypeOfInfo.ForeignKeys:
-                        foreach (IVistaDBRelationshipInformation item in currentTableSchema.ForeignKeys.Values)
+                        foreach (IVistaDBRelationshipInformation iinfo in currentTableSchema.ForeignKeys.Values)
                         {
-                            IVistaDBRelationshipInformation iinfo = item;
                             TreeNode relNode = node.Nodes.Add(KeyRel, iinfo.Name, 8);
                             relNode.SelectedImageIndex = 8;
                         }						
@@ -173,9 +172,8 @@ namespace DBASampleTool
                         try
                         {
                             IVistaDBRelationshipCollection relations = database.Relationships;
-                            foreach (IVistaDBRelationshipInformation item in relations.Values)
+                            foreach (IVistaDBRelationshipInformation iinfo in relations.Values)
                             {
-                                IVistaDBRelationshipInformation iinfo = item;
                                 TreeNode relNode = node.Nodes.Add(KeyRel, iinfo.Name, 8);
                                 relNode.SelectedImageIndex = 8;
                             }
@@ -281,9 +279,8 @@ namespace DBASampleTool
 						{
                             string assName = node.Parent.Text;
                             IVistaDBClrTriggerCollection triggers = database.GetClrTriggers();
-                            foreach (IVistaDBClrTriggerInformation item in triggers)
+                            foreach (IVistaDBClrTriggerInformation trigger in triggers)
                             {
-                                IVistaDBClrTriggerInformation trigger = item;
                                 // Unlike the CLR procedure filter above, this comparison is
                                 // case-sensitive.
                                 if (trigger.AssemblyName.CompareTo(assName) != 0) continue;
@@ -296,9 +293,8 @@ namespace DBASampleTool
                             // Here the parent is a table node, so its text is the table name.
                             string tableName = node.Parent.Text;
                             IVistaDBClrTriggerCollection triggers = database.GetClrTriggers(tableName);
-                            foreach (IVistaDBClrTriggerInformation item in triggers)
+                            foreach (IVistaDBClrTriggerInformation trigger in triggers)
                             {
-                                IVistaDBClrTriggerInformation trigger = item;
                                 TreeNode triggerNode = node.Nodes.Add(KeyTrigger, trigger.Name, 14);
                                 triggerNode.SelectedImageIndex = 14;
                             }
