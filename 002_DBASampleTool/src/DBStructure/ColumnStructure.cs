@@ -344,7 +344,7 @@ namespace DBStructure
 		{
 			// A source type name missing from the table leaves the column unchecked, so it is not
 			// transferred until the user picks a type.
-			object type = SqlToVistaDBTypeConverter[sqlType.ToString().ToUpper()];
+			object type = SqlToVistaDBTypeConverter[sqlType.ToUpper()];
 			if(type == null) 
 			{
 				this.type = vdbTypes["unknown"];

@@ -136,8 +136,7 @@ namespace DBStructure {
 			for (i = 0; i < constraintCount; i++)
 				cons[i] = constraints[i].Convert();
 
-			string srcTblName = this.tableName;
-			return new TableStructure(cs, ix, fkeys, cons, ConvertTblName(srcTblName), schemaName, description);
+			return new TableStructure(cs, ix, fkeys, cons, ConvertTblName(tableName), schemaName, description);
 		}
 
 		/// <summary>
