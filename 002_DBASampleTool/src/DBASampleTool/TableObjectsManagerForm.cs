@@ -161,7 +161,6 @@ namespace DBASampleTool
 		private void FillMainListView(bool updateColumns, bool updateTreeView)
 		{
 			ListViewItem item;
-			IVistaDBIndexInformation indexInfo;
 			int index;
 
 			// Retieves table schema information
@@ -227,9 +226,8 @@ namespace DBASampleTool
 
 					// Primary indexes are listed in a first pass so they come before all other
 					// indexes; the second loop skips them.
-					foreach (IVistaDBIndexInformation idxInfo in tblSchema.Indexes.Values)
+					foreach (IVistaDBIndexInformation indexInfo in tblSchema.Indexes.Values)
 					{
-						indexInfo = (IVistaDBIndexInformation) idxInfo;
 						if (indexInfo.Primary == false)
 							continue;
 
@@ -242,9 +240,8 @@ namespace DBASampleTool
 						item.SubItems.Add(indexInfo.KeyExpression);
 					}
 
-					foreach (IVistaDBIndexInformation idxInfo in tblSchema.Indexes.Values)
+					foreach (IVistaDBIndexInformation indexInfo in tblSchema.Indexes.Values)
 					{
-						indexInfo = (IVistaDBIndexInformation) idxInfo;
 						if (indexInfo.Primary == true)
 							continue;
 
