@@ -193,7 +193,7 @@ namespace DBASampleTool
         /// </summary>
         public bool OpenDatabase(bool showDialog)
         {
-            bool OpenDb, result = false;
+            bool firstAttempt, result = false;
             using (OpenFileDialog OpenForm = new OpenFileDialog())
             {
                 OpenForm.FileName = string.Empty;
@@ -213,7 +213,7 @@ namespace DBASampleTool
 
                 ClearDatabase();
 
-                OpenDb = true;
+                firstAttempt = true;
                 while (true)
                 {
                     try
@@ -258,13 +258,13 @@ namespace DBASampleTool
                     }
                     catch (VistaDBException ex)
                     {
-                        // Error 116 is a logon failure. OpenDb is true on the first pass, so the
+                        // Error 116 is a logon failure. firstAttempt is true on the first pass, so the
                         // error box is skipped then and the password prompt appears directly.
                         // After a rejected password it is false, and each retry first shows the
                         // error.
                         if (ex.Contains(116))
                         {
-                            if (!OpenDb)
+                            if (!firstAttempt)
                                 Extra.VistaDBErrorBox.Show(ex, "Logon error");
 
                             using (PasswordInputForm PasswordForm = new PasswordInputForm())
@@ -276,7 +276,7 @@ namespace DBASampleTool
                                 }
                                 password = PasswordForm.Password.Equals(string.Empty) ? null : PasswordForm.Password;
                             }
-                            OpenDb = false;
+                            firstAttempt = false;
                         }
                         else if (ex.Contains(50))
                         {
@@ -362,7 +362,7 @@ namespace DBASampleTool
             if (MessageBox.Show("*Warning* This action will delete ALL rows in this table. Do you wish to continue?", WindowTitle, MessageBoxButtons.YesNo, MessageBoxIcon.Warning) == DialogResult.No)
                 return;
 
-            IVistaDBTable newDB = null;
+            IVistaDBTable table = null;
             try
             {
                 if (database == null) return;
@@ -370,11 +370,11 @@ namespace DBASampleTool
                 // The table is opened with exclusive set to true, so no other user can add rows
                 // while it is being emptied. Each Delete moves the cursor on, so the loop empties
                 // the table from the first row to the end.
-                newDB = database.OpenTable(currentTableSchema.Name, true, ReadOnly);
-                newDB.First();
+                table = database.OpenTable(currentTableSchema.Name, true, ReadOnly);
+                table.First();
 
-                while (!newDB.EndOfTable)
-                    newDB.Delete();
+                while (!table.EndOfTable)
+                    table.Delete();
             }
             catch (VistaDBException ex)
             {
@@ -388,8 +388,8 @@ namespace DBASampleTool
             {
                 // The table handle is closed even when a delete fails partway. Rows already
                 // deleted stay deleted.
-                if (newDB != null)
-                    newDB.Close();
+                if (table != null)
+                    table.Close();
             }
         }
 

@@ -711,7 +711,7 @@ namespace DBASampleTool
 		{
 			string sFormName = string.Empty;
 			Form childForm;
-			Image I = null;
+			Image menuImage = null;
 
 			switch (formType)
 			{
@@ -753,12 +753,12 @@ namespace DBASampleTool
 			if (childForms[sFormName] == null)
 			{
 				childForm = null;
-				I = null;
+				menuImage = null;
 				switch (formType)
 				{
 					case TypeOfInfo.Table:
 						{
-							I = imageListDBIcons.Images[5];	// TableImgIndex
+							menuImage = imageListDBIcons.Images[5];	// TableImgIndex
 							string parentTableName = null;
 							switch (mainTreeView.SelectedNode.Name)
 							{
@@ -799,7 +799,7 @@ namespace DBASampleTool
 						break;
 					case TypeOfInfo.Column:
 						{
-							I = imageListDBIcons.Images[0];
+							menuImage = imageListDBIcons.Images[0];
 							childForm = new ColumnEditForm(this, currentTableSchema,
 								alter ? mainTreeView.SelectedNode.Text : null);
 							childForm.ShowInTaskbar = true;
@@ -827,7 +827,7 @@ namespace DBASampleTool
 						break;
 					case TypeOfInfo.View:
 						{
-							I = imageListDBIcons.Images[9];
+							menuImage = imageListDBIcons.Images[9];
 							CreateViewForm view = new CreateViewForm(CreateView, AlterView, TestView,
 								CloseChildForm, alter);
 							if (alter)
@@ -846,7 +846,7 @@ namespace DBASampleTool
 						break;
 					case TypeOfInfo.Assembly:
 						{
-							I = imageListDBIcons.Images[10];	// AssemblyImgIndex 
+							menuImage = imageListDBIcons.Images[10];	// AssemblyImgIndex 
 							CreateAsmForm createAsm = new CreateAsmForm(this);
 							childForm = createAsm;
 							childForm.ShowInTaskbar = true;
@@ -854,7 +854,7 @@ namespace DBASampleTool
 						break;
 					case TypeOfInfo.ClrProc:
 						{
-							I = imageListDBIcons.Images[11];	// ClrProcedureImgIndex
+							menuImage = imageListDBIcons.Images[11];	// ClrProcedureImgIndex
 							CreateCLRProcForm createProc = new CreateCLRProcForm(this);
 							childForm = createProc;
 							childForm.ShowInTaskbar = true;
@@ -862,7 +862,7 @@ namespace DBASampleTool
 						break;
 					case TypeOfInfo.StoredProc:
 						{
-							I = imageListDBIcons.Images[11];	// ClrProcedureImgIndex
+							menuImage = imageListDBIcons.Images[11];	// ClrProcedureImgIndex
 							// The default procedure name counts the second child under
 							// programmability. With 2 procedures that gives "NewStoredProcedure3".
 							string procName = alter ? mainTreeView.SelectedNode.Text : string.Format("NewStoredProcedure{0}",
@@ -891,7 +891,7 @@ namespace DBASampleTool
 						break;
 					case TypeOfInfo.Udfs:
 						{
-							I = imageListDBIcons.Images[11];	// ClrProcedureImgIndex
+							menuImage = imageListDBIcons.Images[11];	// ClrProcedureImgIndex
 							string procName = alter ? mainTreeView.SelectedNode.Text : string.Format(
 								"NewUdf{0}", mainTreeView.Nodes[0].Nodes[4].Nodes[2].Nodes.Count + 1);
 							CreateUdfForm createUdf = new CreateUdfForm(StoredProcsAPI, CloseChildForm, alter, procName);
@@ -945,7 +945,7 @@ namespace DBASampleTool
 				childForm.Text = sFormName;
 				childForms.Add(sFormName, childForm);
 
-				ToolStripItem item = WndtoolStripMenuItem.DropDownItems.Add(childForm.Text, I,
+				ToolStripItem item = WndtoolStripMenuItem.DropDownItems.Add(childForm.Text, menuImage,
 					new EventHandler(ShowChildForm));
 				item.Name = childForm.Text;
 				childForm.Show();

@@ -554,7 +554,7 @@ namespace DBASampleTool
         
 		#endregion
 
-        #region Control happiness
+        #region Menu and toolbar item state
 
         /// <summary>
         /// Database-level items are enabled whenever a database is open. Items that create objects
