@@ -9,7 +9,7 @@ using Xunit;
 
 namespace DBASampleTool.Tests
 {
-    // Table data, view data, the SQL window, views and XML import/export (issue 8).
+    // Table data, view data, the SQL window, views and XML import/export.
     public class DataTests
     {
         static TreeView Tree(MainForm f) { return Ui.Get<TreeView>(f, "mainTreeView"); }
