@@ -214,9 +214,8 @@ namespace DBASampleTool
             PrepareListView(TypeOfInfo.StoredProcs, updateColumns);
             IList storedProceduresNames = EnumStoredCode(true);
 
-            string decoderString = String.Empty;
+            string procDescription = String.Empty;
             string spProcName = String.Empty;
-            int paramCount;
 
             VistaDBConnection conSpPar;
             VistaDBCommand cmsSPPar;
@@ -229,11 +228,11 @@ namespace DBASampleTool
                 while (readerSppar.Read())
                 {
                     spProcName = readerSppar.GetString(0);
-                    decoderString = readerSppar.GetString(1);
+                    procDescription = readerSppar.GetString(1);
                     ListViewItem spNameItem = this.listViewMain.Items.Add(spProcName);
                     spNameItem.Group = this.listViewMain.Groups[17];
                     spNameItem.ImageIndex = 11;
-                    spNameItem.SubItems.Add(decoderString);
+                    spNameItem.SubItems.Add(procDescription);
                 }
             }
         }
@@ -731,11 +730,11 @@ namespace DBASampleTool
                 this.Width = Convert.ToInt32(winWidthValue);
 
                 object nullTextFontFamilyValue = Microsoft.Win32.Registry.GetValue(Common.baseRegistryPath, nullTextFontFamilyKey, null);
-                object nullTextFontSizeValue = Microsoft.Win32.Registry.GetValue(Common.baseRegistryPath, nullTextFontSize, null);
+                object nullTextFontSizeValue = Microsoft.Win32.Registry.GetValue(Common.baseRegistryPath, nullTextFontSizeKey, null);
                 // The font is rebuilt from the family name and the point size. An unknown family
                 // throws, which leads to the default settings.
                 nullFont = new Font(new FontFamily(nullTextFontFamilyValue.ToString()), Convert.ToSingle(nullTextFontSizeValue));
-                object nullTextColorValue = Microsoft.Win32.Registry.GetValue(Common.baseRegistryPath, nullTextColor, null);
+                object nullTextColorValue = Microsoft.Win32.Registry.GetValue(Common.baseRegistryPath, nullTextColorKey, null);
                 // The color is stored as a single ARGB integer, as written by nullColor.ToArgb().
                 nullColor = Color.FromArgb(Convert.ToInt32(nullTextColorValue));
 
@@ -821,35 +820,29 @@ namespace DBASampleTool
 
             try
             {
-                try
+                string dbConfigFilename = Path.ChangeExtension(fileName, "vdc5");
+                if (showSaveDialog)
                 {
-                    string dbConfigFilename = Path.ChangeExtension(fileName, "vdc5");
-                    if (showSaveDialog)
+                    using (SaveFileDialog sfdSaveConfiguration = new SaveFileDialog())
                     {
-                        using (SaveFileDialog sfdSaveConfiguration = new SaveFileDialog())
-                        {
-                            sfdSaveConfiguration.DefaultExt = "vdc5";
-                            sfdSaveConfiguration.Filter = "Configuration files (*.vdc5)|*.vdc5|All files (*.*)|*.*";
-                            sfdSaveConfiguration.FilterIndex = 0;
-                            sfdSaveConfiguration.InitialDirectory = Path.GetDirectoryName(dbConfigFilename);
-                            sfdSaveConfiguration.FileName = dbConfigFilename;
-                            if (sfdSaveConfiguration.ShowDialog() == DialogResult.Cancel)
-                                return;
-                            dbConfigFilename = sfdSaveConfiguration.FileName;
-                        }
-                        // The file dialog can change the process's current directory, so it is
-                        // reset to the database folder after the dialog closes.
-                        Directory.SetCurrentDirectory(Path.GetDirectoryName(fileName));
+                        sfdSaveConfiguration.DefaultExt = "vdc5";
+                        sfdSaveConfiguration.Filter = "Configuration files (*.vdc5)|*.vdc5|All files (*.*)|*.*";
+                        sfdSaveConfiguration.FilterIndex = 0;
+                        sfdSaveConfiguration.InitialDirectory = Path.GetDirectoryName(dbConfigFilename);
+                        sfdSaveConfiguration.FileName = dbConfigFilename;
+                        if (sfdSaveConfiguration.ShowDialog() == DialogResult.Cancel)
+                            return;
+                        dbConfigFilename = sfdSaveConfiguration.FileName;
                     }
-                    dbConfig.SaveConfigurationToFile(dbConfigFilename);
+                    // The file dialog can change the process's current directory, so it is
+                    // reset to the database folder after the dialog closes.
+                    Directory.SetCurrentDirectory(Path.GetDirectoryName(fileName));
                 }
-                catch (Exception)
-                {
-                    // some error - silent
-                }
+                dbConfig.SaveConfigurationToFile(dbConfigFilename);
             }
-            finally
+            catch (Exception)
             {
+                // some error - silent
             }
         }
 
@@ -864,8 +857,8 @@ namespace DBASampleTool
             Microsoft.Win32.Registry.SetValue(Common.baseRegistryPath, cacheSizeKey, cacheSize);
             Microsoft.Win32.Registry.SetValue(Common.baseRegistryPath, autoOpenDatabaseKey, autoOpenDatabase);
             Microsoft.Win32.Registry.SetValue(Common.baseRegistryPath, nullTextFontFamilyKey, nullFont.FontFamily.Name);
-            Microsoft.Win32.Registry.SetValue(Common.baseRegistryPath, nullTextFontSize, nullFont.Size);
-            Microsoft.Win32.Registry.SetValue(Common.baseRegistryPath, nullTextColor, nullColor.ToArgb());
+            Microsoft.Win32.Registry.SetValue(Common.baseRegistryPath, nullTextFontSizeKey, nullFont.Size);
+            Microsoft.Win32.Registry.SetValue(Common.baseRegistryPath, nullTextColorKey, nullColor.ToArgb());
             // When the window is maximized, the bounds saved before resizing are stored instead of
             // the maximized ones. Restoring the window then returns it to its normal size.
             if (this.WindowState == FormWindowState.Normal)

@@ -33,8 +33,8 @@ namespace DBASampleTool
 		/// </summary>
 		private const string nullTextKey			= "NullText";
 		private const string nullTextFontFamilyKey	= "NullTextFontFamily";
-		private const string nullTextFontSize		= "NullTextFontSize";
-		private const string nullTextColor			= "NullTextColor";
+		private const string nullTextFontSizeKey	= "NullTextFontSize";
+		private const string nullTextColorKey		= "NullTextColor";
 		private const string winLeftPosKey			= "WindowLeft";
 		private const string winTopPosKey			= "WindowsTop";
 		private const string winHeightKey			= "WindowsHeight";		
