@@ -193,7 +193,7 @@ namespace DBASampleTool
         /// </summary>
         public bool OpenDatabase(bool showDialog)
         {
-            bool OpenDb, result = false;
+            bool firstAttempt, result = false;
             using (OpenFileDialog OpenForm = new OpenFileDialog())
             {
                 OpenForm.FileName = string.Empty;
@@ -213,7 +213,7 @@ namespace DBASampleTool
 
                 ClearDatabase();
 
-                OpenDb = true;
+                firstAttempt = true;
                 while (true)
                 {
                     try
@@ -226,7 +226,7 @@ namespace DBASampleTool
                         UpdateAccessModeComboBox();
                         this.Text = Path.GetFileName(fileName) + " - VistaDB Table Editor";
 
-                        ((IVistaDBTable)database).SetDDAEventDelegate(eventHandler);
+                        database.SetDDAEventDelegate(eventHandler);
 
                         ShowTransactionLevel();
 
@@ -258,13 +258,13 @@ namespace DBASampleTool
                     }
                     catch (VistaDBException ex)
                     {
-                        // Error 116 is a logon failure. OpenDb is true on the first pass, so the
+                        // Error 116 is a logon failure. firstAttempt is true on the first pass, so the
                         // error box is skipped then and the password prompt appears directly.
                         // After a rejected password it is false, and each retry first shows the
                         // error.
                         if (ex.Contains(116))
                         {
-                            if (!OpenDb)
+                            if (!firstAttempt)
                                 Extra.VistaDBErrorBox.Show(ex, "Logon error");
 
                             using (PasswordInputForm PasswordForm = new PasswordInputForm())
@@ -276,7 +276,7 @@ namespace DBASampleTool
                                 }
                                 password = PasswordForm.Password.Equals(string.Empty) ? null : PasswordForm.Password;
                             }
-                            OpenDb = false;
+                            firstAttempt = false;
                         }
                         else if (ex.Contains(50))
                         {
@@ -362,7 +362,7 @@ namespace DBASampleTool
             if (MessageBox.Show("*Warning* This action will delete ALL rows in this table. Do you wish to continue?", WindowTitle, MessageBoxButtons.YesNo, MessageBoxIcon.Warning) == DialogResult.No)
                 return;
 
-            IVistaDBTable newDB = null;
+            IVistaDBTable table = null;
             try
             {
                 if (database == null) return;
@@ -370,11 +370,11 @@ namespace DBASampleTool
                 // The table is opened with exclusive set to true, so no other user can add rows
                 // while it is being emptied. Each Delete moves the cursor on, so the loop empties
                 // the table from the first row to the end.
-                newDB = database.OpenTable(currentTableSchema.Name, true, ReadOnly);
-                newDB.First();
+                table = database.OpenTable(currentTableSchema.Name, true, ReadOnly);
+                table.First();
 
-                while (!newDB.EndOfTable)
-                    newDB.Delete();
+                while (!table.EndOfTable)
+                    table.Delete();
             }
             catch (VistaDBException ex)
             {
@@ -388,8 +388,8 @@ namespace DBASampleTool
             {
                 // The table handle is closed even when a delete fails partway. Rows already
                 // deleted stay deleted.
-                if (newDB != null)
-                    newDB.Close();
+                if (table != null)
+                    table.Close();
             }
         }
 
@@ -881,7 +881,7 @@ namespace DBASampleTool
             SaveSettinsToRegister();
         }
 
-        private void toolStripButton1_Click(object sender, EventArgs e)
+        private void toolStripButtonNewDatabase_Click(object sender, EventArgs e)
         {
             CreateDatabase();
         }
@@ -891,7 +891,7 @@ namespace DBASampleTool
             this.OpenDatabase(true);
         }
 
-        private void toolStripButton3_Click(object sender, EventArgs e)
+        private void toolStripClose_Click(object sender, EventArgs e)
         {
             this.ClearDatabase();
         }
@@ -922,7 +922,7 @@ namespace DBASampleTool
                 if (database == null)
                     return;
 
-                if (!((IVistaDBTable) database).IsClosed)
+                if (!database.IsClosed)
                     prevMode = database.Mode;
 
                 // Changing the mode needs a close and a reopen with the new mode, because the mode
@@ -972,7 +972,7 @@ namespace DBASampleTool
             }
         }
 
-        private void toolStripMenuItem7_Click(object sender, EventArgs e)
+        private void cmDropTbl_Click(object sender, EventArgs e)
         {
             if (DropTable())
             {
