@@ -274,7 +274,7 @@ Public Class Service1
             Runtime.Remoting.Channels.ChannelServices.RegisterChannel(m_ipcCh, False)
             Runtime.Remoting.RemotingConfiguration.RegisterWellKnownServiceType(GetType(ServiceInterCommunication), "MascotDaemonServiceRemote", Runtime.Remoting.WellKnownObjectMode.Singleton)
         Catch
-            Utilities.g_Log.AddEvent(MascotLog.eEventLevel.Error, 0, "", "", "(MDS1106) Failed to register Mascot Daemon Service for IPC", False)
+            Utilities.g_Log.AddEvent(MascotLog.eEventLevel.eError, 0, "", "", "(MDS1106) Failed to register Mascot Daemon Service for IPC", False)
         End Try
 
         myUserName = System.Environment.UserName
@@ -344,7 +344,7 @@ Public Class Service1
 
         'Close the log
         sBuffer = "----------------------------------------------------- Mascot Daemon engine Shut Down -----------------------------------------------------"
-        Utilities.g_Log.AddEvent(MascotLog.eEventLevel.Info, 0, " ", " ", sBuffer, False)
+        Utilities.g_Log.AddEvent(MascotLog.eEventLevel.eInformation, 0, " ", " ", sBuffer, False)
         Utilities.g_Log.Close()
 
     End Sub
@@ -376,7 +376,7 @@ Public Class Service1
             Else
                 sErr = String.Format("Task database requires updating. Cannot continue. Database version reported is {0}", sDBVersion)
             End If
-            g_Log.AddEvent(MascotLog.eEventLevel.Error, 0, " ", " ", "(MDS1172) " & sErr, True)
+            g_Log.AddEvent(MascotLog.eEventLevel.eError, 0, " ", " ", "(MDS1172) " & sErr, True)
 
             StopService()
             Exit Sub
@@ -411,7 +411,7 @@ masked_error:
         Else
             sErr = "Cannot retrieve data from current task database. Modify the connection settings or create a new database. Error number " & Hex(errnum) & errdesc
         End If
-        g_Log.AddEvent(MascotLog.eEventLevel.Error, 0, " ", " ", "(MDS1173) " & sErr, True)
+        g_Log.AddEvent(MascotLog.eEventLevel.eError, 0, " ", " ", "(MDS1173) " & sErr, True)
 
         StopService()
 
@@ -419,7 +419,7 @@ masked_error:
 
 caught_error:
         sErr = "(MDS1000) " & Err.Number & ": " & Err.Description
-        g_Log.AddEvent(MascotLog.eEventLevel.Error, 0, " ", " ", sErr, True)
+        g_Log.AddEvent(MascotLog.eEventLevel.eError, 0, " ", " ", sErr, True)
 
         StopService()
     End Sub
@@ -466,7 +466,7 @@ caught_error:
                                 Task.task_status = "cancelled"
                                 sStatus = Task.task_status
                                 g_TaskList.Update(Task)
-                                g_Log.AddEvent(MascotLog.eEventLevel.Error, iUID, sLabel, " ", "(MDS1174) Unable to create peak list cache folder " & IO.Path.Combine(peak_list_root, iUID & " " & sLabel), False)
+                                g_Log.AddEvent(MascotLog.eEventLevel.eError, iUID, sLabel, " ", "(MDS1174) Unable to create peak list cache folder " & IO.Path.Combine(peak_list_root, iUID & " " & sLabel), False)
                             End If
                         End If
                     End If
@@ -487,7 +487,7 @@ caught_error:
 
 
                         If sStatus = "running" Then
-                            g_Log.AddEvent(MascotLog.eEventLevel.Info, iUID, sLabel, " ", "Resuming running task", False)
+                            g_Log.AddEvent(MascotLog.eEventLevel.eInformation, iUID, sLabel, " ", "Resuming running task", False)
                         End If
 
                         oJob.follow_up = GetFieldOrDefault(Task.follow_up, CType(0, Short))
@@ -556,7 +556,7 @@ caught_error:
 
 CaughtError:
         sErr = "(MDS1007) " & Err.Number & ": " & Err.Description
-        g_Log.AddEvent(MascotLog.eEventLevel.Error, 0, " ", " ", sErr, False)
+        g_Log.AddEvent(MascotLog.eEventLevel.eError, 0, " ", " ", sErr, False)
     End Sub
 
     Private Sub tmrRefresh_Tick(ByVal sender As Object, ByVal e As System.Timers.ElapsedEventArgs) Handles tmrRefresh.Elapsed
@@ -616,7 +616,7 @@ CaughtError:
                                                 ' found the right job
                                                 If oJob.Job_searching Or oJob.Job_processing Or oJob.Job_quanting Or oJob.Job_import_generic Then
                                                     'pause on completion of searching (if in progress) or immediately if not searching anything
-                                                    g_Log.AddEvent(MascotLog.eEventLevel.Info, oJob.uID, oJob.task_label, " ", "Pause pending", False)
+                                                    g_Log.AddEvent(MascotLog.eEventLevel.eInformation, oJob.uID, oJob.task_label, " ", "Pause pending", False)
                                                     oJob.PleasePause = True
                                                     task.action_request = Nothing
                                                     task.action_response = "Pending"
@@ -693,7 +693,7 @@ CaughtError:
                     Thread.Sleep(60000)
                 Else
                     myError = "(MDS1003) " & exp.Message
-                    g_Log.AddEvent(MascotLog.eEventLevel.Error, 0, " ", " ", myError, True)
+                    g_Log.AddEvent(MascotLog.eEventLevel.eError, 0, " ", " ", myError, True)
 
                 End If
             End Try
@@ -910,7 +910,7 @@ CaughtError:
             oJob.post_task_wait = GetFieldOrDefault(.post_task_wait, False)
             oJob.post_task_halt = GetFieldOrDefault(.post_task_halt, False)
 
-            g_Log.AddEvent(MascotLog.eEventLevel.Info, .task_UID.Value, .task_label, " ", "Starting new task", False)
+            g_Log.AddEvent(MascotLog.eEventLevel.eInformation, .task_UID.Value, .task_label, " ", "Starting new task", False)
 
             bDidStart = True
 
@@ -920,7 +920,7 @@ CaughtError:
 
 caught_error:
         sError = "(MDS1004) " & Err.Number & ": " & Err.Description
-        g_Log.AddEvent(MascotLog.eEventLevel.Error, 0, " ", " ", sError, False)
+        g_Log.AddEvent(MascotLog.eEventLevel.eError, 0, " ", " ", sError, False)
         task.action_request = Nothing
         task.action_response = sError
         g_TaskList.Update(task)

@@ -83,13 +83,13 @@ Friend Class clsDistillerJob
         Try
             Dim aFilters() As String = Split(filter_options, ",")
             If Not IsArray(aFilters) Then
-                g_Log.AddEvent(MascotLog.eEventLevel.ERRORLEVEL, uID, task_label, my_data_file, "(MDS1087) Mascot Distiller import filter options missing")
+                g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, "(MDS1087) Mascot Distiller import filter options missing")
                 Return 0
             End If
             ' Fields 0 to 12 are indexed directly, so fewer than 13 fields stops here rather than
             ' failing later.
             If UBound(aFilters) < 12 Then
-                g_Log.AddEvent(MascotLog.eEventLevel.WARNINGLEVEL, uID, task_label, my_data_file, "Mascot Distiller import filter options are out of date")
+                g_Log.AddEvent(MascotLog.eEventLevel.eWarning, uID, task_label, my_data_file, "Mascot Distiller import filter options are out of date")
                 Return 0
             End If
             Samples = objDSC.GetSampleCount(CInt(aFilters(1)), my_data_path)
@@ -136,7 +136,7 @@ Friend Class clsDistillerJob
             Return 1
 
         Catch ex As Exception
-            g_Log.AddEvent(MascotLog.eEventLevel.ERRORLEVEL, uID, task_label, my_data_file, "(MDS1088) " & ex.Message)
+            g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, "(MDS1088) " & ex.Message)
         End Try
 
     End Function
@@ -154,11 +154,11 @@ Friend Class clsDistillerJob
             Dim aFilters() As String = Split(filter_options, ",")
 
             If Not IsArray(aFilters) Then
-                g_Log.AddEvent(MascotLog.eEventLevel.ERRORLEVEL, uID, task_label, my_data_file, "(MDS1115) Mascot Distiller import filter options missing")
+                g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, "(MDS1115) Mascot Distiller import filter options missing")
                 GoTo DistillNotOK
             End If
             If UBound(aFilters) < 12 Then
-                g_Log.AddEvent(MascotLog.eEventLevel.WARNINGLEVEL, uID, task_label, my_data_file, "Mascot Distiller import filter options are out of date")
+                g_Log.AddEvent(MascotLog.eEventLevel.eWarning, uID, task_label, my_data_file, "Mascot Distiller import filter options are out of date")
                 GoTo DistillNotOK
             End If
             If IsNothing(objDSC) Then
@@ -166,7 +166,7 @@ Friend Class clsDistillerJob
                 Try
                     objDSC.Session = objAM
                 Catch ex As Exception
-                    g_Log.AddEvent(MascotLog.eEventLevel.ERRORLEVEL, uID, task_label, my_data_file, "(MDS1089) " & ex.Message)
+                    g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, "(MDS1089) " & ex.Message)
                 End Try
             End If
 
@@ -189,7 +189,7 @@ Friend Class clsDistillerJob
                 Try
                     objDistiller.Session = objAM
                 Catch ex As Exception
-                    g_Log.AddEvent(MascotLog.eEventLevel.ERRORLEVEL, uID, task_label, my_data_file, "(MDS1090) " & ex.Message)
+                    g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, "(MDS1090) " & ex.Message)
                 End Try
             End If
 
@@ -364,7 +364,7 @@ Friend Class clsDistillerJob
             ' sample, so an old file must go before the first sample is processed.
             If File.Exists(MungFilePath(my_data_path, Extension)) Then
                 Dim strMsg As String = "Output file already exists (" & MungFilePath(my_data_path, Extension) & ") and will be over-written"
-                g_Log.AddEvent(MascotLog.eEventLevel.WARNINGLEVEL, uID, task_label, my_data_file, strMsg)
+                g_Log.AddEvent(MascotLog.eEventLevel.eWarning, uID, task_label, my_data_file, strMsg)
                 File.Delete(MungFilePath(my_data_path, Extension))
             End If
 
@@ -376,12 +376,12 @@ Friend Class clsDistillerJob
                 If ex.Message = "This data source does not require any additional parameters." Then
                     objDSC.Open(CInt(aFilters(1)), my_data_path, FirstDistillerSample)
                 Else
-                    g_Log.AddEvent(MascotLog.eEventLevel.ERRORLEVEL, uID, task_label, my_data_file, "(MDS1183) " & ex.Message)
+                    g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, "(MDS1183) " & ex.Message)
                     GoTo DistillNotOK
                 End If
             End Try
 
-            g_Log.AddEvent(MascotLog.eEventLevel.INFORMATIONLEVEL, uID, task_label, my_data_file, "Begin Mascot Distiller processing")
+            g_Log.AddEvent(MascotLog.eEventLevel.eInformation, uID, task_label, my_data_file, "Begin Mascot Distiller processing")
 
             Dim iStartScan As Integer = objDSC.Scans.Item(1).Id
             Dim iEndScan As Integer = objDSC.Scans.Item(objDSC.Scans.Count).Id
@@ -425,7 +425,7 @@ Friend Class clsDistillerJob
                     ' The range is checked against the Ids of the file's first and last scans, not
                     ' against positions.
                     If iStartScan > iEndScan Or iStartScan < objDSC.Scans.Item(1).Id Or iEndScan > objDSC.Scans.Item(objDSC.Scans.Count).Id Then
-                        g_Log.AddEvent(MascotLog.eEventLevel.ERRORLEVEL, uID, task_label, my_data_file, "(MDS1117) Invalid scan range: " & iStartScan & " to " & iEndScan)
+                        g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, "(MDS1117) Invalid scan range: " & iStartScan & " to " & iEndScan)
                         GoTo DistillNotOK
                     End If
                 End If
@@ -444,7 +444,7 @@ Friend Class clsDistillerJob
 DistillNotOK:
         Catch ex As Exception
             Dim sErr As String = "(MDS1064) " & ex.Message
-            g_Log.AddEvent(MascotLog.eEventLevel.ERRORLEVEL, uID, task_label, my_data_file, sErr)
+            g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, sErr)
 
         End Try
 
@@ -474,7 +474,7 @@ DistillNotOK:
                 'code to cancel tasks when the Distiller interface is supported
                 objPklCol.CancelProcessing()
                 DestroyDistillerObjects()
-                g_Log.AddEvent(MascotLog.eEventLevel.INFORMATIONLEVEL, uID, task_label, my_data_file, "Mascot Distiller processing cancelled")
+                g_Log.AddEvent(MascotLog.eEventLevel.eInformation, uID, task_label, my_data_file, "Mascot Distiller processing cancelled")
                 PleasePause = False
                 PauseTask()
                 my_job_processing = False
@@ -503,13 +503,13 @@ DistillNotOK:
                         rover_path = MungFilePath(my_data_path, "rov")
                         If File.Exists(rover_path) Then
                             strErrMsg = "Distiller project file already exists (" & rover_path & ") and will be over-written"
-                            g_Log.AddEvent(MascotLog.eEventLevel.WARNINGLEVEL, uID, task_label, my_data_file, strErrMsg)
+                            g_Log.AddEvent(MascotLog.eEventLevel.eWarning, uID, task_label, my_data_file, strErrMsg)
                             File.Delete(rover_path)
                         End If
                         Try
                             objProjectManager.Session = objAM
                         Catch ex As Exception
-                            g_Log.AddEvent(MascotLog.eEventLevel.ERRORLEVEL, uID, task_label, my_data_file, "(MDS1091) " & ex.Message)
+                            g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, "(MDS1091) " & ex.Message)
                         End Try
                         ' The project is built from objDSC, so it must be created while the
                         ' current sample's data source is still open, before
@@ -530,10 +530,10 @@ DistillNotOK:
                             objProject = Nothing
                             objProjectManager = Nothing
                             strErrMsg = "Created Mascot Distiller project file " & rover_path
-                            g_Log.AddEvent(MascotLog.eEventLevel.INFORMATIONLEVEL, uID, task_label, my_data_file, strErrMsg)
+                            g_Log.AddEvent(MascotLog.eEventLevel.eInformation, uID, task_label, my_data_file, strErrMsg)
                         Else
                             strErrMsg = Err.Number & " " & Err.Description & " when trying to create Mascot Distiller project file " & rover_path
-                            g_Log.AddEvent(MascotLog.eEventLevel.ERRORLEVEL, uID, task_label, my_data_file, "(MDS1119) " & strErrMsg)
+                            g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, "(MDS1119) " & strErrMsg)
                         End If
                     End If
                 Else
@@ -556,14 +556,14 @@ DistillNotOK:
                 End If
 
             ElseIf objPklCol.Status = mdroProcessingStatus_e.mdroProcessingStatusError Then
-                g_Log.AddEvent(MascotLog.eEventLevel.ERRORLEVEL, uID, task_label, my_data_file, "(MDS1120) mdroProcessingStatusError " & objPklCol.GetLastError())
+                g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, "(MDS1120) mdroProcessingStatusError " & objPklCol.GetLastError())
 
             ElseIf objPklCol.Status = mdroProcessingStatus_e.mdroProcessingStatusCancelled Then
-                g_Log.AddEvent(MascotLog.eEventLevel.ERRORLEVEL, uID, task_label, my_data_file, "(MDS1121) mdroProcessingStatusCancelled")
+                g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, "(MDS1121) mdroProcessingStatusCancelled")
 
             ElseIf objPklCol.Status = mdroProcessingStatus_e.mdroProcessingStatusUnknown Then
                 objPklCol.CancelProcessing()
-                g_Log.AddEvent(MascotLog.eEventLevel.ERRORLEVEL, uID, task_label, my_data_file, "(MDS1122) mdroProcessingStatusUnknown")
+                g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, "(MDS1122) mdroProcessingStatusUnknown")
 
             End If
 
@@ -583,13 +583,13 @@ DistillNotOK:
                     If ex.Message = "This data source does not require any additional parameters." Then
                         objDSC.Open(CInt(aFilters(1)), my_data_path, CurrentDistillerSample)
                     Else
-                        g_Log.AddEvent(MascotLog.eEventLevel.ERRORLEVEL, uID, task_label, my_data_file, "(MDS1184) " & ex.Message)
+                        g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, "(MDS1184) " & ex.Message)
                     End If
                 End Try
                 objPklCol = objDistiller.CreatePeakLists(objDSC.Scans)
                 Return False
             Else
-                g_Log.AddEvent(MascotLog.eEventLevel.INFORMATIONLEVEL, uID, task_label, my_data_file, "End Mascot Distiller processing")
+                g_Log.AddEvent(MascotLog.eEventLevel.eInformation, uID, task_label, my_data_file, "End Mascot Distiller processing")
 
                 my_job_processing = False
                 DestroyDistillerObjects()
@@ -607,7 +607,7 @@ DistillNotOK:
                             Return AbandonDistiller()
                         End If
                     Else
-                        g_Log.AddEvent(MascotLog.eEventLevel.ERRORLEVEL, uID, task_label, my_data_file, "(MDS1123) Empty MGF from Mascot Distiller (check parameters)")
+                        g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, "(MDS1123) Empty MGF from Mascot Distiller (check parameters)")
                         m_CurrentFile.next_action = #1/1/2001 1:01:01 AM#
                         If Not TryToUpdate(m_Filelist) Then
                             Return AbandonDistiller()
@@ -617,7 +617,7 @@ DistillNotOK:
                         next_class_action = DateTime.FromOADate(Now.ToOADate + no_data_delay / 3600 / 24)
                     End If
                 Else
-                    g_Log.AddEvent(MascotLog.eEventLevel.ERRORLEVEL, uID, task_label, my_data_file, "(MDS1124) No data from Mascot Distiller (check parameters)")
+                    g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, "(MDS1124) No data from Mascot Distiller (check parameters)")
                     m_CurrentFile.next_action = #1/1/2001 1:01:01 AM#
                     If Not TryToUpdate(m_Filelist) Then
                         Return AbandonDistiller()
@@ -642,7 +642,7 @@ DistillNotOK:
         Catch ex As Exception
             strErrMsg = "(MDS1067) " & ex.Message
             lJobError = Err.Number
-            g_Log.AddEvent(MascotLog.eEventLevel.ERRORLEVEL, uID, task_label, my_data_file, strErrMsg)
+            g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, strErrMsg)
             If objPklCol IsNot Nothing Then objPklCol.CancelProcessing()
             DestroyDistillerObjects()
             my_job_processing = False
@@ -687,7 +687,7 @@ DistillNotOK:
         'derived class for writing native file
         On Error Resume Next
         objPklCol.CancelProcessing()
-        g_Log.AddEvent(MascotLog.eEventLevel.INFORMATIONLEVEL, uID, task_label, my_data_file, "Pausing Mascot Distiller task because of a task database problem")
+        g_Log.AddEvent(MascotLog.eEventLevel.eInformation, uID, task_label, my_data_file, "Pausing Mascot Distiller task because of a task database problem")
         PleasePause = False
         PauseTask()
         my_job_processing = False
@@ -704,7 +704,7 @@ DistillNotOK:
             Try
                 m_QuantProc.Close()
             Catch ex As Exception
-                g_Log.AddEvent(MascotLog.eEventLevel.ERRORLEVEL, uID, task_label, my_data_file, String.Format("(MDS1092) Exception on Close Quant Handle: {0}", ex.Message))
+                g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, String.Format("(MDS1092) Exception on Close Quant Handle: {0}", ex.Message))
             End Try
         End If
         m_QuantProc = Nothing
@@ -723,7 +723,7 @@ DistillNotOK:
             'Make sure the rover file exists
             If Not File.Exists(rover_path) Then
                 Dim strErrMsg As String = "(MDS1125) Mascot Distiller project file not found: " & rover_path
-                g_Log.AddEvent(MascotLog.eEventLevel.ERRORLEVEL, uID, task_label, my_data_file, strErrMsg)
+                g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, strErrMsg)
                 Return bRet
             End If
 
@@ -758,7 +758,7 @@ DistillNotOK:
                 If strQuantMethod = "-1" Then strQuantMethod = ""
                 procexec = """" & Path.Combine(myDistillerPath, "MascotDistiller.exe") & """"
                 cmdargs = """" & rover_path & """" & " -batch -quantitate " & strQuantMethod & " -task_id " & mascot_task_id & " -e """ & rover_path & ".quant.err"" -logfile """ & rover_path & ".quant.log"" -loglevel 7" & authstring
-                g_Log.AddEvent(MascotLog.eEventLevel.INFORMATIONLEVEL, uID, task_label, my_data_file, "Begin Mascot Distiller quantitation")
+                g_Log.AddEvent(MascotLog.eEventLevel.eInformation, uID, task_label, my_data_file, "Begin Mascot Distiller quantitation")
                 just_import = False
             End If
 
@@ -771,12 +771,12 @@ DistillNotOK:
                 m_QuantProc = Process.Start(Quantprocinfo)
             Catch ex As Exception
                 Dim strErrMsg As String = "(MDS1093) " + "Exception executing Distiller for quantitation : " + ex.Message
-                g_Log.AddEvent(MascotLog.eEventLevel.ERRORLEVEL, uID, task_label, my_data_file, strErrMsg)
+                g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, strErrMsg)
                 Return bRet
             End Try
             If m_QuantProc Is Nothing Then
                 Dim strErrMsg As String = "(MDS1094) " + "Failed to execute Distiller using command line: " + procexec
-                g_Log.AddEvent(MascotLog.eEventLevel.ERRORLEVEL, uID, task_label, my_data_file, strErrMsg)
+                g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, strErrMsg)
                 Return bRet
             End If
 
@@ -785,7 +785,7 @@ DistillNotOK:
 
         Catch ex As Exception
             Dim strErrMsg As String = "(MDS1082) " & ex.Message
-            g_Log.AddEvent(MascotLog.eEventLevel.ERRORLEVEL, uID, task_label, my_data_file, strErrMsg)
+            g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, strErrMsg)
         End Try
 
         Return bRet
@@ -808,7 +808,7 @@ DistillNotOK:
             my_job_quanting = False
             CloseQuantHandles()
             If Not just_import Then
-                g_Log.AddEvent(MascotLog.eEventLevel.WARNINGLEVEL, uID, task_label, my_data_file, "Mascot Distiller quantitation still in progress")
+                g_Log.AddEvent(MascotLog.eEventLevel.eWarning, uID, task_label, my_data_file, "Mascot Distiller quantitation still in progress")
             End If
             PleasePause = False
             PauseTask()
@@ -823,7 +823,7 @@ DistillNotOK:
 
             If m_QuantProc.ExitCode = 0 Then
                 If Not just_import Then
-                    g_Log.AddEvent(MascotLog.eEventLevel.INFORMATIONLEVEL, uID, task_label, my_data_file, "End Mascot Distiller quantitation")
+                    g_Log.AddEvent(MascotLog.eEventLevel.eInformation, uID, task_label, my_data_file, "End Mascot Distiller quantitation")
                     ' The export and upload run only after a successful quantitation, not after an
                     ' import only, and block this poll until the export process exits.
                     If insight_integration > 0 And isInsightEnabled(task_mascot_url, False) Then
@@ -838,19 +838,19 @@ DistillNotOK:
                         Using objReader As TextReader = New StreamReader(String.Format("{0}.import.err", rover_path))
                             sErrorMsg = objReader.ReadLine()
                         End Using
-                        g_Log.AddEvent(MascotLog.eEventLevel.ERRORLEVEL, uID, task_label, my_data_file, "(MDS1127) Mascot Distiller search import error: " & sErrorMsg)
+                        g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, "(MDS1127) Mascot Distiller search import error: " & sErrorMsg)
                     End If
                 Else
                     If File.Exists(rover_path & ".quant.err") Then
                         Using objReader As TextReader = New StreamReader(String.Format("{0}.quant.err", rover_path))
                             sErrorMsg = objReader.ReadLine()
                         End Using
-                        g_Log.AddEvent(MascotLog.eEventLevel.ERRORLEVEL, uID, task_label, my_data_file, "(MDS1128) Mascot Distiller quantitation error: " & sErrorMsg)
+                        g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, "(MDS1128) Mascot Distiller quantitation error: " & sErrorMsg)
                     End If
                 End If
                 If sErrorMsg = "" Then
                     ' This is unlikely but log file just in case.
-                    g_Log.AddEvent(MascotLog.eEventLevel.ERRORLEVEL, uID, task_label, my_data_file, "(MDS1129) Mascot Distiller exited with code " & m_QuantProc.ExitCode & " but no error message.")
+                    g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, "(MDS1129) Mascot Distiller exited with code " & m_QuantProc.ExitCode & " but no error message.")
                 End If
             End If
 
@@ -868,7 +868,7 @@ DistillNotOK:
 
 bad:
         sErrorMsg = "(MDS1083) " & Err.Number & ": " & Err.Description
-        g_Log.AddEvent(MascotLog.eEventLevel.ERRORLEVEL, uID, task_label, my_data_file, sErrorMsg)
+        g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, sErrorMsg)
 
         ' Quantitation complete so remove the flag from the job
         my_job_quanting = False
@@ -887,7 +887,7 @@ bad:
 
         If Not File.Exists(rover_path) Then
             Dim strErrMsg As String = "(MDS1130) Mascot Distiller project file not found: " & rover_path
-            g_Log.AddEvent(MascotLog.eEventLevel.ERRORLEVEL, uID, task_label, my_data_file, strErrMsg)
+            g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, strErrMsg)
             Exit Sub
         End If
 
@@ -915,15 +915,15 @@ bad:
             ExportProc.Close()
         Catch ex As Exception
             Dim strErrMsg As String = "(MDS1095) " + "Exception trying to export Distiller quantitation results: " & ex.Message
-            g_Log.AddEvent(MascotLog.eEventLevel.ERRORLEVEL, uID, task_label, my_data_file, strErrMsg)
+            g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, strErrMsg)
             Exit Sub
         End Try
         If ExportProc Is Nothing Then
             Dim strErrMsg As String = "(MDS1096) " + "Failed to export Distiller quantitation results. See " & rover_path & ".export.err for details."
-            g_Log.AddEvent(MascotLog.eEventLevel.ERRORLEVEL, uID, task_label, my_data_file, strErrMsg)
+            g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, strErrMsg)
             Exit Sub
         End If
-        g_Log.AddEvent(MascotLog.eEventLevel.INFORMATIONLEVEL, uID, task_label, my_data_file, "Mascot Distiller quantitation results exported to XML")
+        g_Log.AddEvent(MascotLog.eEventLevel.eInformation, uID, task_label, my_data_file, "Mascot Distiller quantitation results exported to XML")
 
         DistillerQuantitateUpload()
     End Sub
@@ -938,12 +938,12 @@ bad:
         If File.Exists(rover_path & ".quant.xml") Then
             If New FileInfo(rover_path & ".quant.xml").Length = 0 Then
                 strErrMsg = "(MDS1131) Mascot Distiller quantitation XML file is empty: " & rover_path & ".quant.xml"
-                g_Log.AddEvent(MascotLog.eEventLevel.ERRORLEVEL, uID, task_label, my_data_file, strErrMsg)
+                g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, strErrMsg)
                 Exit Sub
             End If
         Else
             strErrMsg = "(MDS1132) Mascot Distiller quantitation XML file not found: " & rover_path & ".quant.xml"
-            g_Log.AddEvent(MascotLog.eEventLevel.ERRORLEVEL, uID, task_label, my_data_file, strErrMsg)
+            g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, strErrMsg)
             Exit Sub
         End If
 
@@ -1022,22 +1022,22 @@ bad:
                     ' The server reports success by starting its reply with "success". Any other
                     ' reply is logged as a failure.
                     If raw_page.StartsWith("success") Then
-                        g_Log.AddEvent(MascotLog.eEventLevel.INFORMATIONLEVEL, uID, task_label, my_data_file, "Mascot Distiller quantitation results uploaded to Mascot Insight server")
+                        g_Log.AddEvent(MascotLog.eEventLevel.eInformation, uID, task_label, my_data_file, "Mascot Distiller quantitation results uploaded to Mascot Insight server")
                     Else
-                        g_Log.AddEvent(MascotLog.eEventLevel.ERRORLEVEL, uID, task_label, my_data_file, "(MDS1134) Failed to upload Mascot Distiller quantitation results to Mascot Insight server")
+                        g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, "(MDS1134) Failed to upload Mascot Distiller quantitation results to Mascot Insight server")
                     End If
 
                 Else
-                    g_Log.AddEvent(MascotLog.eEventLevel.ERRORLEVEL, uID, task_label, my_data_file, "(MDS1135) Failed to upload Mascot Distiller quantitation results to Mascot Insight server")
+                    g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, "(MDS1135) Failed to upload Mascot Distiller quantitation results to Mascot Insight server")
                 End If
 
                 response.Close()
             Catch ex As Exception
-                g_Log.AddEvent(MascotLog.eEventLevel.ERRORLEVEL, uID, task_label, my_data_file, "(MDS1097) Failed to upload Mascot Distiller quantitation results to Mascot Insight server")
+                g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, "(MDS1097) Failed to upload Mascot Distiller quantitation results to Mascot Insight server")
             End Try
 
         Else
-            g_Log.AddEvent(MascotLog.eEventLevel.ERRORLEVEL, uID, task_label, my_data_file, "(MDS1098) Failed to upload Mascot Distiller quantitation results to Mascot Insight server")
+            g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, "(MDS1098) Failed to upload Mascot Distiller quantitation results to Mascot Insight server")
         End If
 
     End Sub
@@ -1060,19 +1060,19 @@ bad:
         Try
             If Not File.Exists(rover_path) Then
                 Dim strErrMsg As String = "(MDS1136) Mascot Distiller project file not found: " & rover_path
-                g_Log.AddEvent(MascotLog.eEventLevel.ERRORLEVEL, uID, task_label, my_data_file, strErrMsg)
+                g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, strErrMsg)
                 Exit Function
             End If
 
             Try
                 objProjectManager.Session = objAM
             Catch ex As Exception
-                g_Log.AddEvent(MascotLog.eEventLevel.ERRORLEVEL, uID, task_label, my_data_file, "(MDS1099) " & ex.Message)
+                g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, "(MDS1099) " & ex.Message)
             End Try
             objProject = objProjectManager.Open(rover_path, mdroProjectOpenMode_e.mdroProjectAutoTryOpen)
             If Not Err.Number = 0 Then
                 Dim strErrMsg As String = "(MDS1137) " & Err.Number & " " & Err.Description & " when trying to open Mascot Distiller project file " & rover_path
-                g_Log.AddEvent(MascotLog.eEventLevel.ERRORLEVEL, uID, task_label, my_data_file, strErrMsg)
+                g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, strErrMsg)
                 Err.Clear()
                 Exit Function
             End If
@@ -1080,7 +1080,7 @@ bad:
             ' check project type.
             If Not objProject.ControllerId = mdroProjectCtlrId_e.mdroProjectCtlrIdDaemon Then
                 Dim strErrMsg As String = "(MDS1138) Mascot Daemon is not the owner of Mascot Distiller project file " & rover_path
-                g_Log.AddEvent(MascotLog.eEventLevel.ERRORLEVEL, uID, task_label, my_data_file, strErrMsg)
+                g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, strErrMsg)
                 objProject.Close()
                 Exit Function
             End If
@@ -1119,7 +1119,7 @@ bad:
             objIOStream.Close()
             If Not Err.Number = 0 Then
                 Dim strErrMsg As String = "(MDS1139) " & Err.Number & " " & Err.Description & " when trying to add status to Mascot Distiller project file " & rover_path
-                g_Log.AddEvent(MascotLog.eEventLevel.ERRORLEVEL, uID, task_label, my_data_file, strErrMsg)
+                g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, strErrMsg)
                 objProject.Close()
                 Exit Function
             End If
@@ -1130,11 +1130,11 @@ bad:
                 objProject.Save()
                 If Not Err.Number = 0 Then
                     Dim strErrMsg As String = "(MDS1140) " & Err.Number & " " & Err.Description & " when trying to save Mascot Distiller project file " & rover_path
-                    g_Log.AddEvent(MascotLog.eEventLevel.ERRORLEVEL, uID, task_label, my_data_file, strErrMsg)
+                    g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, strErrMsg)
                 End If
             Catch ex As Exception
                 Dim strErrMsg As String = "(MDS1180) " & ex.Message & " when trying to save Mascot Distiller project file " & rover_path
-                g_Log.AddEvent(MascotLog.eEventLevel.ERRORLEVEL, uID, task_label, my_data_file, strErrMsg)
+                g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, strErrMsg)
             End Try
             objProject.Close()
 
@@ -1145,7 +1145,7 @@ bad:
 
         Catch ex As Exception
             Dim sErr As String = "(MDS1077) " & ex.Message
-            g_Log.AddEvent(MascotLog.eEventLevel.ERRORLEVEL, uID, task_label, my_data_file, sErr)
+            g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, sErr)
         End Try
     End Function
 

@@ -19,7 +19,7 @@ Partial Friend Class clsJob
         ' A pause request is checked before the exit state, so even an import that has already
         ' finished is abandoned.
         If PleasePause Then
-            g_Log.AddEvent(MascotLog.eEventLevel.INFO_MSG, uID, task_label, my_data_file, "Import abandoned", False)
+            g_Log.AddEvent(MascotLog.eEventLevel.eInformation, uID, task_label, my_data_file, "Import abandoned", False)
             PleasePause = False
             PauseTask()
             my_job_import_generic = False
@@ -85,13 +85,13 @@ Partial Friend Class clsJob
                         Return AbandonGeneric()
                     End If
                 Else
-                    g_Log.AddEvent(MascotLog.eEventLevel.WARNING_MSG, uID, task_label, my_data_file, "(MDS1163) Zero length output from " & Me.import_filter_description, False)
+                    g_Log.AddEvent(MascotLog.eEventLevel.eWarning, uID, task_label, my_data_file, "(MDS1163) Zero length output from " & Me.import_filter_description, False)
                 End If
             Else
-                g_Log.AddEvent(MascotLog.eEventLevel.WARNING_MSG, uID, task_label, my_data_file, "(MDS1164) No output from " & Me.import_filter_description, False)
+                g_Log.AddEvent(MascotLog.eEventLevel.eWarning, uID, task_label, my_data_file, "(MDS1164) No output from " & Me.import_filter_description, False)
             End If
         Else
-            g_Log.AddEvent(MascotLog.eEventLevel.WARNING_MSG, uID, task_label, my_data_file, "(MDS1165) " & Me.import_filter_description & " exited without error message, presume crashed", False)
+            g_Log.AddEvent(MascotLog.eEventLevel.eWarning, uID, task_label, my_data_file, "(MDS1165) " & Me.import_filter_description & " exited without error message, presume crashed", False)
         End If
 
         If Me.upload_path = "" Then
@@ -107,7 +107,7 @@ Partial Friend Class clsJob
             Return False
         End If
 
-        g_Log.AddEvent(MascotLog.eEventLevel.INFO, uID, task_label, my_data_file, "End processing with " & Me.import_filter_description, False)
+        g_Log.AddEvent(MascotLog.eEventLevel.eInformation, uID, task_label, my_data_file, "End processing with " & Me.import_filter_description, False)
         Return True
 
     End Function
@@ -127,7 +127,7 @@ Partial Friend Class clsJob
         Dim intIndex As Short
         ' Only PMF searches are filtered; any other search type returns sData as passed.
         If UCase(Me.GetSearchParameterValue("SEARCH", sData)) = "PMF" Then
-            g_Log.AddEvent(MascotLog.eEventLevel.INFO, uID, task_label, my_data_file, "Filtering out stop masses", False)
+            g_Log.AddEvent(MascotLog.eEventLevel.eInformation, uID, task_label, my_data_file, "Filtering out stop masses", False)
             ' Selects the column of the stop mass file: 0 for monoisotopic, 1 for any other mass
             ' type.
             If UCase(Me.GetSearchParameterValue("MASS", sData)) = "MONOISOTOPIC" Then
@@ -218,7 +218,7 @@ Partial Friend Class clsJob
 FilterOutStopMasses_Err:
         Dim strErrMessage As String
         strErrMessage = "(MDS1039) " & Err.Number & ": " & Err.Description
-        g_Log.AddEvent(MascotLog.eEventLevel.WARNING_MSG, uID, task_label, my_data_file, strErrMessage, False)
+        g_Log.AddEvent(MascotLog.eEventLevel.eWarning, uID, task_label, my_data_file, strErrMessage, False)
     End Sub
 
     '------------------------------------------------------------------------------------
@@ -292,7 +292,7 @@ FilterOutStopMasses_Err:
 GetSearchParameterValue_Err:
         Dim strErrMessage As String
         strErrMessage = "(MDS1040) " & Err.Number & ": " & Err.Description
-        g_Log.AddEvent(MascotLog.eEventLevel.WARNING_MSG, uID, task_label, " ", strErrMessage, False)
+        g_Log.AddEvent(MascotLog.eEventLevel.eWarning, uID, task_label, " ", strErrMessage, False)
         Exit Function
     End Function
 
@@ -359,7 +359,7 @@ GetSearchParameterValue_Err:
 FindFileError:
         Dim strErrMessage As String
         strErrMessage = "(MDS1058) " & Err.Number & ": " & Err.Description
-        g_Log.AddEvent(MascotLog.eEventLevel.WARNING_MSG, uID, task_label, " ", strErrMessage, False)
+        g_Log.AddEvent(MascotLog.eEventLevel.eWarning, uID, task_label, " ", strErrMessage, False)
         FindFile = i
         Exit Function
 
@@ -435,7 +435,7 @@ DataFileIsFolderExit:
         Dim sMsg As String
 
         my_job_searching = False
-        g_Log.AddEvent(MascotLog.eEventLevel.WARNING_MSG, uID, task_label, my_data_file, "(MDS1166) Abandoning search", False)
+        g_Log.AddEvent(MascotLog.eEventLevel.eWarning, uID, task_label, my_data_file, "(MDS1166) Abandoning search", False)
         m_CurrentFile.next_action = #1/1/2001 1:01:01 AM#
         ' If the row cannot be stored, the method returns without pausing.
         If Not TryToUpdate(Me.m_Filelist) Then
@@ -452,7 +452,7 @@ DataFileIsFolderExit:
 
 AbandonSearchError:
         sMsg = "(MDS1065) " & Err.Number & ": " & Err.Description
-        g_Log.AddEvent(MascotLog.eEventLevel.WARNING_MSG, uID, task_label, my_data_file, sMsg, False)
+        g_Log.AddEvent(MascotLog.eEventLevel.eWarning, uID, task_label, my_data_file, sMsg, False)
         Resume AbandonSearchCleanup
 
 ' After an error the task is paused whether or not a pause was requested.
@@ -496,7 +496,7 @@ AbandonSearchCleanup:
                 i = Me.FindFile(filename, "*", blnResultFolders, blnResultFiles, True, False)
                 size_test = TruncateLong(GetFolderSize(filename, True))
             Catch ex As Exception
-                g_Log.AddEvent(MascotLog.eEventLevel.WARNING_MSG, uID, task_label, filename, "(MDS1178) " & ex.Message, False)
+                g_Log.AddEvent(MascotLog.eEventLevel.eWarning, uID, task_label, filename, "(MDS1178) " & ex.Message, False)
                 Exit Function
             End Try
         ElseIf File.Exists(filename) = True Then
@@ -520,7 +520,7 @@ AbandonSearchCleanup:
             GoTo LoopExit
         Catch ex As Exception
             sMessage = "(MDS1066) " & ex.Message
-            g_Log.AddEvent(MascotLog.eEventLevel.WARNING_MSG, uID, task_label, filename, sMessage, False)
+            g_Log.AddEvent(MascotLog.eEventLevel.eWarning, uID, task_label, filename, sMessage, False)
             Return -size_test
         End Try
 LoopExit:
@@ -608,7 +608,7 @@ LoopExit:
 bytes2getError:
         Dim strMsg As String
         strMsg = "(MDS1073) " & Err.Number & ": " & Err.Description
-        g_Log.AddEvent(MascotLog.eEventLevel.WARNING_MSG, uID, task_label, my_data_file, strMsg, False)
+        g_Log.AddEvent(MascotLog.eEventLevel.eWarning, uID, task_label, my_data_file, strMsg, False)
         Resume bytes2getCleanup
 
 bytes2getCleanup:

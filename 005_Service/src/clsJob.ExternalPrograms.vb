@@ -231,7 +231,7 @@ Partial Friend Class clsJob
 ExternalProcess_Err:
         ' Errors are logged as fatal with code MDS1036, together with the runtime error number.
         Dim Description As String = "(MDS1036) " & Err.Number & ": " & Err.Description
-        g_Log.AddEvent(MascotLog.eEventLevel.FatalError, uID, task_label, my_data_file, Description, False)
+        g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, Description, False)
         Return ExternalProcess
 
 
@@ -301,35 +301,35 @@ ExternalProcess_Err:
                 ' UCase makes the comparison case-insensitive against the upper-case literal.
                 If UCase(GetSearchParameterValue("FORMAT", "")) <> "MZML (.MZML)" Then
                     Dim sDescription = "Peak list format in search parameters appears to be incorrect"
-                    g_Log.AddEvent(MascotLog.eEventLevel.RunWarning, uID, task_label, my_data_file, sDescription, False)
+                    g_Log.AddEvent(MascotLog.eEventLevel.eWarning, uID, task_label, my_data_file, sDescription, False)
                 End If
             Case "mzData"
                 import_filter_output_extension = "xml"
                 sFormat = "FORMAT=mzData (.XML)"
                 If UCase(GetSearchParameterValue("FORMAT", "")) <> "MZDATA (.XML)" Then
                     Dim sDescription = "Peak list format in search parameters appears to be incorrect"
-                    g_Log.AddEvent(MascotLog.eEventLevel.RunWarning, uID, task_label, my_data_file, sDescription, False)
+                    g_Log.AddEvent(MascotLog.eEventLevel.eWarning, uID, task_label, my_data_file, sDescription, False)
                 End If
             Case "DTA"
                 import_filter_output_extension = "dta"
                 sFormat = "FORMAT=Sequest (.DTA)"
                 If UCase(GetSearchParameterValue("FORMAT", "")) <> "SEQUEST (.DTA)" Then
                     Dim sDescription = "Peak list format in search parameters appears to be incorrect"
-                    g_Log.AddEvent(MascotLog.eEventLevel.RunWarning, uID, task_label, my_data_file, sDescription, False)
+                    g_Log.AddEvent(MascotLog.eEventLevel.eWarning, uID, task_label, my_data_file, sDescription, False)
                 End If
             Case "PKL"
                 import_filter_output_extension = "pkl"
                 sFormat = "FORMAT=Micromass (.PKL)"
                 If UCase(GetSearchParameterValue("FORMAT", "")) <> "MICROMASS (.PKL)" Then
                     Dim sDescription = "Peak list format in search parameters appears to be incorrect"
-                    g_Log.AddEvent(MascotLog.eEventLevel.RunWarning, uID, task_label, my_data_file, sDescription, False)
+                    g_Log.AddEvent(MascotLog.eEventLevel.eWarning, uID, task_label, my_data_file, sDescription, False)
                 End If
             Case Else
                 import_filter_output_extension = "mgf"
                 sFormat = "FORMAT=Mascot generic"
                 If UCase(GetSearchParameterValue("FORMAT", "")) <> "MASCOT GENERIC" Then
                     Dim sDescription = "Peak list format in search parameters appears to be incorrect"
-                    g_Log.AddEvent(MascotLog.eEventLevel.RunWarning, uID, task_label, my_data_file, sDescription, False)
+                    g_Log.AddEvent(MascotLog.eEventLevel.eWarning, uID, task_label, my_data_file, sDescription, False)
                 End If
 
         End Select
@@ -411,7 +411,7 @@ ExternalProcess_Err:
         If File.Exists(MungFilePath(my_data_path, import_filter_output_extension)) Then
             'If we get here then the file already exists... give the warning and continue
             Dim sDescription = "Output file already exists (" & MungFilePath(my_data_path, import_filter_output_extension) & ") and will be over-written"
-            g_Log.AddEvent(MascotLog.eEventLevel.RunWarning, uID, task_label, my_data_file, sDescription, False)
+            g_Log.AddEvent(MascotLog.eEventLevel.eWarning, uID, task_label, my_data_file, sDescription, False)
         End If
 
         Dim myMsg As String
@@ -428,9 +428,9 @@ ExternalProcess_Err:
             End If
 
             Dim nodestring As String = nodes.ToString()
-            g_Log.AddEvent(MascotLog.eEventLevel.Status, uID, task_label, my_data_file, "Begin " & import_filter_description & " processing", False)
+            g_Log.AddEvent(MascotLog.eEventLevel.eInformation, uID, task_label, my_data_file, "Begin " & import_filter_description & " processing", False)
 
-            g_Log.AddEvent(MascotLog.eEventLevel.Status, uID, task_label, my_data_file, "Command line: " & import_filter_path & nodestring, False)
+            g_Log.AddEvent(MascotLog.eEventLevel.eInformation, uID, task_label, my_data_file, "Command line: " & import_filter_path & nodestring, False)
             m_GenericProc = New Process
             m_GenericProc.StartInfo.FileName = import_filter_path
             m_GenericProc.StartInfo.WindowStyle = ProcessWindowStyle.Hidden
@@ -449,7 +449,7 @@ ExternalProcess_Err:
             Try
                 m_GenericProc.Start()
             Catch exProc As Exception
-                g_Log.AddEvent(MascotLog.eEventLevel.FatalError, uID, task_label, my_data_file, "(MDS1103) Failed to execute " & import_filter_description & ": " & exProc.Message, False)
+                g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, "(MDS1103) Failed to execute " & import_filter_description & ": " & exProc.Message, False)
                 Return bRet
             End Try
 
@@ -458,7 +458,7 @@ ExternalProcess_Err:
                 ' Reading Id throws if no process was actually associated by Start.
                 iProcId = m_GenericProc.Id
             Catch exid As Exception
-                g_Log.AddEvent(MascotLog.eEventLevel.FatalError, uID, task_label, my_data_file, "(MDS1104) Failed to launch " & import_filter_description, False)
+                g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, "(MDS1104) Failed to launch " & import_filter_description, False)
                 Return bRet
             End Try
 
@@ -475,7 +475,7 @@ ExternalProcess_Err:
             bRet = True
         Catch ex As Exception
             myMsg = "(MDS1037) " & ex.Message
-            g_Log.AddEvent(MascotLog.eEventLevel.FatalError, uID, task_label, my_data_file, myMsg, False)
+            g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, myMsg, False)
         End Try
         Return bRet
     End Function

@@ -107,7 +107,7 @@ Partial Class clsJob
                                 Case "Micromass (.PKL)"
                                     reformatPKL(InputFilename, StreamWriterHandle)
                                 Case Else
-                                    g_Log.AddEvent(MascotLog.eEventLevel.Error, uID, task_label, "",
+                                    g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, "",
                                         "(MDS1182) File format cannot be merged in Daemon: " & InputFormat, False)
                                     ' An unsupported format stops the whole merge with False.
                                     ' Whatever was already written stays in the output file.
@@ -156,7 +156,7 @@ Partial Class clsJob
         Return result
 
 MergeDataFiles_Err:
-        g_Log.AddEvent(MascotLog.eEventLevel.Error, uID, task_label, "", "(MDS1189) " & Err.Number & ": " & Err.Description, False)
+        g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, "", "(MDS1189) " & Err.Number & ": " & Err.Description, False)
         Return result
     End Function
 
@@ -472,7 +472,7 @@ MergeDataFiles_Err:
                 Else
                     EventString = "Unable to login to Mascot Server (" & sURL & "): " & ErrorString
                 End If
-                g_Log.AddEvent(MascotLog.eEventLevel.Error, uID, task_label, " ", "(MDS1169) " & EventString, False)
+                g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, " ", "(MDS1169) " & EventString, False)
             End If
             Return False
         End If
@@ -480,7 +480,7 @@ MergeDataFiles_Err:
 
 ' The exception is logged, but the call still returns True.
 FunctionFail: EventString = "(MDS1078) " & Err.Number & ": " & Err.Description
-        g_Log.AddEvent(MascotLog.eEventLevel.Error, uID, task_label, " ", EventString, False)
+        g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, " ", EventString, False)
         Return True
 
     End Function
@@ -550,7 +550,7 @@ FunctionFail: EventString = "(MDS1078) " & Err.Number & ": " & Err.Description
 
 FunctionFail:
         EventString = "(MDS1079) " & Err.Number & ": " & Err.Description
-        g_Log.AddEvent(MascotLog.eEventLevel.Error, uID, task_label, " ", EventString, False)
+        g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, " ", EventString, False)
         Exit Function
 
     End Function
@@ -608,7 +608,7 @@ FunctionFail:
         Return False
 
 loginFail: EventString = "(MDS1080) " & Err.Number & ": " & Err.Description
-        g_Log.AddEvent(MascotLog.eEventLevel.Error, uID, task_label, " ", EventString, False)
+        g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, " ", EventString, False)
         Return False
     End Function
 

@@ -38,7 +38,7 @@ Partial Friend Class clsJob
         Exit Sub
 
 L0:
-        g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.Error, uID, task_label, " ", "(MDS1028) " & Err.Number & ": " & Err.Description, False)
+        g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.eError, uID, task_label, " ", "(MDS1028) " & Err.Number & ": " & Err.Description, False)
 
     End Sub
 
@@ -156,7 +156,7 @@ L0:
                                 Try
                                     .file_size = TruncateLong(GetFolderSize(data_file, False))
                                 Catch ex As Exception
-                                    g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.Warning, uID, task_label, " ", ex.Message, False)
+                                    g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.eWarning, uID, task_label, " ", ex.Message, False)
                                     ' -1 can never equal a positive size from Verify4Monitor, so
                                     ' this row is not ready until a later pass records a real
                                     ' size.
@@ -205,7 +205,7 @@ L0:
                             Try
                                 .file_size = TruncateLong(GetFolderSize(data_file, False))
                             Catch ex As Exception
-                                g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.Warning, uID, task_label, " ", ex.Message, False)
+                                g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.eWarning, uID, task_label, " ", ex.Message, False)
                                 .file_size = -1
                             End Try
                         Else
@@ -345,7 +345,7 @@ finished:
                     next_class_action = m_CurrentFile.next_action
                     Exit For
                 Else
-                    g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.Error, uID, task_label, " ", "(MDS1156) " & m_CurrentFile.file_name & " does not exist", False)
+                    g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.eError, uID, task_label, " ", "(MDS1156) " & m_CurrentFile.file_name & " does not exist", False)
                     ' The old file_status=0 case from MonitorPrep, just bump it to the back of the queue.
                     m_CurrentFile.next_action = #1/1/2001 1:01:01 AM#
                     If Not TryToUpdate(m_Filelist) Then
@@ -366,7 +366,7 @@ L1:
         Exit Function
 
 L0:
-        g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.Error, uID, task_label, " ", "(MDS1030) " & Err.Number & ": " & Err.Description, False)
+        g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.eError, uID, task_label, " ", "(MDS1030) " & Err.Number & ": " & Err.Description, False)
         next_class_action = DateTime.FromOADate(Now.ToOADate + (follower_action_delay / 3600 / 24))
 
     End Function
@@ -406,7 +406,7 @@ L0:
                     next_class_action = m_CurrentFile.next_action
                     Exit For
                 Else
-                    g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.Error, uID, task_label, " ", "(MDS1157) " & m_CurrentFile.file_name & " does not exist or is empty", False)
+                    g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.eError, uID, task_label, " ", "(MDS1157) " & m_CurrentFile.file_name & " does not exist or is empty", False)
                     ' The old file_status=0 case from MonitorPrep, just bump it to the back of the queue.
                     m_CurrentFile.next_action = #1/1/2001 1:01:01 AM#
                     If Not TryToUpdate(m_Filelist) Then
@@ -422,7 +422,7 @@ L1:
         Exit Function
 
 L0:
-        g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.Error, uID, task_label, " ", "(MDS1031) " & Err.Number & ": " & Err.Description, False)
+        g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.eError, uID, task_label, " ", "(MDS1031) " & Err.Number & ": " & Err.Description, False)
         BatchPrep = do_batch
 
     End Function
@@ -491,7 +491,7 @@ L0:
         Exit Sub
 
 L0:
-        g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.Error, uID, task_label, my_data_file, "(MDS1033) " & Err.Number & ": " & Err.Description, False)
+        g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.eError, uID, task_label, my_data_file, "(MDS1033) " & Err.Number & ": " & Err.Description, False)
     End Sub
 
     Protected Function SlurpCompleteFile(ByRef infile As String) As String
@@ -516,7 +516,7 @@ L0:
         Return str
 
 L0:
-        g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.Error, uID, task_label, my_data_file, "(MDS1068) " & Err.Number & ": " & Err.Description, False)
+        g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.eError, uID, task_label, my_data_file, "(MDS1068) " & Err.Number & ": " & Err.Description, False)
         ' Resume clears the error state before the cleanup, which closes the file only if it was
         ' opened.
         Resume L1

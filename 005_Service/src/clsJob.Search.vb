@@ -159,7 +159,7 @@ Partial Class clsJob
             strMimeProto = line1.ToString()
         Catch ex As Exception
             strMsg = "(MDS1015) " & ex.Message
-            g_Log.AddEvent(MascotLog.eEventLevel.MDSevError, uID, task_label, " ", strMsg)
+            g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, " ", strMsg)
         End Try
 
     End Sub
@@ -209,10 +209,10 @@ Partial Class clsJob
         Select Case LCase(strStatus)
             Case "problem"
                 ' Logged on every poll with no change of state.
-                g_Log.AddEvent(MascotLog.eEventLevel.MDSevError, uID, task_label, my_data_file, "(MDS1148) " & rest)
+                g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, "(MDS1148) " & rest)
                 Exit Sub
             Case "unknown_id"
-                g_Log.AddEvent(MascotLog.eEventLevel.MDSevError, uID, task_label, my_data_file, "(MDS1149) Invalid task ID")
+                g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, "(MDS1149) Invalid task ID")
                 If System.IO.File.Exists(rover_path) And import_filter = "Mascot Distiller" Then
                     StatusInfo.StatusMsg = "Invalid task ID"
                     UpdateDistillerSearchStatus(StatusInfo)
@@ -222,7 +222,7 @@ Partial Class clsJob
             Case "id_assigned"
                 ' 4 / 24 of a day is 4 hours since submission.
                 If Date.FromOADate(Now.ToOADate - my_job_submitted.ToOADate) > Date.FromOADate(4 / 24) Then
-                    g_Log.AddEvent(MascotLog.eEventLevel.MDSevError, uID, task_label, my_data_file, "(MDS1150) Failed to reach queued or running status after 4 hours")
+                    g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, "(MDS1150) Failed to reach queued or running status after 4 hours")
                     If System.IO.File.Exists(rover_path) And import_filter = "Mascot Distiller" Then
                         StatusInfo.StatusMsg = "Failed to reach queued or running status after 4 hours"
                         UpdateDistillerSearchStatus(StatusInfo)
@@ -254,18 +254,18 @@ Partial Class clsJob
                     End If
                 End If
 
-                g_Log.AddEvent(MascotLog.eEventLevel.MDSevInformational, uID, task_label, my_data_file, "Search completed")
+                g_Log.AddEvent(MascotLog.eEventLevel.eInformation, uID, task_label, my_data_file, "Search completed")
                 FollowUp(0)
                 Exit Sub
             Case "error"
-                g_Log.AddEvent(MascotLog.eEventLevel.MDSevWarning, uID, task_label, my_data_file, "Search completed (with error)")
+                g_Log.AddEvent(MascotLog.eEventLevel.eWarning, uID, task_label, my_data_file, "Search completed (with error)")
                 ' A missing or non-numeric code after "error=" raises an error. It is logged as
                 ' MDS1016 and FollowUp is not called, so the same status is met again on the next
                 ' poll.
                 FollowUp(CShort(rest))
                 Exit Sub
             Case "searchcontrol-error"
-                g_Log.AddEvent(MascotLog.eEventLevel.MDSevError, uID, task_label, my_data_file, "(MDS1151) Error return from ms-searchcontrol.exe: " & rest)
+                g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, "(MDS1151) Error return from ms-searchcontrol.exe: " & rest)
                 Exit Sub
             Case Else
         End Select
@@ -273,7 +273,7 @@ Partial Class clsJob
 
 Err_SearchRunning:
         strMsg = "(MDS1016) " & Err.Number & ": " & Err.Description
-        g_Log.AddEvent(MascotLog.eEventLevel.MDSevError, uID, task_label, my_data_file, strMsg)
+        g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, strMsg)
         ' Resumes at a label that turns error handling off before leaving.
         Resume Exit_SearchRunning
 Exit_SearchRunning:
@@ -315,7 +315,7 @@ Exit_SearchRunning:
         End If
         If Not GetHttpDocWithLogin(task_mascot_url, strLine, strResults) Then
             strLine = "(MDS1185) Possible timeout waiting for result summary. Will try again in 1 hour."
-            g_Log.AddEvent(MascotLog.eEventLevel.MDSevWarning, uID, task_label, my_data_file, strLine)
+            g_Log.AddEvent(MascotLog.eEventLevel.eWarning, uID, task_label, my_data_file, strLine)
             Exit Function
         End If
         Dim delim As String
@@ -373,7 +373,7 @@ Exit_SearchRunning:
             ' Neither terminator was seen, so the response is treated as truncated.
             If Not ParseResult Then
                 strLine = "(MDS1179) Possible timeout waiting for result summary. Will try again in 1 hour."
-                g_Log.AddEvent(MascotLog.eEventLevel.MDSevWarning, uID, task_label, my_data_file, strLine)
+                g_Log.AddEvent(MascotLog.eEventLevel.eWarning, uID, task_label, my_data_file, strLine)
                 Exit Function
             End If
             ' For full results, selectpeptides is read only from the last line that contains "=",
@@ -434,7 +434,7 @@ Exit_SearchRunning:
         Exit Function
 
 Failed_ParseResult:
-        g_Log.AddEvent(MascotLog.eEventLevel.MDSevError, uID, task_label, my_data_file, "(MDS1152) Failed to parse response from ms-searchcontrol.exe: last 250 characters are in result description field")
+        g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, "(MDS1152) Failed to parse response from ms-searchcontrol.exe: last 250 characters are in result description field")
         strFileName = " "
         strDatabase = " "
         strAccession = "<error>"
@@ -445,7 +445,7 @@ Failed_ParseResult:
 
 Err_ParseResult:
         strLine = "(MDS1018) " & Err.Number & ": " & Err.Description
-        g_Log.AddEvent(MascotLog.eEventLevel.MDSevError, uID, task_label, my_data_file, strLine)
+        g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, strLine)
         Return True
     End Function
 
@@ -485,7 +485,7 @@ Err_ParseResult:
 
 Err_HangOnStatus:
         strMsg = "(MDS1019) " & Err.Number & ": " & Err.Description
-        g_Log.AddEvent(MascotLog.eEventLevel.MDSevError, uID, task_label, my_data_file, strMsg)
+        g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, strMsg)
 
     End Sub
 End Class

@@ -145,7 +145,7 @@ Partial Class clsJob
         Exit Sub
 
 L0:     strT = "(MDS1034) " & Err.Number & ": " & Err.Description
-        g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.evError, uID, task_label, my_data_file, strT)
+        g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.eError, uID, task_label, my_data_file, strT)
     End Sub
 
     Protected Sub SubmitSearch()
@@ -174,7 +174,7 @@ L0:     strT = "(MDS1034) " & Err.Number & ": " & Err.Description
         ' PleasePause is cleared before PauseTask so the task is left paused after this error.
         If strMime = "" Or isDataFile = True Then
             strT = "(MDS1158) No data to upload"
-            g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.evError, uID, task_label, my_data_file, strT)
+            g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.eError, uID, task_label, my_data_file, strT)
             my_job_searching = False
             PleasePause = False
             PauseTask()
@@ -247,7 +247,7 @@ L0:     strT = "(MDS1034) " & Err.Number & ": " & Err.Description
                 ' submission without pausing the task.
                 Select Case LCase(key)
                     Case "problem"
-                        g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.evError, uID, task_label, my_data_file, "(MDS1159) " & value)
+                        g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.eError, uID, task_label, my_data_file, "(MDS1159) " & value)
                         Exit Sub
                     Case "taskid"
                         'Get the id from the response
@@ -255,7 +255,7 @@ L0:     strT = "(MDS1034) " & Err.Number & ": " & Err.Description
                     Case "actionstring"
                         actionString = value
                     Case "searchcontrol-error"
-                        g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.evError, uID, task_label, my_data_file, "(MDS1160) Error return from ms-searchcontrol.exe: " & value)
+                        g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.eError, uID, task_label, my_data_file, "(MDS1160) Error return from ms-searchcontrol.exe: " & value)
                         Exit Sub
                 End Select
             Next
@@ -263,12 +263,12 @@ L0:     strT = "(MDS1034) " & Err.Number & ": " & Err.Description
 
         'Check the task ID is not empty and is a positive number - see Task3807
         If String.IsNullOrEmpty(mascot_task_id) OrElse mascot_task_id = "0" Then
-            g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.evError, uID, task_label, my_data_file, "(MDS1161) Invalid task ID from client.pl: " & mascot_task_id)
+            g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.eError, uID, task_label, my_data_file, "(MDS1161) Invalid task ID from client.pl: " & mascot_task_id)
             Exit Sub
         End If
 
         If actionString = "" Then
-            g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.evError, uID, task_label, my_data_file, "(MDS1162) No action string from client.pl")
+            g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.eError, uID, task_label, my_data_file, "(MDS1162) No action string from client.pl")
             Exit Sub
         End If
 
@@ -317,7 +317,7 @@ L0:     strT = "(MDS1034) " & Err.Number & ": " & Err.Description
             StatusInfo.SubmittedAt = Now.ToUniversalTime.ToString("yyyy-MM-dd'T'HH:mm:ssZ")
             UpdateDistillerSearchStatus(StatusInfo)
         End If
-        g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.evInfo, uID, task_label, my_data_file, "Search submitted")
+        g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.eInformation, uID, task_label, my_data_file, "Search submitted")
     End Sub
 
 
@@ -361,7 +361,7 @@ L0:     strT = "(MDS1034) " & Err.Number & ": " & Err.Description
             Console.WriteLine("Status from HEAD " & CType(response, HttpWebResponse).StatusDescription)
             response.Close()
         Catch ex As Exception
-            g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.evError, uID, task_label, my_data_file, "(MDS1100) " & ex.Message)
+            g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.eError, uID, task_label, my_data_file, "(MDS1100) " & ex.Message)
             Return False
         End Try
 
@@ -421,14 +421,14 @@ L0:     strT = "(MDS1034) " & Err.Number & ": " & Err.Description
             End Using
 
         Catch e1 As IO.IOException
-            g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.evError, uID, task_label, my_data_file, "(MDS1186) " & e1.Message)
+            g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.eError, uID, task_label, my_data_file, "(MDS1186) " & e1.Message)
             Return False
         Catch e As WebException
-            g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.evError, uID, task_label, my_data_file, "(MDS1101) " & e.Message)
+            g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.eError, uID, task_label, my_data_file, "(MDS1101) " & e.Message)
             Return False
         Catch e As Exception
-            g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.evError, uID, task_label, my_data_file, "(MDS1102) " & e.Message)
-            g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.evError, uID, task_label, my_data_file, "Is peak list size greater than web server upload limit?")
+            g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.eError, uID, task_label, my_data_file, "(MDS1102) " & e.Message)
+            g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.eError, uID, task_label, my_data_file, "Is peak list size greater than web server upload limit?")
             Return False
         End Try
 

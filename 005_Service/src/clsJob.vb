@@ -145,7 +145,7 @@ Partial Friend Class clsJob
         Exit Sub
 InitFail:
         ' Errors are only logged. The object is still created, possibly without a running timer.
-        g_Log.AddEvent(MascotLog.eEventLevel.Error, 0, " ", " ", "(MDS1012) " & Err.Number & ": " & Err.Description, False)
+        g_Log.AddEvent(MascotLog.eEventLevel.eError, 0, " ", " ", "(MDS1012) " & Err.Number & ": " & Err.Description, False)
     End Sub
 
     Public Sub StartTimer(ByVal dInterval As Double)
@@ -166,7 +166,7 @@ InitFail:
 
     Public Sub StartTimer()
         If m_Timer Is Nothing Then
-            Throw New MascotLib.MascotException(MascotLog.eEventLevel.Error, uID, task_label, " ", "Timer started without being initialised")
+            Throw New MascotLib.MascotException(MascotLog.eEventLevel.eError, uID, task_label, " ", "Timer started without being initialised")
         Else
             m_Timer.Start()
         End If
@@ -198,7 +198,7 @@ InitFail:
                 Take_Action()
             Catch ex As Exception
                 Dim ErrMessage As String = "(MDS1001) " & ex.Message
-                g_Log.AddEvent(MascotLog.eEventLevel.Error, uID, task_label, " ", ErrMessage, False)
+                g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, " ", ErrMessage, False)
             Finally
                 ' Both flags are released even when Take_Action throws. Otherwise this job, and
                 ' every other job's first pass, would stay blocked.
@@ -220,7 +220,7 @@ InitFail:
             Take_Action()
         Catch ex As Exception
             Dim ErrMessage As String = "(MDS1002) " & ex.Message
-            g_Log.AddEvent(MascotLog.eEventLevel.Error, uID, task_label, " ", ErrMessage, False)
+            g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, " ", ErrMessage, False)
         Finally
             ' Stopping and restarting resets the countdown, so the next tick comes a full interval
             ' after this pass ends. A timer stopped during Take_Action stays stopped.
@@ -244,9 +244,9 @@ InitFail:
         ' An empty sessionID means no login yet; everything below needs a session.
         If sessionID = "" Then
             If IsServerAlive(task_mascot_url) Then
-                g_Log.AddEvent(MascotLog.eEventLevel.Information, uID, task_label, " ", "Connected to Mascot server at " & task_mascot_url, False)
+                g_Log.AddEvent(MascotLog.eEventLevel.eInformation, uID, task_label, " ", "Connected to Mascot server at " & task_mascot_url, False)
             Else
-                g_Log.AddEvent(MascotLog.eEventLevel.Error, uID, task_label, " ", "(MDS1141) Mascot server at " & task_mascot_url & " is not functioning correctly.", False)
+                g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, " ", "(MDS1141) Mascot server at " & task_mascot_url & " is not functioning correctly.", False)
                 PauseTask()
                 Exit Sub
             End If
@@ -370,7 +370,7 @@ launch_search:
             If System.IO.File.Exists(rover_path) Then
                 StatusInfo.TaskId = mascot_task_id
             End If
-            g_Log.AddEvent(MascotLog.eEventLevel.Information, uID, task_label, my_data_file, "Search has already been submitted", False)
+            g_Log.AddEvent(MascotLog.eEventLevel.eInformation, uID, task_label, my_data_file, "Search has already been submitted", False)
             Exit Sub
         End If
 
@@ -404,7 +404,7 @@ launch_search:
                     End If
                 Case "Mascot Distiller"
                     If Not InitialiseDistiller() Then
-                        g_Log.AddEvent(MascotLog.eEventLevel.Information, uID, task_label, my_data_file, "Pausing task because of Distiller problem", False)
+                        g_Log.AddEvent(MascotLog.eEventLevel.eInformation, uID, task_label, my_data_file, "Pausing task because of Distiller problem", False)
                         PleasePause = False 'paranoia~15.12.03
                         PauseTask()
                         Exit Sub
@@ -415,7 +415,7 @@ launch_search:
                         ' Distiller entries.
                         m_CurrentFile.sample_number = CreateNewDistillerEntries()
                         If Not TryToUpdate(m_Filelist) Then
-                            g_Log.AddEvent(MascotLog.eEventLevel.Information, uID, task_label, my_data_file, "Pausing task because of a task database problem", False)
+                            g_Log.AddEvent(MascotLog.eEventLevel.eInformation, uID, task_label, my_data_file, "Pausing task because of a task database problem", False)
                             PleasePause = False 'paranoia~15.12.03
                             PauseTask()
                             Exit Sub
@@ -453,7 +453,7 @@ start_search:
             m_CurrentFile.next_action = #1/1/2001 1:01:01 AM#
             If Not TryToUpdate(m_Filelist) Then
                 merge_data_files = False 'Just in case
-                g_Log.AddEvent(MascotLog.eEventLevel.Information, uID, task_label, my_data_file, "Pausing task because of a task database problem", False)
+                g_Log.AddEvent(MascotLog.eEventLevel.eInformation, uID, task_label, my_data_file, "Pausing task because of a task database problem", False)
                 PleasePause = False 'paranoia~15.12.03
                 PauseTask()
             End If
@@ -477,15 +477,15 @@ start_search:
         End If
         If Not bHaveData Then
             If GetFieldOrDefault(m_CurrentFile.intermediate, "") <> "" Then
-                g_Log.AddEvent(MascotLog.eEventLevel.Error, uID, task_label, my_data_file, "(MDS1142) No queries selected for repeat search?", False)
+                g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, "(MDS1142) No queries selected for repeat search?", False)
             Else
                 Select Case import_filter
                     Case "--- None ---"
-                        g_Log.AddEvent(MascotLog.eEventLevel.Error, uID, task_label, my_data_file, "(MDS1143) Could not read data file, is it a text file?", False)
+                        g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, "(MDS1143) Could not read data file, is it a text file?", False)
                     Case "Mascot Distiller"
-                        g_Log.AddEvent(MascotLog.eEventLevel.Error, uID, task_label, my_data_file, "(MDS1144) No data from Mascot Distiller (check parameters)", False)
+                        g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, "(MDS1144) No data from Mascot Distiller (check parameters)", False)
                     Case Else
-                        g_Log.AddEvent(MascotLog.eEventLevel.Error, uID, task_label, my_data_file, "(MDS1145) No output from " & import_filter_description & " (check parameters)", False)
+                        g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, "(MDS1145) No output from " & import_filter_description & " (check parameters)", False)
                 End Select
             End If
             'deal with a previously undecodeable file
@@ -493,7 +493,7 @@ start_search:
             m_CurrentFile.next_action = #1/1/2001 1:01:01 AM# 'Don't repeat all this stuff again - to minimise server traffic
             ' If this write fails, the task pauses before next_class_action is pushed back.
             If Not TryToUpdate(m_Filelist) Then
-                g_Log.AddEvent(MascotLog.eEventLevel.Information, uID, task_label, my_data_file, "Pausing task because of a task database problem", False)
+                g_Log.AddEvent(MascotLog.eEventLevel.eInformation, uID, task_label, my_data_file, "Pausing task because of a task database problem", False)
                 PleasePause = False 'paranoia~15.12.03
                 PauseTask()
                 Exit Sub
@@ -533,7 +533,7 @@ start_search:
         Exit Sub
 
 ErrorHandler:
-        g_Log.AddEvent(MascotLog.eEventLevel.Error, uID, task_label, my_data_file, "(MDS1013) " & Err.Number & ": " & Err.Description, False)
+        g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, "(MDS1013) " & Err.Number & ": " & Err.Description, False)
 
     End Sub
 
@@ -573,7 +573,7 @@ ErrorHandler:
             MakeUpload()
         Else
             'Does not abort subsequent processing...
-            g_Log.AddEvent(MascotLog.eEventLevel.Error, uID, task_label, " ", "(MDS1146) Parameter set (" & parameter_set & ") not found", False)
+            g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, " ", "(MDS1146) Parameter set (" & parameter_set & ") not found", False)
             PauseTask()
             Return False
         End If
@@ -584,7 +584,7 @@ ErrorHandler:
 
         'It is illogical to do MIS of merged files
         If merge_data_files And UCase(GetSearchParameterValue("SEARCH", "")) <> "MIS" Then
-            g_Log.AddEvent(MascotLog.eEventLevel.Error, uID, task_label, " ", "(MDS1147) Data files can only be merged for MS/MS search", False)
+            g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, " ", "(MDS1147) Data files can only be merged for MS/MS search", False)
             PauseTask()
             Return False 'Pause the task so as not to destroy neet file structure.
         End If
@@ -608,7 +608,7 @@ ErrorHandler:
         Return True 'Housekeeping succeeded
         Catch
         ' Any failure is logged with MDS1014 here instead of being passed up to Take_Action.
-        g_Log.AddEvent(MascotLog.eEventLevel.Error, uID, task_label, " ", "(MDS1014) " & Err.Number & ": " & Err.Description, False)
+        g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, " ", "(MDS1014) " & Err.Number & ": " & Err.Description, False)
         End Try
 
     End Function
@@ -643,7 +643,7 @@ ErrorHandler:
                 End If
             Next
         End If
-        If Not bSilent Then g_Log.AddEvent(MascotLog.eEventLevel.Error, uID, task_label, " ", sRefusal, False)
+        If Not bSilent Then g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, " ", sRefusal, False)
         Return False
     End Function
 
@@ -672,7 +672,7 @@ ErrorHandler:
     ''' </summary>
     Protected Function AbandonGeneric() As Boolean
         On Error Resume Next
-        g_Log.AddEvent(MascotLog.eEventLevel.Information, uID, task_label, my_data_file, "Pausing task because of a task database problem", False)
+        g_Log.AddEvent(MascotLog.eEventLevel.eInformation, uID, task_label, my_data_file, "Pausing task because of a task database problem", False)
         PleasePause = False
         PauseTask()
         my_job_import_generic = False

@@ -244,7 +244,7 @@ Module modGlobal
 
             ' With no stored preferences nothing is loaded and no defaults are applied.
             If allprefs.Count = 0 Then
-                g_Log.AddEvent(MascotLog.eEventLevel.ERR, 0, " ", " ", "(MDS1185) Unable to load preferences from registry.", True)
+                g_Log.AddEvent(MascotLog.eEventLevel.eError, 0, " ", " ", "(MDS1185) Unable to load preferences from registry.", True)
                 Return False
             End If
 
@@ -281,7 +281,7 @@ Module modGlobal
                         ' value stops the load at once, and later keys are not read.
                         If strValue.Length < 15 Or Not (strValue.StartsWith("http://") Or strValue.StartsWith("https://")) Then
                             sMsg = "(MDS1175) Mascot URL must start with http:// or https://"
-                            g_Log.AddEvent(MascotLog.eEventLevel.ERR, 0, " ", " ", sMsg, False)
+                            g_Log.AddEvent(MascotLog.eEventLevel.eError, 0, " ", " ", sMsg, False)
                             Return False
                         End If
                         default_mascot_url = strValue
@@ -348,7 +348,7 @@ Module modGlobal
             ' BaseUrl is mandatory. Without it no connection string is built.
             If default_mascot_url = "" Then
                 sMsg = "(MDS1176) No default Mascot URL in registry"
-                g_Log.AddEvent(MascotLog.eEventLevel.ERR, 0, " ", " ", sMsg, False)
+                g_Log.AddEvent(MascotLog.eEventLevel.eError, 0, " ", " ", sMsg, False)
                 Return False
             End If
 
@@ -366,7 +366,7 @@ Module modGlobal
                 connect_str.Append(OdbcParams.database)
                 connect_str.Append("'")
                 strADOConnect = connect_str.ToString
-                g_Log.AddEvent(MascotLog.eEventLevel.NORM, 0, " ", " ", "Using embedded VistaDB database: " & OdbcParams.database, False)
+                g_Log.AddEvent(MascotLog.eEventLevel.eInformation, 0, " ", " ", "Using embedded VistaDB database: " & OdbcParams.database, False)
             Else
                 ' The ODBC fields are joined with no separators or key names, so each stored value
                 ' must already carry its own "key=" prefix and trailing delimiter.
@@ -391,7 +391,7 @@ Module modGlobal
                     passwordx = OdbcParams.password.Replace(password, "******")
                     connect_str.Replace(OdbcParams.password, passwordx)
                 End If
-                g_Log.AddEvent(MascotLog.eEventLevel.NORM, 0, " ", " ", "Database connection string: " & connect_str.ToString, False)
+                g_Log.AddEvent(MascotLog.eEventLevel.eInformation, 0, " ", " ", "Database connection string: " & connect_str.ToString, False)
             End If
 
             ' The event table is looked for once the connection string is built.
@@ -424,7 +424,7 @@ Module modGlobal
             Return True
         Catch ex As Exception ' Shouldn't happen
             sMsg = "(MDS1042) " & CStr(Err.Number) & ": " & Err.Description
-            g_Log.AddEvent(MascotLog.eEventLevel.ERR, 0, " ", " ", sMsg, True)
+            g_Log.AddEvent(MascotLog.eEventLevel.eError, 0, " ", " ", sMsg, True)
             Return False
         End Try
     End Function
@@ -652,7 +652,7 @@ Module modGlobal
             _TryToUpdate(Table)
         Catch ex As Exception
             ErrorMessage = "(MDS1110) Error updating " & Table.ToString & " " & ex.Message
-            g_Log.AddEvent(MascotLog.eEventLevel.ERR, 0, " ", " ", ErrorMessage, False)
+            g_Log.AddEvent(MascotLog.eEventLevel.eError, 0, " ", " ", ErrorMessage, False)
             Result = False
         End Try
         Return Result
@@ -676,7 +676,7 @@ Module modGlobal
                 End If
                 If retry > 10 Then
                     ErrorMessage = "(MDS1111) Error adding record to " & Table.Source & " " & ex.Message
-                    g_Log.AddEvent(MascotLog.eEventLevel.ERR, 0, " ", " ", ErrorMessage, False)
+                    g_Log.AddEvent(MascotLog.eEventLevel.eError, 0, " ", " ", ErrorMessage, False)
                     Return 0
                 End If
             End Try
@@ -738,7 +738,7 @@ Module modGlobal
 ErrorHandler:
         Dim sMsg As String
         sMsg = "(MDS1043) " & CStr(Err.Number) & ": " & Err.Description
-        g_Log.AddEvent(MascotLog.eEventLevel.ERR, 0, " ", " ", sMsg, False)
+        g_Log.AddEvent(MascotLog.eEventLevel.eError, 0, " ", " ", sMsg, False)
         GetMascotErrorText = sNum
 
     End Function
