@@ -74,7 +74,7 @@ Friend Class clsDistillerJob
         Dim file_comment As String
         Dim file_name As String
         Dim file_size As Integer
-        Dim size_checked As Date = New Date(631139076610000000L)
+        Dim size_checked As Date = dtYearZero
         Dim intermediate As String
         Dim objFile As DaemonFileRow
 
@@ -100,7 +100,7 @@ Friend Class clsDistillerJob
             file_name = m_CurrentFile.file_name
             file_comment = GetFieldOrDefault(m_CurrentFile.file_comment, "")
             file_size = GetFieldOrDefault(m_CurrentFile.file_size, 0)
-            size_checked = GetFieldOrDefault(m_CurrentFile.size_checked, New Date(631139076610000000L))
+            size_checked = GetFieldOrDefault(m_CurrentFile.size_checked, dtYearZero)
             intermediate = GetFieldOrDefault(m_CurrentFile.intermediate, "")
             For iSample = 2 To Samples
                 objFile = New DaemonFileRow
@@ -116,7 +116,7 @@ Friend Class clsDistillerJob
                     If file_size > 0 Then
                         .file_size = file_size
                     End If
-                    If size_checked > New Date(631139076610000000L) Then
+                    If size_checked > dtYearZero Then
                         .size_checked = size_checked
                     End If
                     If intermediate > "" Then
@@ -491,7 +491,7 @@ DistillNotOK:
             If objPklCol.Status = mdroProcessingStatus_e.mdroProcessingStatusCompleted Then
                 If Val(sDistillerVersion) >= 2.0 Then
                     Dim oStream As Object = CreateObject("MatrixSci.FileIOStream")
-                    Dim iOpenType As Integer = 22
+                    Dim iOpenType As Integer = stmobjFileModeFlagWrite Or stmobjFileModeFlagAppend Or stmobjFileModeFlagCreate
                     oStream.Open(MungFilePath(my_data_path, Extension), iOpenType)
                     Try
                         objPklCol.ExportPeakLists(oStream, objPklFmtOpts)
@@ -608,7 +608,7 @@ DistillNotOK:
                         End If
                     Else
                         g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, "(MDS1123) Empty MGF from Mascot Distiller (check parameters)")
-                        m_CurrentFile.next_action = #1/1/2001 1:01:01 AM#
+                        m_CurrentFile.next_action = dtYearZero
                         If Not TryToUpdate(m_Filelist) Then
                             Return AbandonDistiller()
                         End If
@@ -618,7 +618,7 @@ DistillNotOK:
                     End If
                 Else
                     g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, "(MDS1124) No data from Mascot Distiller (check parameters)")
-                    m_CurrentFile.next_action = #1/1/2001 1:01:01 AM#
+                    m_CurrentFile.next_action = dtYearZero
                     If Not TryToUpdate(m_Filelist) Then
                         Return AbandonDistiller()
                     End If
@@ -628,7 +628,7 @@ DistillNotOK:
 
                 'process next sample for this file if merge_data is not enabled
                 If merge_data_files = True Then
-                    m_CurrentFile.next_action = #1/1/2001 1:01:01 AM#
+                    m_CurrentFile.next_action = dtYearZero
                     If Not TryToUpdate(m_Filelist) Then
                         Return AbandonDistiller()
                     End If
@@ -650,7 +650,7 @@ DistillNotOK:
             ' pauses the task.
             If lJobError = vbObjectError + 2088 Then
                 'timeout
-                m_CurrentFile.next_action = #1/1/2001 1:01:01 AM#
+                m_CurrentFile.next_action = dtYearZero
                 If Not TryToUpdate(m_Filelist) Then
                     Return False
                 End If

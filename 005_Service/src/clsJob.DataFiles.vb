@@ -97,7 +97,7 @@ Partial Friend Class clsJob
         If Me.upload_path = "" Then
             ' This is the same fixed date that AbandonSearch writes. The row is stored before the
             ' class-level delay is set.
-            m_CurrentFile.next_action = #1/1/2001 1:01:01 AM#
+            m_CurrentFile.next_action = dtYearZero
             If Not TryToUpdate(Me.m_Filelist) Then
                 Return AbandonGeneric()
             End If
@@ -419,7 +419,7 @@ FindFileError:
             sList = Split(filter_options, ",")
             If IsArray(sList) Then
                 'Have to flag Distiller options for safety, since data file may be in folder, so OK to import
-                If CInt(sList(1)) = 2 Or CInt(sList(1)) = 5 Or CInt(sList(1)) = 6 Or CInt(sList(1)) = 9 Or CInt(sList(1)) = 12 Or CInt(sList(1)) = 13 Then
+                If CInt(sList(1)) = mdroDataSourceFormatMasslynx Or CInt(sList(1)) = mdroDataSourceFormatBrukerTof Or CInt(sList(1)) = mdroDataSourceFormatBrukerTrap Or CInt(sList(1)) = mdroDataSourceFormatAgilentTrap Or CInt(sList(1)) = mdroDataSourceFormatBrukerBAF Or CInt(sList(1)) = mdroDataSourceFormatAgilentQTof Then
                     DataFileIsFolder = True
                 End If
             End If
@@ -436,7 +436,7 @@ DataFileIsFolderExit:
 
         my_job_searching = False
         g_Log.AddEvent(MascotLog.eEventLevel.eWarning, uID, task_label, my_data_file, "(MDS1166) Abandoning search", False)
-        m_CurrentFile.next_action = #1/1/2001 1:01:01 AM#
+        m_CurrentFile.next_action = dtYearZero
         ' If the row cannot be stored, the method returns without pausing.
         If Not TryToUpdate(Me.m_Filelist) Then
             Exit Sub

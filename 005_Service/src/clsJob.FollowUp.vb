@@ -285,7 +285,7 @@ ERR_HANDLER:
     End If
 
     ' Initialise follow-up actions
-    intervalname = #1/1/2001 1:01:01 AM#
+    intervalname = dtYearZero
     req = True
     execute = True
     required = False

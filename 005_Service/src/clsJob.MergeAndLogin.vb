@@ -634,7 +634,7 @@ loginFail: EventString = "(MDS1080) " & Err.Number & ": " & Err.Description
             ' the reply lacks any of the three keys or does not contain the sessionID, a new login
             ' is made.
             sPostCommand = ServerUrl & "login.pl?" & "display=nothing&onerrdisplay=nothing&" &
-                                                "action=ispermitted&sessionID=" & sessionID & "&sectask=19"
+                                                "action=ispermitted&sessionID=" & sessionID & "&sectask=" & SECTASK_DAEMONCLIENT
             Dim bUseWebproxy As Boolean = True
             'check that we can read the connection and session from this thread
             If Utilities.GetHttpDocWrapper(sPostCommand, bUseWebproxy, RetStr) Then

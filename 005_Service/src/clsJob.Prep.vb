@@ -107,7 +107,7 @@ L0:
 
             ' 3 is FILE_NOTIFY_CHANGE_FILE_NAME or FILE_NOTIFY_CHANGE_DIR_NAME, so only creates,
             ' deletes and renames signal, not writes.
-            Dim wfcn_sent As Integer = &H3
+            Dim wfcn_sent As Integer = FILE_NOTIFY_CHANGE_FILE_NAME Or FILE_NOTIFY_CHANGE_DIR_NAME
             hWatched = 0 ' Set global SPY
             ' Watching just the directory is more reliable than watching the subtree in NT4
             ' See Q214352
@@ -115,7 +115,7 @@ L0:
             If hWatched = 1 Then
                 hWatched = 0
             End If
-            If hWatched = &HFFFFFFFF Then
+            If hWatched = INVALID_HANDLE_VALUE Then
                 ' INVALID_HANDLE_VALUE
                 hWatched = 0
             End If
@@ -149,7 +149,7 @@ L0:
                         If FirstTime And new_files_only Then
                             ' This fixed date marks a row as parked. Every loop below tests
                             ' next_action greater than it, so parked rows are never picked.
-                            .next_action = #1/1/2001 1:01:01 AM# 'Never
+                            .next_action = dtYearZero 'Never
                         Else
                             .next_action = Now
                             If Directory.Exists(data_file) Then
@@ -198,7 +198,7 @@ L0:
                     .task_UID = uID
                     .file_name = u_name
                     If FirstTime And new_files_only Then
-                        .next_action = #1/1/2001 1:01:01 AM# 'Never
+                        .next_action = dtYearZero 'Never
                     Else
                         .next_action = Now
                         If Directory.Exists(data_file) Then
@@ -254,7 +254,7 @@ cleanup:
 
         For Each m_CurrentFile In m_Filelist
             Dim file_status2 As Integer
-            If m_CurrentFile.next_action.Value > #1/1/2001 1:01:01 AM# Then
+            If m_CurrentFile.next_action.Value > dtYearZero Then
                 Dim now_ As Date
                 Dim last_check As Date
                 now_ = Now()
@@ -324,7 +324,7 @@ finished:
 
         For Each m_CurrentFile In m_Filelist
             ' Rows with a peak list or intermediate are taken first, whatever their file state.
-            If m_CurrentFile.next_action > #1/1/2001 1:01:01 AM# Then
+            If m_CurrentFile.next_action > dtYearZero Then
                 ' Since the action is past due, see if the file is ready to execute.
                 ' Jump in front of any files which require unpacking.
                 If GetFieldOrDefault(m_CurrentFile.intermediate, "") > "" Or _
@@ -347,7 +347,7 @@ finished:
                 Else
                     g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.eError, uID, task_label, " ", "(MDS1156) " & m_CurrentFile.file_name & " does not exist", False)
                     ' The old file_status=0 case from MonitorPrep, just bump it to the back of the queue.
-                    m_CurrentFile.next_action = #1/1/2001 1:01:01 AM#
+                    m_CurrentFile.next_action = dtYearZero
                     If Not TryToUpdate(m_Filelist) Then
                         FollowerPrep = False
                         GoTo L1
@@ -387,7 +387,7 @@ L0:
         For Each m_CurrentFile In m_Filelist
             ' do_batch becomes True only when a row is chosen; parking rows or failing leaves it
             ' False.
-            If m_CurrentFile.next_action > #1/1/2001 1:01:01 AM# Then
+            If m_CurrentFile.next_action > dtYearZero Then
                 If import_filter = "ABSciexMSDC" And Right(UCase(m_CurrentFile.file_name), 5) <> ".WIFF" Then
                     ' Filter ABSciexMSDC requires that the follower be the .wiff file.
                     ' Keep waiting for the .wiff file to be unpacked.
@@ -408,7 +408,7 @@ L0:
                 Else
                     g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.eError, uID, task_label, " ", "(MDS1157) " & m_CurrentFile.file_name & " does not exist or is empty", False)
                     ' The old file_status=0 case from MonitorPrep, just bump it to the back of the queue.
-                    m_CurrentFile.next_action = #1/1/2001 1:01:01 AM#
+                    m_CurrentFile.next_action = dtYearZero
                     If Not TryToUpdate(m_Filelist) Then
                         ' Returns False because any chosen row would already have left the loop.
                         BatchPrep = do_batch

@@ -450,7 +450,7 @@ start_search:
         If merge_data_files Then
             ' The record is written now, before Exit, so the next merge pass sees this file as
             ' handled.
-            m_CurrentFile.next_action = #1/1/2001 1:01:01 AM#
+            m_CurrentFile.next_action = dtYearZero
             If Not TryToUpdate(m_Filelist) Then
                 merge_data_files = False 'Just in case
                 g_Log.AddEvent(MascotLog.eEventLevel.eInformation, uID, task_label, my_data_file, "Pausing task because of a task database problem", False)
@@ -490,7 +490,7 @@ start_search:
             End If
             'deal with a previously undecodeable file
             'clean_up stuff all performed by submit_search, so
-            m_CurrentFile.next_action = #1/1/2001 1:01:01 AM# 'Don't repeat all this stuff again - to minimise server traffic
+            m_CurrentFile.next_action = dtYearZero 'Don't repeat all this stuff again - to minimise server traffic
             ' If this write fails, the task pauses before next_class_action is pushed back.
             If Not TryToUpdate(m_Filelist) Then
                 g_Log.AddEvent(MascotLog.eEventLevel.eInformation, uID, task_label, my_data_file, "Pausing task because of a task database problem", False)

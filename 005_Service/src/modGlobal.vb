@@ -360,7 +360,7 @@ Module modGlobal
             iOdbcDbEngine = OdbcParams.engine
 
             ' Engine 5 needs only the database file path, wrapped in single quotes.
-            If iOdbcDbEngine = 5 Then ' VistaDB
+            If iOdbcDbEngine = DBEngine.SQL_CE Then ' VistaDB
                 Dim connect_str As New System.Text.StringBuilder
                 connect_str.Append("data source='")
                 connect_str.Append(OdbcParams.database)
