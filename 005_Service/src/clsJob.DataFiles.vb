@@ -15,7 +15,7 @@ Partial Friend Class clsJob
     '------------------------------------------------------------------------------------
     Public Function ServiceGeneric() As Boolean
 
-        Console.WriteLine(Now() & " " & CType(uID, String) & " Enter ServiceGeneric")
+        Console.WriteLine(Now() & " " & uID & " Enter ServiceGeneric")
         ' A pause request is checked before the exit state, so even an import that has already
         ' finished is abandoned.
         If PleasePause Then
@@ -479,7 +479,6 @@ AbandonSearchCleanup:
 
         Dim iFile As Short
         Dim i As Integer
-        Dim mgv As Object
         Dim iTest As Short
         Dim size_test As Integer = 0
         Dim f As String
@@ -506,7 +505,6 @@ AbandonSearchCleanup:
             Exit Function
         End If
 
-        mgv = blnResultFiles.Keys
         Try
             For Each f In blnResultFiles.Keys
                 iFile = FreeFile()

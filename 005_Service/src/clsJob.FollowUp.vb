@@ -382,7 +382,7 @@ ERR_HANDLER:
     End If
     If (follow_up > 0) And (result.queries > 0) And (result.selectpeptides = 1) Then
       ' Uses the same condition as the FileOpen above, because f is only opened in that case.
-      FileClose(CInt(f))
+      FileClose(f)
     End If
     ' qualify results for follow-up
     If result.selectpeptides = 0 Then

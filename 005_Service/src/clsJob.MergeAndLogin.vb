@@ -272,7 +272,7 @@ MergeDataFiles_Err:
                         If UBound(zza) > 1 Then
                             If Val(zza(0)) > 0 And Val(zza(2)) > 0 Then
                                 objOutTS.WriteLine("BEGIN IONS")
-                                objOutTS.WriteLine("TITLE=" & s & " (query " & CStr(iPeakListNum) & ")")
+                                objOutTS.WriteLine("TITLE=" & s & " (query " & iPeakListNum & ")")
                                 objOutTS.WriteLine("CHARGE=" & CStr(CInt(zza(2))) & "+")
                                 objOutTS.WriteLine("PEPMASS=" & zza(0))
                                 iPeakListNum = iPeakListNum + 1
@@ -413,8 +413,7 @@ MergeDataFiles_Err:
                 Return True
         End Select
 
-        Dim bUseWebproxy As Boolean = True
-        If Not Utilities.GetHttpDocWrapper(sPostCommand, bUseWebproxy, RetStr) Then Return True
+        If Not Utilities.GetHttpDocWrapper(sPostCommand, True, RetStr) Then Return True
 
         '   ------------- Get the session id from the response -----------
 
@@ -635,9 +634,8 @@ loginFail: EventString = "(MDS1080) " & Err.Number & ": " & Err.Description
             ' is made.
             sPostCommand = ServerUrl & "login.pl?" & "display=nothing&onerrdisplay=nothing&" &
                                                 "action=ispermitted&sessionID=" & sessionID & "&sectask=" & SECTASK_DAEMONCLIENT
-            Dim bUseWebproxy As Boolean = True
             'check that we can read the connection and session from this thread
-            If Utilities.GetHttpDocWrapper(sPostCommand, bUseWebproxy, RetStr) Then
+            If Utilities.GetHttpDocWrapper(sPostCommand, True, RetStr) Then
                 'check that nothing is wrong with the session (connection is working and the session is not expired
                 If (InStr(RetStr, "error=") = 0 Or InStr(RetStr, "errorstring=") = 0 Or InStr(RetStr, "sessionID=") = 0) Or InStr(RetStr, sessionID) = 0 Then
                     'if not, just try to login again and get a new session
@@ -670,8 +668,7 @@ loginFail: EventString = "(MDS1080) " & Err.Number & ": " & Err.Description
         sPostCommand = ServerUrl & DocumentPath
         ' The document itself is requested with the proxy flag False, unlike the session checks
         ' above.
-        Dim bUseWebproxy1 As Boolean = False
-        GetHttpDocWithLogin = Utilities.GetHttpDocWrapper(sPostCommand, bUseWebproxy1, sResponse)
+        GetHttpDocWithLogin = Utilities.GetHttpDocWrapper(sPostCommand, False, sResponse)
 
     End Function
 

@@ -80,7 +80,7 @@ Partial Class clsJob
                                     For Each objTag In tag_list
                                         strTag = objTag.ToString
                                         values = strTag.Split(Chr(0))
-                                        If fields(1) = values(0) Then fields(1) = CStr(values(1))
+                                        If fields(1) = values(0) Then fields(1) = values(1)
                                     Next
                                 End If
                                 line1.Append("--")
@@ -122,7 +122,7 @@ Partial Class clsJob
                                     If strField = "COM" Then
                                         tagged_search_title = CStr(rowParamsValue)
                                     Else
-                                        If CStr(strField) = "USERNAME" Or CStr(strField) = "USEREMAIL" Then
+                                        If strField = "USERNAME" Or strField = "USEREMAIL" Then
                                             For Each objTag In tag_list
                                                 strTag = objTag.ToString
                                                 values = strTag.Split(Chr(0))

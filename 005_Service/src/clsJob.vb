@@ -564,7 +564,7 @@ ErrorHandler:
             myDB = New MascotDataAccess.MascotDBConnection(strADOConnect, iOdbcDbEngine)
             Try
                 ParamsTable = New MascotLib.DaemonParamsTable(myDB)
-                bParamsFound = If(ParamsTable.GetParameterSetWithLabel(parameter_set) IsNot Nothing, True, False)
+                bParamsFound = ParamsTable.GetParameterSetWithLabel(parameter_set) IsNot Nothing
             Finally
                 If myDB IsNot Nothing Then myDB.Dispose()
             End Try

@@ -423,7 +423,7 @@ Module modGlobal
 
             Return True
         Catch ex As Exception ' Shouldn't happen
-            sMsg = "(MDS1042) " & CStr(Err.Number) & ": " & Err.Description
+            sMsg = "(MDS1042) " & Err.Number & ": " & Err.Description
             g_Log.AddEvent(MascotLog.eEventLevel.eError, 0, " ", " ", sMsg, True)
             Return False
         End Try
@@ -685,11 +685,7 @@ Module modGlobal
 
     Public Function getMascotUrl(ByRef parameter_set As String) As String
 
-        Dim s As String
-
-        s = ""
-
-        Return s
+        Return ""
 
     End Function
     ' Return an appropriate Mascot parameter value for a tolerance value & units
@@ -737,7 +733,7 @@ Module modGlobal
 
 ErrorHandler:
         Dim sMsg As String
-        sMsg = "(MDS1043) " & CStr(Err.Number) & ": " & Err.Description
+        sMsg = "(MDS1043) " & Err.Number & ": " & Err.Description
         g_Log.AddEvent(MascotLog.eEventLevel.eError, 0, " ", " ", sMsg, False)
         GetMascotErrorText = sNum
 
