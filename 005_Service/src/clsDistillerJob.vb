@@ -930,7 +930,7 @@ bad:
     Private Sub DistillerQuantitateUpload()
 
         Const CR As String = Chr(13) & Chr(10)
-        Dim DigestBytes As Byte()
+        Dim byBuffer As Byte()
 
         Dim separator As String
         Dim strErrMsg As String
@@ -1004,7 +1004,7 @@ bad:
             request = Nothing
         End If
 
-        If Head2Post(mascot_cgi, sepenc, rover_path & ".quant.xml", DigestBytes, trailenc, clen) Then
+        If Head2Post(mascot_cgi, sepenc, rover_path & ".quant.xml", byBuffer, trailenc, clen) Then
 
             Dim response As WebResponse
             Try

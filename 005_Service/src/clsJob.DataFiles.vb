@@ -76,10 +76,10 @@ Partial Friend Class clsJob
                 Catch ex As Exception
                 End Try
             End If
-            If File.Exists(Me.MungFilePath(My_Data_Path, import_filter_output_extension)) Then
+            If File.Exists(Me.MungFilePath(my_data_path, import_filter_output_extension)) Then
                 ' Output of 3 bytes or fewer is treated as zero length.
-                If New FileInfo(Me.MungFilePath(My_Data_Path, import_filter_output_extension)).Length > 3 Then
-                    upload_path = Me.MungFilePath(Me.My_Data_Path, import_filter_output_extension)
+                If New FileInfo(Me.MungFilePath(my_data_path, import_filter_output_extension)).Length > 3 Then
+                    upload_path = Me.MungFilePath(Me.my_data_path, import_filter_output_extension)
                     m_CurrentFile.peak_list = upload_path
                     If Not TryToUpdate(Me.m_Filelist) Then
                         Return AbandonGeneric()
@@ -474,8 +474,8 @@ AbandonSearchCleanup:
     Protected Function Verify4Monitor(ByVal filename As String) As Integer
 
         '------------ Search folder ------------
-        Dim blnResultFiles As New StringDictionary
-        Dim blnResultFolders As New StringDictionary
+        Dim found_files As New StringDictionary
+        Dim known_files As New StringDictionary
 
         Dim iFile As Short
         Dim i As Integer
@@ -490,23 +490,23 @@ AbandonSearchCleanup:
 
         If Directory.Exists(filename) = True Then
             Try
-                ' The found files are collected in blnResultFiles. blnResultFolders starts empty,
+                ' The found files are collected in found_files. known_files starts empty,
                 ' so every file found is added.
-                i = Me.FindFile(filename, "*", blnResultFolders, blnResultFiles, True, False)
+                i = Me.FindFile(filename, "*", known_files, found_files, True, False)
                 size_test = TruncateLong(GetFolderSize(filename, True))
             Catch ex As Exception
                 g_Log.AddEvent(MascotLog.eEventLevel.eWarning, uID, task_label, filename, "(MDS1178) " & ex.Message, False)
                 Exit Function
             End Try
         ElseIf File.Exists(filename) = True Then
-            blnResultFiles.Add(filename, filename)
+            found_files.Add(filename, filename)
             size_test = TruncateLong((New FileInfo(filename)).Length)
         Else
             Exit Function
         End If
 
         Try
-            For Each f In blnResultFiles.Keys
+            For Each f In found_files.Keys
                 iFile = FreeFile()
                 FileOpen(iFile, f, OpenMode.Input, OpenAccess.Read, OpenShare.Shared)
                 FileClose(iFile)

@@ -422,7 +422,7 @@ ExternalProcess_Err:
                     ' Clears every .DTA file from the cache before the utility writes new ones;
                     ' any failure, such as no matching files, is ignored.
                     Kill(Path.Combine(my_peak_list_cache, "*.DTA"))
-                Catch bResult As Exception
+                Catch ex As Exception
 
                 End Try
             End If

@@ -185,13 +185,13 @@ ERR_HANDLER:
   Protected Sub FollowUp(ByRef ErrorCode As Short)
     Dim result As RESULT_INFO
     Dim errText As String
-    Dim recres As Integer
+    Dim hit_mass As Integer
     Dim score As Integer
     Dim i As Integer
     Dim req As Boolean
     Dim execute As Boolean
     Dim required As Boolean
-    Dim intervalname As Date
+    Dim next_action_date As Date
     Dim template_dat As String
     Dim query_title As String
     Dim intermediate_file As String
@@ -205,8 +205,8 @@ ERR_HANDLER:
     Dim incr_score As Single
     Dim FileTable As DaemonFileTable
     Dim filerow As DaemonFileRow
-    Dim fname As String
-    Dim scanType As String
+    Dim accession As String
+    Dim seq_database As String
 
     On Error GoTo ERR_HANDLER
 
@@ -228,10 +228,10 @@ ERR_HANDLER:
     If ErrorCode < 0 Then
       ' Search had an error code less than 0 (e.g. it was killed by the operator)
       results_file = " "
-      scanType = " "
-      fname = "<error>"
+      seq_database = " "
+      accession = "<error>"
       score = 0
-      recres = 0
+      hit_mass = 0
       If ErrorCode = -2 Then
         errText = "Search killed"
       Else
@@ -240,7 +240,7 @@ ERR_HANDLER:
     Else
       ' Search had an error code of 0 or more (e.g. 0, 51, 54, 55)
       For i = 1 To 5
-        If ParseResult(fname, recres, score, errText, scanType, results_file, result) Then
+        If ParseResult(accession, hit_mass, score, errText, seq_database, results_file, result) Then
           Exit For
         Else
           result = Nothing
@@ -254,10 +254,10 @@ ERR_HANDLER:
     If results_file = "" Then
       ' No results file
       results_file = " "
-      scanType = " "
-      fname = "<error>"
+      seq_database = " "
+      accession = "<error>"
       score = 0
-      recres = 0
+      hit_mass = 0
       If ErrorCode > 0 Then
         ' The server's error text is cut to 250 characters.
         errText = Left(GetMascotErrorText(task_mascot_url, ErrorCode, mascot_task_id), 250)
@@ -285,7 +285,7 @@ ERR_HANDLER:
     End If
 
     ' Initialise follow-up actions
-    intervalname = dtYearZero
+    next_action_date = dtYearZero
     req = True
     execute = True
     required = False
@@ -403,15 +403,15 @@ ERR_HANDLER:
         ' repeat the search in the next fixed interval
         Select Case fu_interval
           Case "minutes"
-            intervalname = Date.Now.AddMinutes(fu_number)
+            next_action_date = Date.Now.AddMinutes(fu_number)
           Case "hours"
-            intervalname = Date.Now.AddHours(fu_number)
+            next_action_date = Date.Now.AddHours(fu_number)
           Case "days"
-            intervalname = Date.Now.AddDays(fu_number)
+            next_action_date = Date.Now.AddDays(fu_number)
           Case "weeks"
-            intervalname = Date.Now.AddDays(fu_number * 7)
+            next_action_date = Date.Now.AddDays(fu_number * 7)
           Case "months"
-            intervalname = Date.Now.AddMonths(fu_number)
+            next_action_date = Date.Now.AddMonths(fu_number)
         End Select
         ' change intermediate
         If (result.selectpeptides = 1) And (Not req) Then
@@ -492,7 +492,7 @@ ERR_HANDLER:
       Call Utilities.g_Log.AddEvent(MascotLog.eEventLevel.eInformation, uID, task_label, my_data_file, "Search results discarded (score of " & score & " less than specified threshold)")
     Else
       ' fill in result info in DB
-      Call HangOnStatus(fname, recres, score, errText, scanType, result.resultsUrl)
+      Call HangOnStatus(accession, hit_mass, score, errText, seq_database, result.resultsUrl)
 
       ' export search results
       If export_fields > "" Then
@@ -503,7 +503,7 @@ ERR_HANDLER:
     ' Set NextAction, ready for next search
     ' File reference for this task must be updated to next_action field
     m_CurrentFile = m_Filelist.GetFileNumber(file_number)
-    m_CurrentFile.next_action = intervalname
+    m_CurrentFile.next_action = next_action_date
     m_CurrentFile.mascot_task_id = Nothing
 
     If Not TryToUpdate(m_Filelist) Then

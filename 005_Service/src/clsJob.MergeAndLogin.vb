@@ -485,7 +485,7 @@ FunctionFail: EventString = "(MDS1078) " & Err.Number & ": " & Err.Description
     End Function
 
     ''' <summary>
-    ''' Fills spoofable from MS_USERS rows and returns True only when at least one row was read. It
+    ''' Fills spoof_list from MS_USERS rows and returns True only when at least one row was read. It
     ''' returns False when security is off, there is no session, or the request fails.
     ''' </summary>
     Public Function GetSpoofList(ByRef sURL As String) As Boolean
@@ -516,7 +516,7 @@ FunctionFail: EventString = "(MDS1078) " & Err.Number & ": " & Err.Description
         sRows = Split(RetStr, Seperator)
 
         ' One empty slot is kept ahead of each new row, and the spare slot is cut off below.
-        ReDim spoofable(0)
+        ReDim spoof_list(0)
         '   If the user is not an administrator the SPOOF_USER_NAME field will be vbNullString.
         If IsArray(sRows) Then
             For si = 0 To UBound(sRows)
@@ -529,20 +529,20 @@ FunctionFail: EventString = "(MDS1078) " & Err.Number & ": " & Err.Description
                     sFields = Split(sRows(si), """,""")
                     If IsArray(sFields) Then
                         If UBound(sFields) > 3 Then
-                            spoofable(UBound(spoofable)).user_name = sFields(0)
-                            spoofable(UBound(spoofable)).user_id = Val(sFields(1))
-                            spoofable(UBound(spoofable)).user_type = Val(sFields(2))
-                            spoofable(UBound(spoofable)).user_full_name = sFields(3)
-                            spoofable(UBound(spoofable)).user_email = sFields(4)
-                            ReDim Preserve spoofable(UBound(spoofable) + 1)
+                            spoof_list(UBound(spoof_list)).user_name = sFields(0)
+                            spoof_list(UBound(spoof_list)).user_id = Val(sFields(1))
+                            spoof_list(UBound(spoof_list)).user_type = Val(sFields(2))
+                            spoof_list(UBound(spoof_list)).user_full_name = sFields(3)
+                            spoof_list(UBound(spoof_list)).user_email = sFields(4)
+                            ReDim Preserve spoof_list(UBound(spoof_list) + 1)
                         End If
                     End If
                 End If
             Next
         End If
-        ' When no row was read, spoofable keeps one empty entry and False is returned.
-        If UBound(spoofable) > 0 Then
-            ReDim Preserve spoofable(UBound(spoofable) - 1)
+        ' When no row was read, spoof_list keeps one empty entry and False is returned.
+        If UBound(spoof_list) > 0 Then
+            ReDim Preserve spoof_list(UBound(spoof_list) - 1)
             Return True
         End If
         Exit Function

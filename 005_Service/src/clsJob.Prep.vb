@@ -20,7 +20,7 @@ Partial Friend Class clsJob
     Protected Sub MakeTags()
 
         ' On failure the error is logged and tag_list keeps whatever tags were added before it, so
-        ' a missing spoofable(0) leaves only the first five.
+        ' a missing spoof_list(0) leaves only the first five.
         On Error GoTo L0
 
         tag_list = New Collection
@@ -30,10 +30,10 @@ Partial Friend Class clsJob
         tag_list.Add("<localhost>" & Chr(0) & myComputerName)
         tag_list.Add("<localuser>" & Chr(0) & myUserName)
         tag_list.Add("<msm_user_name>" & Chr(0) & msm_user_name)
-        tag_list.Add("<mascot_user_id>" & Chr(0) & CStr(spoofable(0).user_id))
-        tag_list.Add("<mascot_user_name>" & Chr(0) & spoofable(0).user_name)
-        tag_list.Add("<mascot_user_full_name>" & Chr(0) & spoofable(0).user_full_name)
-        tag_list.Add("<mascot_user_email>" & Chr(0) & spoofable(0).user_email)
+        tag_list.Add("<mascot_user_id>" & Chr(0) & CStr(spoof_list(0).user_id))
+        tag_list.Add("<mascot_user_name>" & Chr(0) & spoof_list(0).user_name)
+        tag_list.Add("<mascot_user_full_name>" & Chr(0) & spoof_list(0).user_full_name)
+        tag_list.Add("<mascot_user_email>" & Chr(0) & spoof_list(0).user_email)
 
         Exit Sub
 

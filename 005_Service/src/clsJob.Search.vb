@@ -26,7 +26,7 @@ Partial Class clsJob
             line1.Append("1.01")
             line1.Append(Chr(13) & Chr(10))
 
-            ' The USERID value comes from spoofable(0), not from mascot_user_id, so spoofable must
+            ' The USERID value comes from spoof_list(0), not from mascot_user_id, so spoof_list must
             ' hold at least one element here.
             If mascot_user_id IsNot Nothing Then
                 line1.Append("--")
@@ -38,7 +38,7 @@ Partial Class clsJob
                 line1.Append(Chr(34))
                 line1.Append(Chr(13) & Chr(10))
                 line1.Append(Chr(13) & Chr(10))
-                line1.Append(CStr(spoofable(0).user_id))
+                line1.Append(CStr(spoof_list(0).user_id))
                 line1.Append(Chr(13) & Chr(10))
             End If
 

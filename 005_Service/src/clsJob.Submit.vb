@@ -321,7 +321,7 @@ L0:     strT = "(MDS1034) " & Err.Number & ": " & Err.Description
     End Sub
 
 
-    Protected Function Head2Post(ByVal m_URI As String, ByRef byMimeHead() As Byte, ByVal filePath As String, ByRef byBuffer() As Byte, ByRef byMimeTail() As Byte, ByVal cPostSize As Decimal) As Boolean
+    Protected Function Head2Post(ByVal sURI As String, ByRef byMimeHead() As Byte, ByVal filePath As String, ByRef byBuffer() As Byte, ByRef byMimeTail() As Byte, ByVal cPostSize As Decimal) As Boolean
         'The program sends a Head, then if the HEAD is OK it posts the full search as a multipart/form-data stream
 
         'Make a variable for the head URL
@@ -366,8 +366,8 @@ L0:     strT = "(MDS1034) " & Err.Number & ": " & Err.Description
         End Try
 
         '===================
-        ' Create a request to the Mascot client page using strURI, will only return if OK
-        request = WebRequest.Create(m_URI)
+        ' Create a request to the Mascot client page using sURI, will only return if OK
+        request = WebRequest.Create(sURI)
         request.PreAuthenticate = True
         request.Method = "POST"
         ' -1 means no timeout, so a slow upload of a large file is not cut off. The HEAD request

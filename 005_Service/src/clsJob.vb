@@ -107,7 +107,7 @@ Partial Friend Class clsJob
     Protected SaveStdOut As Boolean = False
     Protected m_GenericProc As Process = Nothing
     Protected m_StdOut As IO.StreamWriter = Nothing
-    Protected spoofable As MascotLib.Utilities.MASCOT_USERS()
+    Protected spoof_list As MascotLib.Utilities.MASCOT_USERS()
     Public sessionID As String 'Mascot login session - copied from Web GUI
     Public MascotSecurityEnabled As Boolean
     'Distiller stuff (Now used frivolously in Generic Import - hence name)
@@ -648,7 +648,7 @@ ErrorHandler:
     End Function
 
     ''' <summary>
-    ''' Puts the user the task searches as at spoofable(0), the entry MakeTags and MakeUpload read:
+    ''' Puts the user the task searches as at spoof_list(0), the entry MakeTags and MakeUpload read:
     ''' the server's user whose id is mascot_user_id (or, without one, whose name is the login
     ''' name), else an entry holding only mascot_user_id.
     ''' </summary>
@@ -656,15 +656,15 @@ ErrorHandler:
         Dim mySpoof As MASCOT_USERS = Nothing
         If mascot_user_id > "" Then mySpoof.user_id = CShort(Val(mascot_user_id))
         If GetSpoofList(sURL) Then
-            For Each user As MASCOT_USERS In spoofable
+            For Each user As MASCOT_USERS In spoof_list
                 If (mascot_user_id > "" And CStr(user.user_id) = mascot_user_id) Or (mascot_user_id = "" And user.user_name = MascotUserName) Then
                     mySpoof = user
                     Exit For
                 End If
             Next
         End If
-        ReDim spoofable(0)
-        spoofable(0) = mySpoof
+        ReDim spoof_list(0)
+        spoof_list(0) = mySpoof
     End Sub
 
     ''' <summary>

@@ -38,7 +38,7 @@ Module modGlobal
     Public ShuttingDown As Boolean
 
     '
-    ' Collection of MascotTaskInfo objects for currently active daemon tasks
+    ' Collection of clsJob objects for currently active daemon tasks
     '
     Public colJobs As Collection
     Public TaskIndex As Short
@@ -291,7 +291,7 @@ Module modGlobal
                         myAppDataPath = GetLocalName(strValue)
                     Case "InsightIntegration"
                         insight_integration = CInt(strValue)
-                    Case "TimeOut" ' In milliseconds
+                    Case "TimeOut" ' In seconds
                         InetTimeOut = CInt(strValue)
                     Case "AccessType" ' Connection type
                         InetAccessType = CShort(strValue)
