@@ -11,49 +11,49 @@ Partial Class clsJob
 
     'Create post method
     Protected Sub MakeUpload()
-        Dim line1 As Text.StringBuilder = New Text.StringBuilder()
+        Dim formBody As Text.StringBuilder = New Text.StringBuilder()
         Dim strLine As String, fields() As String, strMsg As String
         Dim strTag As String, values() As String, objTag As Object
         Try
 
-            line1.Append("--")
-            line1.Append(strBoundary)
-            line1.Append(Chr(13) & Chr(10))
-            line1.Append(strContent)
-            line1.Append("""FORMVER""")
-            line1.Append(Chr(13) & Chr(10))
-            line1.Append(Chr(13) & Chr(10))
-            line1.Append("1.01")
-            line1.Append(Chr(13) & Chr(10))
+            formBody.Append("--")
+            formBody.Append(strBoundary)
+            formBody.Append(vbCrLf)
+            formBody.Append(strContent)
+            formBody.Append("""FORMVER""")
+            formBody.Append(vbCrLf)
+            formBody.Append(vbCrLf)
+            formBody.Append("1.01")
+            formBody.Append(vbCrLf)
 
             ' The USERID value comes from spoof_list(0), not from mascot_user_id, so spoof_list must
             ' hold at least one element here.
             If mascot_user_id IsNot Nothing Then
-                line1.Append("--")
-                line1.Append(strBoundary)
-                line1.Append(Chr(13) & Chr(10))
-                line1.Append(strContent)
-                line1.Append(Chr(34))
-                line1.Append("USERID")
-                line1.Append(Chr(34))
-                line1.Append(Chr(13) & Chr(10))
-                line1.Append(Chr(13) & Chr(10))
-                line1.Append(CStr(spoof_list(0).user_id))
-                line1.Append(Chr(13) & Chr(10))
+                formBody.Append("--")
+                formBody.Append(strBoundary)
+                formBody.Append(vbCrLf)
+                formBody.Append(strContent)
+                formBody.Append(Chr(34))
+                formBody.Append("USERID")
+                formBody.Append(Chr(34))
+                formBody.Append(vbCrLf)
+                formBody.Append(vbCrLf)
+                formBody.Append(CStr(spoof_list(0).user_id))
+                formBody.Append(vbCrLf)
             End If
 
             If MultiSiteMods And import_filter = "Mascot Distiller" Then
-                line1.Append("--")
-                line1.Append(strBoundary)
-                line1.Append(Chr(13) & Chr(10))
-                line1.Append(strContent)
-                line1.Append(Chr(34))
-                line1.Append("MULTI_SITE_MODS")
-                line1.Append(Chr(34))
-                line1.Append(Chr(13) & Chr(10))
-                line1.Append(Chr(13) & Chr(10))
-                line1.Append("1")
-                line1.Append(Chr(13) & Chr(10))
+                formBody.Append("--")
+                formBody.Append(strBoundary)
+                formBody.Append(vbCrLf)
+                formBody.Append(strContent)
+                formBody.Append(Chr(34))
+                formBody.Append("MULTI_SITE_MODS")
+                formBody.Append(Chr(34))
+                formBody.Append(vbCrLf)
+                formBody.Append(vbCrLf)
+                formBody.Append("1")
+                formBody.Append(vbCrLf)
             End If
 
             If g_bparametersFromFile Then
@@ -83,17 +83,17 @@ Partial Class clsJob
                                         If fields(1) = values(0) Then fields(1) = values(1)
                                     Next
                                 End If
-                                line1.Append("--")
-                                line1.Append(strBoundary)
-                                line1.Append(Chr(13) & Chr(10))
-                                line1.Append(strContent)
-                                line1.Append(Chr(34))
-                                line1.Append(fields(0))
-                                line1.Append(Chr(34))
-                                line1.Append(Chr(13) & Chr(10))
-                                line1.Append(Chr(13) & Chr(10))
-                                line1.Append(fields(1))
-                                line1.Append(Chr(13) & Chr(10))
+                                formBody.Append("--")
+                                formBody.Append(strBoundary)
+                                formBody.Append(vbCrLf)
+                                formBody.Append(strContent)
+                                formBody.Append(Chr(34))
+                                formBody.Append(fields(0))
+                                formBody.Append(Chr(34))
+                                formBody.Append(vbCrLf)
+                                formBody.Append(vbCrLf)
+                                formBody.Append(fields(1))
+                                formBody.Append(vbCrLf)
                             End If
                         End If
                     End While
@@ -129,26 +129,26 @@ Partial Class clsJob
                                                 If rowParamsValue = values(0) Then rowParamsValue = values(1)
                                             Next
                                         End If
-                                        line1.Append("--")
-                                        line1.Append(strBoundary)
-                                        line1.Append(Chr(13) & Chr(10))
-                                        line1.Append(strContent)
-                                        line1.Append(Chr(34))
-                                        line1.Append(strField)
-                                        line1.Append(Chr(34))
-                                        line1.Append(Chr(13) & Chr(10))
-                                        line1.Append(Chr(13) & Chr(10))
+                                        formBody.Append("--")
+                                        formBody.Append(strBoundary)
+                                        formBody.Append(vbCrLf)
+                                        formBody.Append(strContent)
+                                        formBody.Append(Chr(34))
+                                        formBody.Append(strField)
+                                        formBody.Append(Chr(34))
+                                        formBody.Append(vbCrLf)
+                                        formBody.Append(vbCrLf)
                                         ' Numbers are written with the invariant culture, so 0.5
                                         ' is sent as "0.5" on any locale.
                                         Select Case .Field(strField).Type
                                             Case eDaemonDataFieldType.DaemonDataTypeLongInt, eDaemonDataFieldType.DaemonDataTypeSmallInt
-                                                line1.Append(CInt(rowParamsValue).ToString(System.Globalization.CultureInfo.InvariantCulture))
+                                                formBody.Append(CInt(rowParamsValue).ToString(System.Globalization.CultureInfo.InvariantCulture))
                                             Case eDaemonDataFieldType.DaemonDataTypeSingle
-                                                line1.Append(CSng(rowParamsValue).ToString(System.Globalization.CultureInfo.InvariantCulture))
+                                                formBody.Append(CSng(rowParamsValue).ToString(System.Globalization.CultureInfo.InvariantCulture))
                                             Case Else
-                                                line1.Append(rowParamsValue)
+                                                formBody.Append(rowParamsValue)
                                         End Select
-                                        line1.Append(Chr(13) & Chr(10))
+                                        formBody.Append(vbCrLf)
                                     End If
                                 End If
                             Next
@@ -156,7 +156,7 @@ Partial Class clsJob
                     End If
                 End Using
             End If
-            strMimeProto = line1.ToString()
+            strMimeProto = formBody.ToString()
         Catch ex As Exception
             strMsg = "(MDS1015) " & ex.Message
             g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, " ", strMsg)
