@@ -107,7 +107,7 @@ Partial Class clsJob
                                 Case "Micromass (.PKL)"
                                     reformatPKL(InputFilename, StreamWriterHandle)
                                 Case Else
-                                    g_Log.AddEvent(MascotLog.eEventLevel.Error, uID, task_label, "",
+                                    g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, "",
                                         "(MDS1182) File format cannot be merged in Daemon: " & InputFormat, False)
                                     ' An unsupported format stops the whole merge with False.
                                     ' Whatever was already written stays in the output file.
@@ -156,7 +156,7 @@ Partial Class clsJob
         Return result
 
 MergeDataFiles_Err:
-        g_Log.AddEvent(MascotLog.eEventLevel.Error, uID, task_label, "", "(MDS1189) " & Err.Number & ": " & Err.Description, False)
+        g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, "", "(MDS1189) " & Err.Number & ": " & Err.Description, False)
         Return result
     End Function
 
@@ -272,7 +272,7 @@ MergeDataFiles_Err:
                         If UBound(zza) > 1 Then
                             If Val(zza(0)) > 0 And Val(zza(2)) > 0 Then
                                 objOutTS.WriteLine("BEGIN IONS")
-                                objOutTS.WriteLine("TITLE=" & s & " (query " & CStr(iPeakListNum) & ")")
+                                objOutTS.WriteLine("TITLE=" & s & " (query " & iPeakListNum & ")")
                                 objOutTS.WriteLine("CHARGE=" & CStr(CInt(zza(2))) & "+")
                                 objOutTS.WriteLine("PEPMASS=" & zza(0))
                                 iPeakListNum = iPeakListNum + 1
@@ -413,8 +413,7 @@ MergeDataFiles_Err:
                 Return True
         End Select
 
-        Dim bUseWebproxy As Boolean = True
-        If Not Utilities.GetHttpDocWrapper(sPostCommand, bUseWebproxy, RetStr) Then Return True
+        If Not Utilities.GetHttpDocWrapper(sPostCommand, True, RetStr) Then Return True
 
         '   ------------- Get the session id from the response -----------
 
@@ -472,7 +471,7 @@ MergeDataFiles_Err:
                 Else
                     EventString = "Unable to login to Mascot Server (" & sURL & "): " & ErrorString
                 End If
-                g_Log.AddEvent(MascotLog.eEventLevel.Error, uID, task_label, " ", "(MDS1169) " & EventString, False)
+                g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, " ", "(MDS1169) " & EventString, False)
             End If
             Return False
         End If
@@ -480,13 +479,13 @@ MergeDataFiles_Err:
 
 ' The exception is logged, but the call still returns True.
 FunctionFail: EventString = "(MDS1078) " & Err.Number & ": " & Err.Description
-        g_Log.AddEvent(MascotLog.eEventLevel.Error, uID, task_label, " ", EventString, False)
+        g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, " ", EventString, False)
         Return True
 
     End Function
 
     ''' <summary>
-    ''' Fills spoofable from MS_USERS rows and returns True only when at least one row was read. It
+    ''' Fills spoof_list from MS_USERS rows and returns True only when at least one row was read. It
     ''' returns False when security is off, there is no session, or the request fails.
     ''' </summary>
     Public Function GetSpoofList(ByRef sURL As String) As Boolean
@@ -517,7 +516,7 @@ FunctionFail: EventString = "(MDS1078) " & Err.Number & ": " & Err.Description
         sRows = Split(RetStr, Seperator)
 
         ' One empty slot is kept ahead of each new row, and the spare slot is cut off below.
-        ReDim spoofable(0)
+        ReDim spoof_list(0)
         '   If the user is not an administrator the SPOOF_USER_NAME field will be vbNullString.
         If IsArray(sRows) Then
             For si = 0 To UBound(sRows)
@@ -530,27 +529,27 @@ FunctionFail: EventString = "(MDS1078) " & Err.Number & ": " & Err.Description
                     sFields = Split(sRows(si), """,""")
                     If IsArray(sFields) Then
                         If UBound(sFields) > 3 Then
-                            spoofable(UBound(spoofable)).user_name = sFields(0)
-                            spoofable(UBound(spoofable)).user_id = Val(sFields(1))
-                            spoofable(UBound(spoofable)).user_type = Val(sFields(2))
-                            spoofable(UBound(spoofable)).user_full_name = sFields(3)
-                            spoofable(UBound(spoofable)).user_email = sFields(4)
-                            ReDim Preserve spoofable(UBound(spoofable) + 1)
+                            spoof_list(UBound(spoof_list)).user_name = sFields(0)
+                            spoof_list(UBound(spoof_list)).user_id = Val(sFields(1))
+                            spoof_list(UBound(spoof_list)).user_type = Val(sFields(2))
+                            spoof_list(UBound(spoof_list)).user_full_name = sFields(3)
+                            spoof_list(UBound(spoof_list)).user_email = sFields(4)
+                            ReDim Preserve spoof_list(UBound(spoof_list) + 1)
                         End If
                     End If
                 End If
             Next
         End If
-        ' When no row was read, spoofable keeps one empty entry and False is returned.
-        If UBound(spoofable) > 0 Then
-            ReDim Preserve spoofable(UBound(spoofable) - 1)
+        ' When no row was read, spoof_list keeps one empty entry and False is returned.
+        If UBound(spoof_list) > 0 Then
+            ReDim Preserve spoof_list(UBound(spoof_list) - 1)
             Return True
         End If
         Exit Function
 
 FunctionFail:
         EventString = "(MDS1079) " & Err.Number & ": " & Err.Description
-        g_Log.AddEvent(MascotLog.eEventLevel.Error, uID, task_label, " ", EventString, False)
+        g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, " ", EventString, False)
         Exit Function
 
     End Function
@@ -608,7 +607,7 @@ FunctionFail:
         Return False
 
 loginFail: EventString = "(MDS1080) " & Err.Number & ": " & Err.Description
-        g_Log.AddEvent(MascotLog.eEventLevel.Error, uID, task_label, " ", EventString, False)
+        g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, " ", EventString, False)
         Return False
     End Function
 
@@ -634,10 +633,9 @@ loginFail: EventString = "(MDS1080) " & Err.Number & ": " & Err.Description
             ' the reply lacks any of the three keys or does not contain the sessionID, a new login
             ' is made.
             sPostCommand = ServerUrl & "login.pl?" & "display=nothing&onerrdisplay=nothing&" &
-                                                "action=ispermitted&sessionID=" & sessionID & "&sectask=19"
-            Dim bUseWebproxy As Boolean = True
+                                                "action=ispermitted&sessionID=" & sessionID & "&sectask=" & SECTASK_DAEMONCLIENT
             'check that we can read the connection and session from this thread
-            If Utilities.GetHttpDocWrapper(sPostCommand, bUseWebproxy, RetStr) Then
+            If Utilities.GetHttpDocWrapper(sPostCommand, True, RetStr) Then
                 'check that nothing is wrong with the session (connection is working and the session is not expired
                 If (InStr(RetStr, "error=") = 0 Or InStr(RetStr, "errorstring=") = 0 Or InStr(RetStr, "sessionID=") = 0) Or InStr(RetStr, sessionID) = 0 Then
                     'if not, just try to login again and get a new session
@@ -670,8 +668,7 @@ loginFail: EventString = "(MDS1080) " & Err.Number & ": " & Err.Description
         sPostCommand = ServerUrl & DocumentPath
         ' The document itself is requested with the proxy flag False, unlike the session checks
         ' above.
-        Dim bUseWebproxy1 As Boolean = False
-        GetHttpDocWithLogin = Utilities.GetHttpDocWrapper(sPostCommand, bUseWebproxy1, sResponse)
+        GetHttpDocWithLogin = Utilities.GetHttpDocWrapper(sPostCommand, False, sResponse)
 
     End Function
 

@@ -11,49 +11,49 @@ Partial Class clsJob
 
     'Create post method
     Protected Sub MakeUpload()
-        Dim line1 As Text.StringBuilder = New Text.StringBuilder()
+        Dim formBody As Text.StringBuilder = New Text.StringBuilder()
         Dim strLine As String, fields() As String, strMsg As String
         Dim strTag As String, values() As String, objTag As Object
         Try
 
-            line1.Append("--")
-            line1.Append(strBoundary)
-            line1.Append(Chr(13) & Chr(10))
-            line1.Append(strContent)
-            line1.Append("""FORMVER""")
-            line1.Append(Chr(13) & Chr(10))
-            line1.Append(Chr(13) & Chr(10))
-            line1.Append("1.01")
-            line1.Append(Chr(13) & Chr(10))
+            formBody.Append("--")
+            formBody.Append(strBoundary)
+            formBody.Append(vbCrLf)
+            formBody.Append(strContent)
+            formBody.Append("""FORMVER""")
+            formBody.Append(vbCrLf)
+            formBody.Append(vbCrLf)
+            formBody.Append("1.01")
+            formBody.Append(vbCrLf)
 
-            ' The USERID value comes from spoofable(0), not from mascot_user_id, so spoofable must
+            ' The USERID value comes from spoof_list(0), not from mascot_user_id, so spoof_list must
             ' hold at least one element here.
             If mascot_user_id IsNot Nothing Then
-                line1.Append("--")
-                line1.Append(strBoundary)
-                line1.Append(Chr(13) & Chr(10))
-                line1.Append(strContent)
-                line1.Append(Chr(34))
-                line1.Append("USERID")
-                line1.Append(Chr(34))
-                line1.Append(Chr(13) & Chr(10))
-                line1.Append(Chr(13) & Chr(10))
-                line1.Append(CStr(spoofable(0).user_id))
-                line1.Append(Chr(13) & Chr(10))
+                formBody.Append("--")
+                formBody.Append(strBoundary)
+                formBody.Append(vbCrLf)
+                formBody.Append(strContent)
+                formBody.Append(Chr(34))
+                formBody.Append("USERID")
+                formBody.Append(Chr(34))
+                formBody.Append(vbCrLf)
+                formBody.Append(vbCrLf)
+                formBody.Append(CStr(spoof_list(0).user_id))
+                formBody.Append(vbCrLf)
             End If
 
             If MultiSiteMods And import_filter = "Mascot Distiller" Then
-                line1.Append("--")
-                line1.Append(strBoundary)
-                line1.Append(Chr(13) & Chr(10))
-                line1.Append(strContent)
-                line1.Append(Chr(34))
-                line1.Append("MULTI_SITE_MODS")
-                line1.Append(Chr(34))
-                line1.Append(Chr(13) & Chr(10))
-                line1.Append(Chr(13) & Chr(10))
-                line1.Append("1")
-                line1.Append(Chr(13) & Chr(10))
+                formBody.Append("--")
+                formBody.Append(strBoundary)
+                formBody.Append(vbCrLf)
+                formBody.Append(strContent)
+                formBody.Append(Chr(34))
+                formBody.Append("MULTI_SITE_MODS")
+                formBody.Append(Chr(34))
+                formBody.Append(vbCrLf)
+                formBody.Append(vbCrLf)
+                formBody.Append("1")
+                formBody.Append(vbCrLf)
             End If
 
             If g_bparametersFromFile Then
@@ -80,20 +80,20 @@ Partial Class clsJob
                                     For Each objTag In tag_list
                                         strTag = objTag.ToString
                                         values = strTag.Split(Chr(0))
-                                        If fields(1) = values(0) Then fields(1) = CStr(values(1))
+                                        If fields(1) = values(0) Then fields(1) = values(1)
                                     Next
                                 End If
-                                line1.Append("--")
-                                line1.Append(strBoundary)
-                                line1.Append(Chr(13) & Chr(10))
-                                line1.Append(strContent)
-                                line1.Append(Chr(34))
-                                line1.Append(fields(0))
-                                line1.Append(Chr(34))
-                                line1.Append(Chr(13) & Chr(10))
-                                line1.Append(Chr(13) & Chr(10))
-                                line1.Append(fields(1))
-                                line1.Append(Chr(13) & Chr(10))
+                                formBody.Append("--")
+                                formBody.Append(strBoundary)
+                                formBody.Append(vbCrLf)
+                                formBody.Append(strContent)
+                                formBody.Append(Chr(34))
+                                formBody.Append(fields(0))
+                                formBody.Append(Chr(34))
+                                formBody.Append(vbCrLf)
+                                formBody.Append(vbCrLf)
+                                formBody.Append(fields(1))
+                                formBody.Append(vbCrLf)
                             End If
                         End If
                     End While
@@ -122,33 +122,33 @@ Partial Class clsJob
                                     If strField = "COM" Then
                                         tagged_search_title = CStr(rowParamsValue)
                                     Else
-                                        If CStr(strField) = "USERNAME" Or CStr(strField) = "USEREMAIL" Then
+                                        If strField = "USERNAME" Or strField = "USEREMAIL" Then
                                             For Each objTag In tag_list
                                                 strTag = objTag.ToString
                                                 values = strTag.Split(Chr(0))
                                                 If rowParamsValue = values(0) Then rowParamsValue = values(1)
                                             Next
                                         End If
-                                        line1.Append("--")
-                                        line1.Append(strBoundary)
-                                        line1.Append(Chr(13) & Chr(10))
-                                        line1.Append(strContent)
-                                        line1.Append(Chr(34))
-                                        line1.Append(strField)
-                                        line1.Append(Chr(34))
-                                        line1.Append(Chr(13) & Chr(10))
-                                        line1.Append(Chr(13) & Chr(10))
+                                        formBody.Append("--")
+                                        formBody.Append(strBoundary)
+                                        formBody.Append(vbCrLf)
+                                        formBody.Append(strContent)
+                                        formBody.Append(Chr(34))
+                                        formBody.Append(strField)
+                                        formBody.Append(Chr(34))
+                                        formBody.Append(vbCrLf)
+                                        formBody.Append(vbCrLf)
                                         ' Numbers are written with the invariant culture, so 0.5
                                         ' is sent as "0.5" on any locale.
                                         Select Case .Field(strField).Type
                                             Case eDaemonDataFieldType.DaemonDataTypeLongInt, eDaemonDataFieldType.DaemonDataTypeSmallInt
-                                                line1.Append(CInt(rowParamsValue).ToString(System.Globalization.CultureInfo.InvariantCulture))
+                                                formBody.Append(CInt(rowParamsValue).ToString(System.Globalization.CultureInfo.InvariantCulture))
                                             Case eDaemonDataFieldType.DaemonDataTypeSingle
-                                                line1.Append(CSng(rowParamsValue).ToString(System.Globalization.CultureInfo.InvariantCulture))
+                                                formBody.Append(CSng(rowParamsValue).ToString(System.Globalization.CultureInfo.InvariantCulture))
                                             Case Else
-                                                line1.Append(rowParamsValue)
+                                                formBody.Append(rowParamsValue)
                                         End Select
-                                        line1.Append(Chr(13) & Chr(10))
+                                        formBody.Append(vbCrLf)
                                     End If
                                 End If
                             Next
@@ -156,10 +156,10 @@ Partial Class clsJob
                     End If
                 End Using
             End If
-            strMimeProto = line1.ToString()
+            strMimeProto = formBody.ToString()
         Catch ex As Exception
             strMsg = "(MDS1015) " & ex.Message
-            g_Log.AddEvent(MascotLog.eEventLevel.MDSevError, uID, task_label, " ", strMsg)
+            g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, " ", strMsg)
         End Try
 
     End Sub
@@ -209,10 +209,10 @@ Partial Class clsJob
         Select Case LCase(strStatus)
             Case "problem"
                 ' Logged on every poll with no change of state.
-                g_Log.AddEvent(MascotLog.eEventLevel.MDSevError, uID, task_label, my_data_file, "(MDS1148) " & rest)
+                g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, "(MDS1148) " & rest)
                 Exit Sub
             Case "unknown_id"
-                g_Log.AddEvent(MascotLog.eEventLevel.MDSevError, uID, task_label, my_data_file, "(MDS1149) Invalid task ID")
+                g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, "(MDS1149) Invalid task ID")
                 If System.IO.File.Exists(rover_path) And import_filter = "Mascot Distiller" Then
                     StatusInfo.StatusMsg = "Invalid task ID"
                     UpdateDistillerSearchStatus(StatusInfo)
@@ -222,7 +222,7 @@ Partial Class clsJob
             Case "id_assigned"
                 ' 4 / 24 of a day is 4 hours since submission.
                 If Date.FromOADate(Now.ToOADate - my_job_submitted.ToOADate) > Date.FromOADate(4 / 24) Then
-                    g_Log.AddEvent(MascotLog.eEventLevel.MDSevError, uID, task_label, my_data_file, "(MDS1150) Failed to reach queued or running status after 4 hours")
+                    g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, "(MDS1150) Failed to reach queued or running status after 4 hours")
                     If System.IO.File.Exists(rover_path) And import_filter = "Mascot Distiller" Then
                         StatusInfo.StatusMsg = "Failed to reach queued or running status after 4 hours"
                         UpdateDistillerSearchStatus(StatusInfo)
@@ -254,18 +254,18 @@ Partial Class clsJob
                     End If
                 End If
 
-                g_Log.AddEvent(MascotLog.eEventLevel.MDSevInformational, uID, task_label, my_data_file, "Search completed")
+                g_Log.AddEvent(MascotLog.eEventLevel.eInformation, uID, task_label, my_data_file, "Search completed")
                 FollowUp(0)
                 Exit Sub
             Case "error"
-                g_Log.AddEvent(MascotLog.eEventLevel.MDSevWarning, uID, task_label, my_data_file, "Search completed (with error)")
+                g_Log.AddEvent(MascotLog.eEventLevel.eWarning, uID, task_label, my_data_file, "Search completed (with error)")
                 ' A missing or non-numeric code after "error=" raises an error. It is logged as
                 ' MDS1016 and FollowUp is not called, so the same status is met again on the next
                 ' poll.
                 FollowUp(CShort(rest))
                 Exit Sub
             Case "searchcontrol-error"
-                g_Log.AddEvent(MascotLog.eEventLevel.MDSevError, uID, task_label, my_data_file, "(MDS1151) Error return from ms-searchcontrol.exe: " & rest)
+                g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, "(MDS1151) Error return from ms-searchcontrol.exe: " & rest)
                 Exit Sub
             Case Else
         End Select
@@ -273,7 +273,7 @@ Partial Class clsJob
 
 Err_SearchRunning:
         strMsg = "(MDS1016) " & Err.Number & ": " & Err.Description
-        g_Log.AddEvent(MascotLog.eEventLevel.MDSevError, uID, task_label, my_data_file, strMsg)
+        g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, strMsg)
         ' Resumes at a label that turns error handling off before leaving.
         Resume Exit_SearchRunning
 Exit_SearchRunning:
@@ -315,7 +315,7 @@ Exit_SearchRunning:
         End If
         If Not GetHttpDocWithLogin(task_mascot_url, strLine, strResults) Then
             strLine = "(MDS1185) Possible timeout waiting for result summary. Will try again in 1 hour."
-            g_Log.AddEvent(MascotLog.eEventLevel.MDSevWarning, uID, task_label, my_data_file, strLine)
+            g_Log.AddEvent(MascotLog.eEventLevel.eWarning, uID, task_label, my_data_file, strLine)
             Exit Function
         End If
         Dim delim As String
@@ -373,7 +373,7 @@ Exit_SearchRunning:
             ' Neither terminator was seen, so the response is treated as truncated.
             If Not ParseResult Then
                 strLine = "(MDS1179) Possible timeout waiting for result summary. Will try again in 1 hour."
-                g_Log.AddEvent(MascotLog.eEventLevel.MDSevWarning, uID, task_label, my_data_file, strLine)
+                g_Log.AddEvent(MascotLog.eEventLevel.eWarning, uID, task_label, my_data_file, strLine)
                 Exit Function
             End If
             ' For full results, selectpeptides is read only from the last line that contains "=",
@@ -434,7 +434,7 @@ Exit_SearchRunning:
         Exit Function
 
 Failed_ParseResult:
-        g_Log.AddEvent(MascotLog.eEventLevel.MDSevError, uID, task_label, my_data_file, "(MDS1152) Failed to parse response from ms-searchcontrol.exe: last 250 characters are in result description field")
+        g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, "(MDS1152) Failed to parse response from ms-searchcontrol.exe: last 250 characters are in result description field")
         strFileName = " "
         strDatabase = " "
         strAccession = "<error>"
@@ -445,7 +445,7 @@ Failed_ParseResult:
 
 Err_ParseResult:
         strLine = "(MDS1018) " & Err.Number & ": " & Err.Description
-        g_Log.AddEvent(MascotLog.eEventLevel.MDSevError, uID, task_label, my_data_file, strLine)
+        g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, strLine)
         Return True
     End Function
 
@@ -485,7 +485,7 @@ Err_ParseResult:
 
 Err_HangOnStatus:
         strMsg = "(MDS1019) " & Err.Number & ": " & Err.Description
-        g_Log.AddEvent(MascotLog.eEventLevel.MDSevError, uID, task_label, my_data_file, strMsg)
+        g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, strMsg)
 
     End Sub
 End Class

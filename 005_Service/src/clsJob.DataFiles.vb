@@ -15,11 +15,11 @@ Partial Friend Class clsJob
     '------------------------------------------------------------------------------------
     Public Function ServiceGeneric() As Boolean
 
-        Console.WriteLine(Now() & " " & CType(uID, String) & " Enter ServiceGeneric")
+        Console.WriteLine(Now() & " " & uID & " Enter ServiceGeneric")
         ' A pause request is checked before the exit state, so even an import that has already
         ' finished is abandoned.
         If PleasePause Then
-            g_Log.AddEvent(MascotLog.eEventLevel.INFO_MSG, uID, task_label, my_data_file, "Import abandoned", False)
+            g_Log.AddEvent(MascotLog.eEventLevel.eInformation, uID, task_label, my_data_file, "Import abandoned", False)
             PleasePause = False
             PauseTask()
             my_job_import_generic = False
@@ -76,28 +76,28 @@ Partial Friend Class clsJob
                 Catch ex As Exception
                 End Try
             End If
-            If File.Exists(Me.MungFilePath(My_Data_Path, import_filter_output_extension)) Then
+            If File.Exists(Me.MungFilePath(my_data_path, import_filter_output_extension)) Then
                 ' Output of 3 bytes or fewer is treated as zero length.
-                If New FileInfo(Me.MungFilePath(My_Data_Path, import_filter_output_extension)).Length > 3 Then
-                    upload_path = Me.MungFilePath(Me.My_Data_Path, import_filter_output_extension)
+                If New FileInfo(Me.MungFilePath(my_data_path, import_filter_output_extension)).Length > 3 Then
+                    upload_path = Me.MungFilePath(Me.my_data_path, import_filter_output_extension)
                     m_CurrentFile.peak_list = upload_path
                     If Not TryToUpdate(Me.m_Filelist) Then
                         Return AbandonGeneric()
                     End If
                 Else
-                    g_Log.AddEvent(MascotLog.eEventLevel.WARNING_MSG, uID, task_label, my_data_file, "(MDS1163) Zero length output from " & Me.import_filter_description, False)
+                    g_Log.AddEvent(MascotLog.eEventLevel.eWarning, uID, task_label, my_data_file, "(MDS1163) Zero length output from " & Me.import_filter_description, False)
                 End If
             Else
-                g_Log.AddEvent(MascotLog.eEventLevel.WARNING_MSG, uID, task_label, my_data_file, "(MDS1164) No output from " & Me.import_filter_description, False)
+                g_Log.AddEvent(MascotLog.eEventLevel.eWarning, uID, task_label, my_data_file, "(MDS1164) No output from " & Me.import_filter_description, False)
             End If
         Else
-            g_Log.AddEvent(MascotLog.eEventLevel.WARNING_MSG, uID, task_label, my_data_file, "(MDS1165) " & Me.import_filter_description & " exited without error message, presume crashed", False)
+            g_Log.AddEvent(MascotLog.eEventLevel.eWarning, uID, task_label, my_data_file, "(MDS1165) " & Me.import_filter_description & " exited without error message, presume crashed", False)
         End If
 
         If Me.upload_path = "" Then
             ' This is the same fixed date that AbandonSearch writes. The row is stored before the
             ' class-level delay is set.
-            m_CurrentFile.next_action = #1/1/2001 1:01:01 AM#
+            m_CurrentFile.next_action = dtYearZero
             If Not TryToUpdate(Me.m_Filelist) Then
                 Return AbandonGeneric()
             End If
@@ -107,7 +107,7 @@ Partial Friend Class clsJob
             Return False
         End If
 
-        g_Log.AddEvent(MascotLog.eEventLevel.INFO, uID, task_label, my_data_file, "End processing with " & Me.import_filter_description, False)
+        g_Log.AddEvent(MascotLog.eEventLevel.eInformation, uID, task_label, my_data_file, "End processing with " & Me.import_filter_description, False)
         Return True
 
     End Function
@@ -127,7 +127,7 @@ Partial Friend Class clsJob
         Dim intIndex As Short
         ' Only PMF searches are filtered; any other search type returns sData as passed.
         If UCase(Me.GetSearchParameterValue("SEARCH", sData)) = "PMF" Then
-            g_Log.AddEvent(MascotLog.eEventLevel.INFO, uID, task_label, my_data_file, "Filtering out stop masses", False)
+            g_Log.AddEvent(MascotLog.eEventLevel.eInformation, uID, task_label, my_data_file, "Filtering out stop masses", False)
             ' Selects the column of the stop mass file: 0 for monoisotopic, 1 for any other mass
             ' type.
             If UCase(Me.GetSearchParameterValue("MASS", sData)) = "MONOISOTOPIC" Then
@@ -218,7 +218,7 @@ Partial Friend Class clsJob
 FilterOutStopMasses_Err:
         Dim strErrMessage As String
         strErrMessage = "(MDS1039) " & Err.Number & ": " & Err.Description
-        g_Log.AddEvent(MascotLog.eEventLevel.WARNING_MSG, uID, task_label, my_data_file, strErrMessage, False)
+        g_Log.AddEvent(MascotLog.eEventLevel.eWarning, uID, task_label, my_data_file, strErrMessage, False)
     End Sub
 
     '------------------------------------------------------------------------------------
@@ -292,7 +292,7 @@ FilterOutStopMasses_Err:
 GetSearchParameterValue_Err:
         Dim strErrMessage As String
         strErrMessage = "(MDS1040) " & Err.Number & ": " & Err.Description
-        g_Log.AddEvent(MascotLog.eEventLevel.WARNING_MSG, uID, task_label, " ", strErrMessage, False)
+        g_Log.AddEvent(MascotLog.eEventLevel.eWarning, uID, task_label, " ", strErrMessage, False)
         Exit Function
     End Function
 
@@ -359,7 +359,7 @@ GetSearchParameterValue_Err:
 FindFileError:
         Dim strErrMessage As String
         strErrMessage = "(MDS1058) " & Err.Number & ": " & Err.Description
-        g_Log.AddEvent(MascotLog.eEventLevel.WARNING_MSG, uID, task_label, " ", strErrMessage, False)
+        g_Log.AddEvent(MascotLog.eEventLevel.eWarning, uID, task_label, " ", strErrMessage, False)
         FindFile = i
         Exit Function
 
@@ -419,7 +419,7 @@ FindFileError:
             sList = Split(filter_options, ",")
             If IsArray(sList) Then
                 'Have to flag Distiller options for safety, since data file may be in folder, so OK to import
-                If CInt(sList(1)) = 2 Or CInt(sList(1)) = 5 Or CInt(sList(1)) = 6 Or CInt(sList(1)) = 9 Or CInt(sList(1)) = 12 Or CInt(sList(1)) = 13 Then
+                If CInt(sList(1)) = mdroDataSourceFormatMasslynx Or CInt(sList(1)) = mdroDataSourceFormatBrukerTof Or CInt(sList(1)) = mdroDataSourceFormatBrukerTrap Or CInt(sList(1)) = mdroDataSourceFormatAgilentTrap Or CInt(sList(1)) = mdroDataSourceFormatBrukerBAF Or CInt(sList(1)) = mdroDataSourceFormatAgilentQTof Then
                     DataFileIsFolder = True
                 End If
             End If
@@ -435,8 +435,8 @@ DataFileIsFolderExit:
         Dim sMsg As String
 
         my_job_searching = False
-        g_Log.AddEvent(MascotLog.eEventLevel.WARNING_MSG, uID, task_label, my_data_file, "(MDS1166) Abandoning search", False)
-        m_CurrentFile.next_action = #1/1/2001 1:01:01 AM#
+        g_Log.AddEvent(MascotLog.eEventLevel.eWarning, uID, task_label, my_data_file, "(MDS1166) Abandoning search", False)
+        m_CurrentFile.next_action = dtYearZero
         ' If the row cannot be stored, the method returns without pausing.
         If Not TryToUpdate(Me.m_Filelist) Then
             Exit Sub
@@ -452,7 +452,7 @@ DataFileIsFolderExit:
 
 AbandonSearchError:
         sMsg = "(MDS1065) " & Err.Number & ": " & Err.Description
-        g_Log.AddEvent(MascotLog.eEventLevel.WARNING_MSG, uID, task_label, my_data_file, sMsg, False)
+        g_Log.AddEvent(MascotLog.eEventLevel.eWarning, uID, task_label, my_data_file, sMsg, False)
         Resume AbandonSearchCleanup
 
 ' After an error the task is paused whether or not a pause was requested.
@@ -474,12 +474,11 @@ AbandonSearchCleanup:
     Protected Function Verify4Monitor(ByVal filename As String) As Integer
 
         '------------ Search folder ------------
-        Dim blnResultFiles As New StringDictionary
-        Dim blnResultFolders As New StringDictionary
+        Dim found_files As New StringDictionary
+        Dim known_files As New StringDictionary
 
         Dim iFile As Short
         Dim i As Integer
-        Dim mgv As Object
         Dim iTest As Short
         Dim size_test As Integer = 0
         Dim f As String
@@ -491,24 +490,23 @@ AbandonSearchCleanup:
 
         If Directory.Exists(filename) = True Then
             Try
-                ' The found files are collected in blnResultFiles. blnResultFolders starts empty,
+                ' The found files are collected in found_files. known_files starts empty,
                 ' so every file found is added.
-                i = Me.FindFile(filename, "*", blnResultFolders, blnResultFiles, True, False)
+                i = Me.FindFile(filename, "*", known_files, found_files, True, False)
                 size_test = TruncateLong(GetFolderSize(filename, True))
             Catch ex As Exception
-                g_Log.AddEvent(MascotLog.eEventLevel.WARNING_MSG, uID, task_label, filename, "(MDS1178) " & ex.Message, False)
+                g_Log.AddEvent(MascotLog.eEventLevel.eWarning, uID, task_label, filename, "(MDS1178) " & ex.Message, False)
                 Exit Function
             End Try
         ElseIf File.Exists(filename) = True Then
-            blnResultFiles.Add(filename, filename)
+            found_files.Add(filename, filename)
             size_test = TruncateLong((New FileInfo(filename)).Length)
         Else
             Exit Function
         End If
 
-        mgv = blnResultFiles.Keys
         Try
-            For Each f In blnResultFiles.Keys
+            For Each f In found_files.Keys
                 iFile = FreeFile()
                 FileOpen(iFile, f, OpenMode.Input, OpenAccess.Read, OpenShare.Shared)
                 FileClose(iFile)
@@ -520,7 +518,7 @@ AbandonSearchCleanup:
             GoTo LoopExit
         Catch ex As Exception
             sMessage = "(MDS1066) " & ex.Message
-            g_Log.AddEvent(MascotLog.eEventLevel.WARNING_MSG, uID, task_label, filename, sMessage, False)
+            g_Log.AddEvent(MascotLog.eEventLevel.eWarning, uID, task_label, filename, sMessage, False)
             Return -size_test
         End Try
 LoopExit:
@@ -608,7 +606,7 @@ LoopExit:
 bytes2getError:
         Dim strMsg As String
         strMsg = "(MDS1073) " & Err.Number & ": " & Err.Description
-        g_Log.AddEvent(MascotLog.eEventLevel.WARNING_MSG, uID, task_label, my_data_file, strMsg, False)
+        g_Log.AddEvent(MascotLog.eEventLevel.eWarning, uID, task_label, my_data_file, strMsg, False)
         Resume bytes2getCleanup
 
 bytes2getCleanup:

@@ -20,7 +20,7 @@ Partial Friend Class clsJob
     Protected Sub MakeTags()
 
         ' On failure the error is logged and tag_list keeps whatever tags were added before it, so
-        ' a missing spoofable(0) leaves only the first five.
+        ' a missing spoof_list(0) leaves only the first five.
         On Error GoTo L0
 
         tag_list = New Collection
@@ -30,15 +30,15 @@ Partial Friend Class clsJob
         tag_list.Add("<localhost>" & Chr(0) & myComputerName)
         tag_list.Add("<localuser>" & Chr(0) & myUserName)
         tag_list.Add("<msm_user_name>" & Chr(0) & msm_user_name)
-        tag_list.Add("<mascot_user_id>" & Chr(0) & CStr(spoofable(0).user_id))
-        tag_list.Add("<mascot_user_name>" & Chr(0) & spoofable(0).user_name)
-        tag_list.Add("<mascot_user_full_name>" & Chr(0) & spoofable(0).user_full_name)
-        tag_list.Add("<mascot_user_email>" & Chr(0) & spoofable(0).user_email)
+        tag_list.Add("<mascot_user_id>" & Chr(0) & CStr(spoof_list(0).user_id))
+        tag_list.Add("<mascot_user_name>" & Chr(0) & spoof_list(0).user_name)
+        tag_list.Add("<mascot_user_full_name>" & Chr(0) & spoof_list(0).user_full_name)
+        tag_list.Add("<mascot_user_email>" & Chr(0) & spoof_list(0).user_email)
 
         Exit Sub
 
 L0:
-        g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.Error, uID, task_label, " ", "(MDS1028) " & Err.Number & ": " & Err.Description, False)
+        g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.eError, uID, task_label, " ", "(MDS1028) " & Err.Number & ": " & Err.Description, False)
 
     End Sub
 
@@ -107,7 +107,7 @@ L0:
 
             ' 3 is FILE_NOTIFY_CHANGE_FILE_NAME or FILE_NOTIFY_CHANGE_DIR_NAME, so only creates,
             ' deletes and renames signal, not writes.
-            Dim wfcn_sent As Integer = &H3
+            Dim wfcn_sent As Integer = FILE_NOTIFY_CHANGE_FILE_NAME Or FILE_NOTIFY_CHANGE_DIR_NAME
             hWatched = 0 ' Set global SPY
             ' Watching just the directory is more reliable than watching the subtree in NT4
             ' See Q214352
@@ -115,7 +115,7 @@ L0:
             If hWatched = 1 Then
                 hWatched = 0
             End If
-            If hWatched = &HFFFFFFFF Then
+            If hWatched = INVALID_HANDLE_VALUE Then
                 ' INVALID_HANDLE_VALUE
                 hWatched = 0
             End If
@@ -149,14 +149,14 @@ L0:
                         If FirstTime And new_files_only Then
                             ' This fixed date marks a row as parked. Every loop below tests
                             ' next_action greater than it, so parked rows are never picked.
-                            .next_action = #1/1/2001 1:01:01 AM# 'Never
+                            .next_action = dtYearZero 'Never
                         Else
                             .next_action = Now
                             If Directory.Exists(data_file) Then
                                 Try
                                     .file_size = TruncateLong(GetFolderSize(data_file, False))
                                 Catch ex As Exception
-                                    g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.Warning, uID, task_label, " ", ex.Message, False)
+                                    g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.eWarning, uID, task_label, " ", ex.Message, False)
                                     ' -1 can never equal a positive size from Verify4Monitor, so
                                     ' this row is not ready until a later pass records a real
                                     ' size.
@@ -198,14 +198,14 @@ L0:
                     .task_UID = uID
                     .file_name = u_name
                     If FirstTime And new_files_only Then
-                        .next_action = #1/1/2001 1:01:01 AM# 'Never
+                        .next_action = dtYearZero 'Never
                     Else
                         .next_action = Now
                         If Directory.Exists(data_file) Then
                             Try
                                 .file_size = TruncateLong(GetFolderSize(data_file, False))
                             Catch ex As Exception
-                                g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.Warning, uID, task_label, " ", ex.Message, False)
+                                g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.eWarning, uID, task_label, " ", ex.Message, False)
                                 .file_size = -1
                             End Try
                         Else
@@ -254,7 +254,7 @@ cleanup:
 
         For Each m_CurrentFile In m_Filelist
             Dim file_status2 As Integer
-            If m_CurrentFile.next_action.Value > #1/1/2001 1:01:01 AM# Then
+            If m_CurrentFile.next_action.Value > dtYearZero Then
                 Dim now_ As Date
                 Dim last_check As Date
                 now_ = Now()
@@ -324,7 +324,7 @@ finished:
 
         For Each m_CurrentFile In m_Filelist
             ' Rows with a peak list or intermediate are taken first, whatever their file state.
-            If m_CurrentFile.next_action > #1/1/2001 1:01:01 AM# Then
+            If m_CurrentFile.next_action > dtYearZero Then
                 ' Since the action is past due, see if the file is ready to execute.
                 ' Jump in front of any files which require unpacking.
                 If GetFieldOrDefault(m_CurrentFile.intermediate, "") > "" Or _
@@ -345,9 +345,9 @@ finished:
                     next_class_action = m_CurrentFile.next_action
                     Exit For
                 Else
-                    g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.Error, uID, task_label, " ", "(MDS1156) " & m_CurrentFile.file_name & " does not exist", False)
+                    g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.eError, uID, task_label, " ", "(MDS1156) " & m_CurrentFile.file_name & " does not exist", False)
                     ' The old file_status=0 case from MonitorPrep, just bump it to the back of the queue.
-                    m_CurrentFile.next_action = #1/1/2001 1:01:01 AM#
+                    m_CurrentFile.next_action = dtYearZero
                     If Not TryToUpdate(m_Filelist) Then
                         FollowerPrep = False
                         GoTo L1
@@ -366,7 +366,7 @@ L1:
         Exit Function
 
 L0:
-        g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.Error, uID, task_label, " ", "(MDS1030) " & Err.Number & ": " & Err.Description, False)
+        g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.eError, uID, task_label, " ", "(MDS1030) " & Err.Number & ": " & Err.Description, False)
         next_class_action = DateTime.FromOADate(Now.ToOADate + (follower_action_delay / 3600 / 24))
 
     End Function
@@ -387,7 +387,7 @@ L0:
         For Each m_CurrentFile In m_Filelist
             ' do_batch becomes True only when a row is chosen; parking rows or failing leaves it
             ' False.
-            If m_CurrentFile.next_action > #1/1/2001 1:01:01 AM# Then
+            If m_CurrentFile.next_action > dtYearZero Then
                 If import_filter = "ABSciexMSDC" And Right(UCase(m_CurrentFile.file_name), 5) <> ".WIFF" Then
                     ' Filter ABSciexMSDC requires that the follower be the .wiff file.
                     ' Keep waiting for the .wiff file to be unpacked.
@@ -406,9 +406,9 @@ L0:
                     next_class_action = m_CurrentFile.next_action
                     Exit For
                 Else
-                    g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.Error, uID, task_label, " ", "(MDS1157) " & m_CurrentFile.file_name & " does not exist or is empty", False)
+                    g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.eError, uID, task_label, " ", "(MDS1157) " & m_CurrentFile.file_name & " does not exist or is empty", False)
                     ' The old file_status=0 case from MonitorPrep, just bump it to the back of the queue.
-                    m_CurrentFile.next_action = #1/1/2001 1:01:01 AM#
+                    m_CurrentFile.next_action = dtYearZero
                     If Not TryToUpdate(m_Filelist) Then
                         ' Returns False because any chosen row would already have left the loop.
                         BatchPrep = do_batch
@@ -422,7 +422,7 @@ L1:
         Exit Function
 
 L0:
-        g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.Error, uID, task_label, " ", "(MDS1031) " & Err.Number & ": " & Err.Description, False)
+        g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.eError, uID, task_label, " ", "(MDS1031) " & Err.Number & ": " & Err.Description, False)
         BatchPrep = do_batch
 
     End Function
@@ -491,7 +491,7 @@ L0:
         Exit Sub
 
 L0:
-        g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.Error, uID, task_label, my_data_file, "(MDS1033) " & Err.Number & ": " & Err.Description, False)
+        g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.eError, uID, task_label, my_data_file, "(MDS1033) " & Err.Number & ": " & Err.Description, False)
     End Sub
 
     Protected Function SlurpCompleteFile(ByRef infile As String) As String
@@ -516,7 +516,7 @@ L0:
         Return str
 
 L0:
-        g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.Error, uID, task_label, my_data_file, "(MDS1068) " & Err.Number & ": " & Err.Description, False)
+        g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.eError, uID, task_label, my_data_file, "(MDS1068) " & Err.Number & ": " & Err.Description, False)
         ' Resume clears the error state before the cleanup, which closes the file only if it was
         ' opened.
         Resume L1
