@@ -1,5 +1,5 @@
 // Stand-in for the Telerik WinForms controls (Telerik.WinControls, Telerik.WinControls.UI) that
-// 001_App uses. Each derives from the WinForms class it stands for; the ones 001 only declares
+// App uses. Each derives from the WinForms class it stands for; the ones App only declares
 // are shells.
 using System.ComponentModel;
 using System.Drawing;
