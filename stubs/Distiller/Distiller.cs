@@ -1,9 +1,9 @@
-// Stand-in for the peak-picking ("Distiller") COM library that 005_Service creates through
+// Stand-in for the peak-picking ("Distiller") COM library that Service creates through
 // `Imports mdroapi`: the classes, members and enumerations the service calls, nothing more.
 // There is no licence to be had here: AgentMgr.Register and AgentMgr.Probe always refuse, so the
 // service's TestForDistiller reports no licence and Distiller tasks are refused (Error 9014).
 // Every call that would need a licensed session (opening data, peak picking, projects) refuses
-// the same way. The enumeration values mirror the Short constants in 005's modGlobal.vb.
+// the same way. The enumeration values mirror the Short constants in Service's modGlobal.vb.
 using System;
 using System.Runtime.InteropServices;
 

@@ -1,5 +1,5 @@
 /*
- * Stand-in for the four kernel32 change-notification calls 005_Service's monitor tasks make
+ * Stand-in for the four kernel32 change-notification calls Service's monitor tasks make
  * (modGlobal.vb: FindFirstChangeNotificationA, FindNextChangeNotification, WaitForSingleObject,
  * FindCloseChangeNotification). Linux has no such calls; Mono loads this library (libkernel32.so
  * beside the engine) for "kernel32". A handle remembers its folder, whether the sub-folders are

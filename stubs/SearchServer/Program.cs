@@ -1,4 +1,4 @@
-// Stand-in for the search server's CGI interface that 005_Service (the processing service) calls
+// Stand-in for the search server's CGI interface that Service (the processing service) calls
 // over HTTP: get_params.pl, login.pl, client.pl, the search POST to the action string handed out by
 // client.pl?create_task_id, ms-geterror.exe and export_dat_2.pl, in the formats the service parses.
 // It is no real scoring engine: queries and masses are read from the uploaded peak list, matched
