@@ -34,26 +34,10 @@ Public Class MascotLog
         eInformation = 0
         eWarning = 1
         eError = 2
-        ' The same three levels under the names the callers use.
-        Information = eInformation
-        Info = eInformation
-        INFO_MSG = eInformation
+        ' The levels under the names the Distiller checks use.
         INF = eInformation
         NORM = eInformation
-        Status = eInformation
-        evInfo = eInformation
-        MDSevInformational = eInformation
-        INFORMATIONLEVEL = eInformation
-        Warning = eWarning
-        WARNING_MSG = eWarning
-        RunWarning = eWarning
-        MDSevWarning = eWarning
-        WARNINGLEVEL = eWarning
-        [Error] = eError
         ERR = eError
-        evError = eError
-        FatalError = eError
-        MDSevError = eError
         ERRORLEVEL = eError
     End Enum
 

@@ -24,7 +24,7 @@ Public Class LogTests
         Dim sFile As String = NewFile()
         Using log As New MascotLog(True, ConnectString(sFile, iEngine), iEngine)
             log.Open(FileAccess.Write)
-            log.AddEvent(MascotLog.eEventLevel.RunWarning, 3, "label", "a,b.raw", "first" & vbLf & "line")
+            log.AddEvent(MascotLog.eEventLevel.eWarning, 3, "label", "a,b.raw", "first" & vbLf & "line")
             log.AddEvent("second")
         End Using
 
@@ -61,7 +61,7 @@ Public Class LogTests
         Dim sDir As String = NewAppDataPath()
         Using log As New MascotLog(True, ConnectString(NewFile(False), 5), 5)
             log.Open(FileAccess.Write)
-            log.AddEvent(MascotLog.eEventLevel.Error, 0, " ", " ", "kept")
+            log.AddEvent(MascotLog.eEventLevel.eError, 0, " ", " ", "kept")
         End Using
         Assert.EndsWith("kept", File.ReadAllLines(Path.Combine(sDir, "Mascot_Daemon_Event_Log.csv")).Last())
     End Sub
