@@ -121,8 +121,7 @@ End Class
 
 ''' <summary>
 ''' The event table as a list of DaemonEventRow, following the load, find and write pattern of
-''' DaemonHeartbeatTable. MascotLog names it dsMascotDaemon.DaemonEventTable (a project alias of
-''' this namespace).
+''' DaemonHeartbeatTable.
 ''' </summary>
 Public Class DaemonEventTable
     Inherits List(Of DaemonEventRow)

@@ -12,7 +12,7 @@ Imports System.IO
 ''' 	to the DAEMON_EVENT SQL table.
 ''' 	Requires:
 ''' 		MascotDataAccess.MascotDBConnection;
-''' 		MascotDataAccess.dsMascotDaemonTableAdapters.DaemonEventTableTableAdapter
+''' 		DaemonEventTable
 ''' </remarks>
 Public Class MascotLog
     Implements IDisposable
@@ -260,10 +260,10 @@ Public Class MascotLog
             Using dbEvent As New MascotDBConnection(m_strADOConnect, m_iOdbcDbEngine)
                 'Create the table object that handles data acces
                 'this approach is included to be used with the Transaction
-                Dim EventTB As New dsMascotDaemon.DaemonEventTable(dbEvent)
+                Dim EventTB As New DaemonEventTable(dbEvent)
                 ' The connection from the Using block lives for this one event only, so each
                 ' logged event opens its own.
-                Dim EventRow As dsMascotDaemon.DaemonEventRow = EventTB.NewDaemonEventRow()
+                Dim EventRow As DaemonEventRow = EventTB.NewDaemonEventRow()
                 With EventRow
                     .user_name = Environment.UserName
                     .computer_name = Environment.MachineName
