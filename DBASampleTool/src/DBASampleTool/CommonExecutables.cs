@@ -163,11 +163,11 @@ namespace DBASampleTool
     /// <summary>
     /// Create view delegate
     /// </summary>
-    public delegate bool CreateViewDelegate(string viewName, string aliases, string description, string sqlExpresion);
+    public delegate bool CreateViewDelegate(string viewName, string aliases, string description, string sqlExpression);
     /// <summary>
     /// Alter view delegate
     /// </summary>
-    public delegate bool AlterViewDelefate(string viewName, string aliases, string description, string sqlExpression);
+    public delegate bool AlterViewDelegate(string viewName, string aliases, string description, string sqlExpression);
     /// <summary>
     /// Stored procedure API delegate
     /// </summary>

@@ -10,7 +10,7 @@ namespace DBASampleTool
     public class CreateViewForm : Form
     {
         private CreateViewDelegate createView;
-        private AlterViewDelefate alterView;
+        private AlterViewDelegate alterView;
         private TestViewDelegate testView;
         private bool alter;
         private TextBox textBoxName;
@@ -18,7 +18,7 @@ namespace DBASampleTool
         private TextBox textBoxDescription;
         private TextBox textBoxSql;
 
-        public CreateViewForm(CreateViewDelegate createView, AlterViewDelefate alterView, TestViewDelegate testView,
+        public CreateViewForm(CreateViewDelegate createView, AlterViewDelegate alterView, TestViewDelegate testView,
             CloseChildFormDelegate closeForm, bool alter)
         {
             this.createView = createView;
