@@ -45,8 +45,7 @@ Public Class CalendarExporter
         If Not (appointmentIsAllDayEvent.Length = 0) Then
             ' Boolean.ToString gives "True" or "False", which the importer's CBool turns back into
             ' a Boolean.
-            Dim propertyValue As String = appointment.IsAllDayEvent.ToString()
-            calObject.CalProperties.Add(CreateCalProperty(appointmentIsAllDayEvent, propertyValue))
+            calObject.CalProperties.Add(CreateCalProperty(appointmentIsAllDayEvent, appointment.IsAllDayEvent.ToString()))
         End If
     End Sub
 
