@@ -131,7 +131,7 @@ Partial Public Class SchedulerForm
     Friend WithEvents RadPageViewPage3 As Telerik.WinControls.UI.RadPageViewPage
     Friend WithEvents RadGridView1 As Telerik.WinControls.UI.RadGridView
     ''' <summary>
-    ''' This navigator carries generic ToolStripButtonN items. Unless a button is assigned to one of
+    ''' This navigator carries its standard items and the Save Data button. Unless a button is assigned to one of
     ''' the navigator's item properties, it does nothing to the rows on its own.
     ''' </summary>
     Friend WithEvents Sheet1BindingNavigator As System.Windows.Forms.BindingNavigator
@@ -448,7 +448,7 @@ Partial Public Class SchedulerForm
     Friend WithEvents RadButtonElement119 As Telerik.WinControls.UI.RadButtonElement
     ''' <summary>
     ''' Visual Basic ignores case, so this field name reads the same as the RadGridView type. It
-    ''' differs from RadGridView1 only by the digit. The declarations in this class spell every type
+    ''' differs from RadGridView1 only by the digit. The declarations in this class spell every Telerik type
     ''' with its full namespace, which keeps the field name out of type lookups.
     ''' </summary>
     Friend WithEvents radgridview As Telerik.WinControls.UI.RadGridView
