@@ -21,7 +21,7 @@ Public Class HttpRequestResponse
     Private UserName As String = Utilities.WebUserName
     Private UserPwd As String = Utilities.WebPassword
     Private ProxyServer As String = Utilities.InetProxy
-    Private ProxyUsrName As String = Utilities.ProxyUserName
+    Private ProxyUserName As String = Utilities.ProxyUserName
     Private ProxyUserPwd As String = Utilities.ProxyPassword
     Private RequestMethod As String = "GET"
     Private AccessType As Integer = Utilities.InetAccessType
@@ -73,10 +73,10 @@ Public Class HttpRequestResponse
     ''' </summary>
     Public Property PROXY_USERNAME() As String
         Get
-            Return ProxyUsrName
+            Return ProxyUserName
         End Get
         Set(ByVal Value As String)
-            ProxyUsrName = Value
+            ProxyUserName = Value
         End Set
     End Property
     ''' <summary>
@@ -143,7 +143,7 @@ Public Class HttpRequestResponse
         Dim NameValues As New NameValueCollection  'populate if collect any posts
         Dim httpClientBase As HttpBaseClass
 
-        httpClientBase = New HttpBaseClass(UserName, UserPwd, ProxyServer, ProxyUsrName, ProxyUserPwd, AccessType, ProtocolMinor, ContentType, Request)
+        httpClientBase = New HttpBaseClass(UserName, UserPwd, ProxyServer, ProxyUserName, ProxyUserPwd, AccessType, ProtocolMinor, ContentType, Request)
 
         ' Cleared first so a caller never sees a value left from a previous call.
         sResponse = ""
@@ -186,7 +186,7 @@ Public Class HttpRequestResponse
         Dim NameValues As New NameValueCollection  'populate if collect any posts
         Dim httpClientBase As HttpBaseClass
 
-        httpClientBase = New HttpBaseClass(UserName, UserPwd, ProxyServer, ProxyUsrName, ProxyUserPwd, AccessType, ProtocolMinor, ContentType, Request)
+        httpClientBase = New HttpBaseClass(UserName, UserPwd, ProxyServer, ProxyUserName, ProxyUserPwd, AccessType, ProtocolMinor, ContentType, Request)
 
 
         Try
