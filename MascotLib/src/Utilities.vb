@@ -262,7 +262,7 @@ Public Module Utilities
 			Throw New System.ApplicationException("StdOut and StdErr both false")
 		End If
 		Dim theProcess As New Process
-		Dim sTextLine As String = String.Empty
+		Dim sOutput As String = String.Empty
 		' starts a new process (no shell or cmd.exe is used)
 		Try
 			theProcess.StartInfo.UseShellExecute = False
@@ -282,16 +282,16 @@ Public Module Utilities
 			tStdErr = theProcess.StandardError.ReadToEndAsync()
 		End If
 		If bStdOut Then
-			sTextLine = theProcess.StandardOutput.ReadToEnd()
+			sOutput = theProcess.StandardOutput.ReadToEnd()
 		End If
 		If bStdErr Then
-			sTextLine += tStdErr.Result
+			sOutput += tStdErr.Result
 		End If
 
 		theProcess.WaitForExit()
 		theProcess.Dispose()
 
-		Return sTextLine
+		Return sOutput
 	End Function
 
 	''' <summary>
