@@ -20,17 +20,17 @@ Public Class DaemonParamsTable
 #Region "Public Methods"
 
     Public Function GetParameterSetWithLabel(ByVal sLabel As String) As DaemonParamsRow
-        Dim dvSearchParameters As DataSet
+        Dim dsSearchParameters As DataSet
         Dim retParam As DaemonParamsRow = Nothing
 
-        dvSearchParameters = m_ParameterSet.GetParameter(sLabel)
+        dsSearchParameters = m_ParameterSet.GetParameter(sLabel)
 
         ' Tables(0) assumes the query always returns at least one table, even when it has no rows.
-        Select Case dvSearchParameters.Tables(0).Rows.Count
+        Select Case dsSearchParameters.Tables(0).Rows.Count
             Case 0
                 ' nothing to add
             Case 1
-                retParam = CreateParameter(dvSearchParameters.Tables(0).Rows(0))
+                retParam = CreateParameter(dsSearchParameters.Tables(0).Rows(0))
             Case Else
                 Throw New ApplicationException("Too many rows returned from GetParameterSetWithlabel")
         End Select
@@ -103,7 +103,7 @@ Public Class DaemonParamsTable
 
 #End Region
 
-#Region " IDataSource "
+#Region " IDaemonDataSource "
 
     Private Const m_ksSource As String = "Mascot_Daemon_Parameters"
     Private m_ParameterSet As DaemonParamsMethods = Nothing
@@ -116,15 +116,15 @@ Public Class DaemonParamsTable
 
 
     Public Function Reload() As Integer Implements IDaemonDataSource.Reload
-        Dim dvParameterSet As DataSet
+        Dim dsParameterSet As DataSet
         Dim row As DataRow
 
         ' Clearing first means the list holds only what the database returns now. Unsaved edits to
         ' loaded rows are lost.
         Me.Clear()
-        dvParameterSet = m_ParameterSet.GetParameters()
+        dsParameterSet = m_ParameterSet.GetParameters()
 
-        For Each row In dvParameterSet.Tables(0).Rows
+        For Each row In dsParameterSet.Tables(0).Rows
             AddRow(row)
         Next
 
@@ -408,13 +408,13 @@ Public Class DaemonResultTable
     ''' task gives an empty list and 0.
     ''' </summary>
     Public Function LoadResultsForTask(ByVal iTaskID As Integer) As Integer
-        Dim dvResults As DataSet
+        Dim dsResults As DataSet
         Dim row As DataRow
         Me.Clear()
 
-        dvResults = m_Results.GetResultsForTask(iTaskID)
+        dsResults = m_Results.GetResultsForTask(iTaskID)
 
-        For Each row In dvResults.Tables(0).Rows
+        For Each row In dsResults.Tables(0).Rows
             AddRow(row)
         Next
 
@@ -469,15 +469,15 @@ Public Class DaemonResultTable
     ''' picking a row.
     ''' </summary>
     Public Function GetResultNumber(ByVal iResultNumber As Integer) As DaemonResultRow
-        Dim dvResults As DataSet
+        Dim dsResults As DataSet
         Dim result As DaemonResultRow = Nothing
-        dvResults = m_Results.GetResultNumber(iResultNumber)
+        dsResults = m_Results.GetResultNumber(iResultNumber)
 
-        Select Case dvResults.Tables(0).Rows.Count
+        Select Case dsResults.Tables(0).Rows.Count
             Case 0
                 ' nothing to add
             Case 1
-                result = CreateDaemonResult(dvResults.Tables(0).Rows(0))
+                result = CreateDaemonResult(dsResults.Tables(0).Rows(0))
             Case Else
                 Throw New ApplicationException("Too many rows returned from GetResult")
         End Select
@@ -535,14 +535,14 @@ Public Class DaemonResultTable
     End Property
 
     Public Function Reload() As Integer Implements IDaemonDataSource.Reload
-        Dim dvResults As DataSet
+        Dim dsResults As DataSet
         Dim row As DataRow
 
         ' Clearing first replaces any earlier load, including a per-task load from
         ' LoadResultsForTask.
         Me.Clear()
-        dvResults = m_Results.GetResults()
-        For Each row In dvResults.Tables(0).Rows
+        dsResults = m_Results.GetResults()
+        For Each row In dsResults.Tables(0).Rows
             AddRow(row)
         Next
         Reload = Me.Count
