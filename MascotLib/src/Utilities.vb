@@ -477,7 +477,7 @@ End Module
 Public Class UtilXmlAccess
 
 
-	' Note Namespace info for this doc is held in the Daemon_di_util.xsd file 
+	' Note Namespace info for this doc is held in the daemon_di_utils_1.xsd file 
 	' with the namespace changhed after import
 
 	' private vars
@@ -554,8 +554,7 @@ Public Class UtilXmlAccess
 			String.Format("//ddiu:utility[@name='{0}']", name), m_NsMgr)
 		Dim tmpDoc As New System.Xml.XmlDocument
 		tmpDoc.LoadXml(NewXML)
-		Dim tmpElement As System.Xml.XmlElement = tmpDoc.DocumentElement
-		Dim tmpNode As System.Xml.XmlNode = m_UtilXmlDoc.ImportNode(tmpElement, True)
+		Dim tmpNode As System.Xml.XmlNode = m_UtilXmlDoc.ImportNode(tmpDoc.DocumentElement, True)
 		m_UtilXmlDoc.DocumentElement.ReplaceChild(tmpNode, oldUtility)
 	End Sub
 
