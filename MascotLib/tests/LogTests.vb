@@ -18,7 +18,7 @@ End Module
 
 Public Class LogTests
 
-    <Theory, InlineData(5), InlineData(TestDb.ODBC)>
+    <Theory, InlineData(DBEngine.SQL_CE), InlineData(TestDb.ODBC)>
     Public Sub EventsGoToTheCsvFileAndTheEventTableAndReadBack(ByVal iEngine As Integer)
         Dim sDir As String = NewAppDataPath()
         Dim sFile As String = NewFile()
@@ -59,7 +59,7 @@ Public Class LogTests
     <Fact>
     Public Sub AFailedEventTableAddIsNotFatal()
         Dim sDir As String = NewAppDataPath()
-        Using log As New MascotLog(True, ConnectString(NewFile(False), 5), 5)
+        Using log As New MascotLog(True, ConnectString(NewFile(False), DBEngine.SQL_CE), DBEngine.SQL_CE)
             log.Open(FileAccess.Write)
             log.AddEvent(MascotLog.eEventLevel.eError, 0, " ", " ", "kept")
         End Using

@@ -5,7 +5,7 @@ Imports Xunit
 ' The task database jobs through the tables the service uses, on both database paths.
 Public Class TableTests
 
-    <Theory, InlineData(5), InlineData(TestDb.ODBC)>
+    <Theory, InlineData(DBEngine.SQL_CE), InlineData(TestDb.ODBC)>
     Public Sub Tasks(ByVal iEngine As Integer)
         Using conn As MascotDBConnection = Connect(NewFile(), iEngine)
             Dim tasks As New DaemonTaskTable(conn)
@@ -47,7 +47,7 @@ Public Class TableTests
         End Using
     End Sub
 
-    <Theory, InlineData(5), InlineData(TestDb.ODBC)>
+    <Theory, InlineData(DBEngine.SQL_CE), InlineData(TestDb.ODBC)>
     Public Sub Files(ByVal iEngine As Integer)
         Using conn As MascotDBConnection = Connect(NewFile(), iEngine)
             Dim files As New DaemonFileTable(conn, 1)
@@ -79,7 +79,7 @@ Public Class TableTests
         End Using
     End Sub
 
-    <Theory, InlineData(5), InlineData(TestDb.ODBC)>
+    <Theory, InlineData(DBEngine.SQL_CE), InlineData(TestDb.ODBC)>
     Public Sub Results(ByVal iEngine As Integer)
         Using conn As MascotDBConnection = Connect(NewFile(), iEngine)
             Dim results As New DaemonResultTable(conn)
@@ -100,7 +100,7 @@ Public Class TableTests
         End Using
     End Sub
 
-    <Theory, InlineData(5), InlineData(TestDb.ODBC)>
+    <Theory, InlineData(DBEngine.SQL_CE), InlineData(TestDb.ODBC)>
     Public Sub ParameterSets(ByVal iEngine As Integer)
         Using conn As MascotDBConnection = Connect(NewFile(), iEngine)
             Dim params As New DaemonParamsTable(conn)
@@ -119,7 +119,7 @@ Public Class TableTests
         End Using
     End Sub
 
-    <Theory, InlineData(5), InlineData(TestDb.ODBC)>
+    <Theory, InlineData(DBEngine.SQL_CE), InlineData(TestDb.ODBC)>
     Public Sub Heartbeat(ByVal iEngine As Integer)
         Using conn As MascotDBConnection = Connect(NewFile(), iEngine)
             Dim beats As New DaemonHeartbeatTable(conn)
