@@ -262,7 +262,7 @@ Public Module Utilities
 			Throw New System.ApplicationException("StdOut and StdErr both false")
 		End If
 		Dim theProcess As New Process
-		Dim sTextLine As String = String.Empty
+		Dim sOutput As String = String.Empty
 		' starts a new process (no shell or cmd.exe is used)
 		Try
 			theProcess.StartInfo.UseShellExecute = False
@@ -282,16 +282,16 @@ Public Module Utilities
 			tStdErr = theProcess.StandardError.ReadToEndAsync()
 		End If
 		If bStdOut Then
-			sTextLine = theProcess.StandardOutput.ReadToEnd()
+			sOutput = theProcess.StandardOutput.ReadToEnd()
 		End If
 		If bStdErr Then
-			sTextLine += tStdErr.Result
+			sOutput += tStdErr.Result
 		End If
 
 		theProcess.WaitForExit()
 		theProcess.Dispose()
 
-		Return sTextLine
+		Return sOutput
 	End Function
 
 	''' <summary>
@@ -477,7 +477,7 @@ End Module
 Public Class UtilXmlAccess
 
 
-	' Note Namespace info for this doc is held in the Daemon_di_util.xsd file 
+	' Note Namespace info for this doc is held in the daemon_di_utils_1.xsd file 
 	' with the namespace changhed after import
 
 	' private vars
@@ -554,8 +554,7 @@ Public Class UtilXmlAccess
 			String.Format("//ddiu:utility[@name='{0}']", name), m_NsMgr)
 		Dim tmpDoc As New System.Xml.XmlDocument
 		tmpDoc.LoadXml(NewXML)
-		Dim tmpElement As System.Xml.XmlElement = tmpDoc.DocumentElement
-		Dim tmpNode As System.Xml.XmlNode = m_UtilXmlDoc.ImportNode(tmpElement, True)
+		Dim tmpNode As System.Xml.XmlNode = m_UtilXmlDoc.ImportNode(tmpDoc.DocumentElement, True)
 		m_UtilXmlDoc.DocumentElement.ReplaceChild(tmpNode, oldUtility)
 	End Sub
 
