@@ -34,7 +34,7 @@ namespace DBASampleTool.Tests
         {
             string file = Path.Combine(dir, name);
             VistaDBEngine.Connections.OpenDDA().CreateDatabase(file, false, null, 4, 1033, false).Close();
-            f.SetDDAConnectionParamethres(file, null, VistaDBDatabaseOpenMode.ExclusiveReadWrite, false);
+            f.SetDDAConnectionParameters(file, null, VistaDBDatabaseOpenMode.ExclusiveReadWrite, false);
             Assert.True(f.OpenDatabase(false));
             Sql(f, "CREATE TABLE People (Id INTEGER PRIMARY KEY AUTOINCREMENT, Name NVARCHAR(50) NOT NULL, Age INT);" +
                 "INSERT INTO People (Name, Age) VALUES ('Ann', 30), ('Bob', NULL), ('Cid', 50)");
@@ -103,7 +103,7 @@ namespace DBASampleTool.Tests
                     Tree(f).SelectedNode = Node(f, "data.vdb5", "Tables", "People", "Columns");
 
                     Ui.Call(f, "ClearDatabase");
-                    f.SetDDAConnectionParamethres(file, null, VistaDBDatabaseOpenMode.NonexclusiveReadOnly, false);
+                    f.SetDDAConnectionParameters(file, null, VistaDBDatabaseOpenMode.NonexclusiveReadOnly, false);
                     Assert.True(f.OpenDatabase(false));
                     Tree(f).SelectedNode = Node(f, "data.vdb5", "Tables", "People", "Data");
                     Assert.Equal(new[] { "Anna", "Bob", "Dan", "Eve" }, Column(data.Rows, "Name"));
@@ -258,7 +258,7 @@ namespace DBASampleTool.Tests
 
                     string other = Path.Combine(dir, "to.vdb5");
                     VistaDBEngine.Connections.OpenDDA().CreateDatabase(other, false, null, 4, 1033, false).Close();
-                    f.SetDDAConnectionParamethres(other, null, VistaDBDatabaseOpenMode.ExclusiveReadWrite, false);
+                    f.SetDDAConnectionParameters(other, null, VistaDBDatabaseOpenMode.ExclusiveReadWrite, false);
                     Assert.True(f.OpenDatabase(false));
                     d.Expect(Dialogs.With<XMLForm>(x => { x.FileName = xml; Assert.Equal(4, x.Import()); }));
                     Ui.Call(f, "xMLImportAndExportToolStripMenuItem_Click", null, EventArgs.Empty);

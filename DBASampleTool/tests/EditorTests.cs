@@ -59,7 +59,7 @@ namespace DBASampleTool.Tests
 
         internal static void OpenAs(MainForm f, string file, string password, VistaDBDatabaseOpenMode mode)
         {
-            f.SetDDAConnectionParamethres(file, password, mode, false);
+            f.SetDDAConnectionParameters(file, password, mode, false);
             Assert.True(f.OpenDatabase(false));
         }
 

@@ -167,7 +167,7 @@ namespace DBASampleTool.Tests
 
                 string file = Ui.Get<IVistaDBDatabase>(f, "database").Name;
                 Ui.Call(f, "ClearDatabase");
-                f.SetDDAConnectionParamethres(file, null, VistaDB.VistaDBDatabaseOpenMode.ExclusiveReadWrite, false);
+                f.SetDDAConnectionParameters(file, null, VistaDB.VistaDBDatabaseOpenMode.ExclusiveReadWrite, false);
                 Assert.True(f.OpenDatabase(false));
                 Tree(f).SelectedNode = Programmability(f).Nodes[0];
                 Assert.Contains(Rows(f), r => r.StartsWith("MathProcs|v4.0.30319|MathProcs, Version=1.2.0.0"));

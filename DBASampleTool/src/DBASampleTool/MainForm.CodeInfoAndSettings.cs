@@ -599,7 +599,7 @@ namespace DBASampleTool
             }
         }
 
-        private void SetOpertaionStatus(string operationName, int opertaionStatus)
+        private void SetOperationStatus(string operationName, int operationStatus)
         {
         }
 
@@ -681,7 +681,7 @@ namespace DBASampleTool
         /// <summary>
         /// Restores the window and user settings. Registry.GetValue returns null for a missing
         /// value. Convert turns null into 0 or false, but ToString on null throws, and any
-        /// exception falls back to SetDefaulttSettins for the rest. Values read before the failure
+        /// exception falls back to SetDefaultSettings for the rest. Values read before the failure
         /// stay applied.
         /// </summary>
         private void LoadSettingsFromRegister()
@@ -706,7 +706,7 @@ namespace DBASampleTool
                 autoOpenDatabase = (autoOpenDbValue == null) || Convert.ToBoolean(autoOpenDbValue);
 
                 object windowMaximizedValue = Microsoft.Win32.Registry.GetValue(Common.baseRegistryPath, winMaximizedKey, null);
-                // Flags are stored as 0 or 1 by SaveSettinsToRegister, so only the string "1"
+                // Flags are stored as 0 or 1 by SaveSettingsToRegister, so only the string "1"
                 // counts as set.
                 if (windowMaximizedValue.ToString() == "1")
                 {
@@ -767,7 +767,7 @@ namespace DBASampleTool
             }
             catch
             {
-                SetDefaulttSettins();
+                SetDefaultSettings();
             }
         }
 
@@ -850,7 +850,7 @@ namespace DBASampleTool
         /// Writes every setting read by LoadSettingsFromRegister. The key names and value formats
         /// must stay in step with that method.
         /// </summary>
-        private void SaveSettinsToRegister()
+        private void SaveSettingsToRegister()
         {
             Microsoft.Win32.Registry.SetValue(Common.baseRegistryPath, accessModeKey, selAccessItem);
             Microsoft.Win32.Registry.SetValue(Common.baseRegistryPath, nullTextKey, nullText);

@@ -176,7 +176,7 @@ namespace DBASampleTool
             }
         }
 
-        public void SetDDAConnectionParamethres(string dbName, string pwd, VistaDBDatabaseOpenMode mode, bool isolatedStorage)
+        public void SetDDAConnectionParameters(string dbName, string pwd, VistaDBDatabaseOpenMode mode, bool isolatedStorage)
         {
             fileName = Path.GetFullPath(dbName);
             password = pwd;
@@ -878,7 +878,7 @@ namespace DBASampleTool
             // Exit runs before the settings are saved. This order means the saved state reflects
             // the shutdown.
             this.Exit();
-            SaveSettinsToRegister();
+            SaveSettingsToRegister();
         }
 
         private void toolStripButtonNewDatabase_Click(object sender, EventArgs e)

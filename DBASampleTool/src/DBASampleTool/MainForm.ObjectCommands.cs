@@ -334,7 +334,7 @@ namespace DBASampleTool
 
 				// The new table node is inserted where the database culture's sort order puts it.
 				// This keeps the tables list in alphabetical order without a full refill.
-				int insertPos = GetAlphaBetickalNodePosition(parentNode.Nodes, name, database.Culture);
+				int insertPos = GetAlphabeticalNodePosition(parentNode.Nodes, name, database.Culture);
 				parentNode.Nodes.Insert(insertPos, tableNode);
 				FillTreeViewNode(TypeOfInfo.Table, tableNode);
 				mainTreeView.SelectedNode = tableNode;
@@ -402,7 +402,7 @@ namespace DBASampleTool
 					TreeNode tableNode = new TreeNode(newTblName, 5, 5);
 					tableNode.Name = KeyTbl;
 
-					int insertPos = GetAlphaBetickalNodePosition(tablesParent.Nodes, newTblName, database.Culture);
+					int insertPos = GetAlphabeticalNodePosition(tablesParent.Nodes, newTblName, database.Culture);
 					tablesParent.Nodes.Insert(insertPos, tableNode);
 					FillTreeViewNode(TypeOfInfo.Table, tableNode);
 					mainTreeView.SelectedNode = tableNode;
@@ -417,7 +417,7 @@ namespace DBASampleTool
 					{
 						tableNode.Text = currentTableSchema.Name;
 						tablesParent.Nodes.Remove(tableNode);
-						int insertPos = GetAlphaBetickalNodePosition(tablesParent.Nodes, tableNode.Text, database.Culture);
+						int insertPos = GetAlphabeticalNodePosition(tablesParent.Nodes, tableNode.Text, database.Culture);
 						tablesParent.Nodes.Insert(insertPos, tableNode);
 						// Removing the selected node selects another one, which loads that table's schema.
 						LoadTableSchema(tableNode.Text, false);

@@ -25,7 +25,7 @@ namespace DBASampleTool
         /// Defaults used when no saved configuration applies. The null font is based on the form's
         /// current Font.
         /// </summary>
-        private void SetDefaulttSettins()
+        private void SetDefaultSettings()
         {
             nullText = "<null>";
             cacheSize = 1;
@@ -409,7 +409,7 @@ namespace DBASampleTool
         /// Returns the index of the first node whose text sorts after nodeText. Equal texts count
         /// as before it, so a new node goes after existing equal ones. An empty collection gives 0.
         /// </summary>
-        private int GetAlphaBetickalNodePosition(TreeNodeCollection nodes, string nodeText, CultureInfo culture)
+        private int GetAlphabeticalNodePosition(TreeNodeCollection nodes, string nodeText, CultureInfo culture)
         {
             int position = 0;
             foreach (TreeNode tn in nodes)
