@@ -294,7 +294,7 @@ namespace DBASampleTool
         /// <summary>
         /// Ordinal parameter value
         /// </summary>
-        public int Orninal;
+        public int Ordinal;
         /// <summary>
         /// True if parameter is out parameter
         /// </summary>

@@ -52,7 +52,7 @@ namespace DBASampleTool
                     // sets.
                     readerSp.Read();
 
-                    spParameter.Orninal = readerSp.GetInt32(3);
+                    spParameter.Ordinal = readerSp.GetInt32(3);
                     // The stored integer is cast directly to VistaDBType, so it must hold a value
                     // of that enum.
                     spParameter.Type = (VistaDBType)readerSp.GetInt32(5);
@@ -744,7 +744,7 @@ namespace DBASampleTool
                 else
                     autoSaveConfigFile = false;
 
-                object autoOpenConfigFileValue = Microsoft.Win32.Registry.GetValue(Common.baseRegistryPath, autoOpenCofigKey, null);
+                object autoOpenConfigFileValue = Microsoft.Win32.Registry.GetValue(Common.baseRegistryPath, autoOpenConfigKey, null);
                 if (autoOpenConfigFileValue.ToString() == "1")
                     autoOpenConfigFile = true;
                 else
@@ -881,7 +881,7 @@ namespace DBASampleTool
             // compares them with "1". autoOpenDatabase is stored as a bool and read back with
             // Convert.ToBoolean.
             Microsoft.Win32.Registry.SetValue(Common.baseRegistryPath, autoSaveConfigKey, Convert.ToInt32(autoSaveConfigFile));
-            Microsoft.Win32.Registry.SetValue(Common.baseRegistryPath, autoOpenCofigKey, Convert.ToInt32(autoOpenConfigFile));
+            Microsoft.Win32.Registry.SetValue(Common.baseRegistryPath, autoOpenConfigKey, Convert.ToInt32(autoOpenConfigFile));
             Microsoft.Win32.Registry.SetValue(Common.baseRegistryPath, maxPathsCountKey, maxPathsCount);
             string[] pathsArray = new string[lastPaths.Count];
             for (int i = 0; i < pathsArray.Length; i++)

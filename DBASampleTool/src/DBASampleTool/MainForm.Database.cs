@@ -412,7 +412,7 @@ namespace DBASampleTool
         /// adding a new path removes index 4 and inserts at 0. The comparison is an exact,
         /// case-sensitive string match.
         /// </summary>
-        private void UpdateLastPathsArray(string dbFileName, bool successed)
+        private void UpdateLastPathsArray(string dbFileName, bool succeeded)
         {
             try
             {
@@ -429,7 +429,7 @@ namespace DBASampleTool
                     }
                 }
 
-                if (successed)
+                if (succeeded)
                 {
                     if (bExists)
                     {
@@ -1007,7 +1007,7 @@ namespace DBASampleTool
         {
             using (OptionsForm form = new OptionsForm())
             {
-                form.OptimistickLock = optimisticLock;
+                form.OptimisticLock = optimisticLock;
                 form.NullCellsText = nullText;
                 form.AutoOpenConfig = autoOpenConfigFile;
                 form.AutoSaveConfig = autoSaveConfigFile;
@@ -1019,7 +1019,7 @@ namespace DBASampleTool
                 if (form.ShowDialog() == DialogResult.Cancel)
                     return;
             
-                optimisticLock = form.OptimistickLock;
+                optimisticLock = form.OptimisticLock;
                 nullText = form.NullCellsText;
                 autoOpenConfigFile = form.AutoOpenConfig;
                 autoSaveConfigFile = form.AutoSaveConfig;

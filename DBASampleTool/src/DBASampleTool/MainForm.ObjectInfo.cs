@@ -806,9 +806,9 @@ namespace DBASampleTool
             }
         }
 
-        private void GetStoredProcParam(bool udpateColumns)
+        private void GetStoredProcParam(bool updateColumns)
         {
-            this.PrepareListView(TypeOfInfo.StoredProcParam, udpateColumns);
+            this.PrepareListView(TypeOfInfo.StoredProcParam, updateColumns);
 
             var pname = this.mainTreeView.SelectedNode.Text;
             // The parameter node is expected two levels below its procedure node, so the
@@ -826,7 +826,7 @@ namespace DBASampleTool
 
             it = this.listViewMain.Items.Add("Ordinal");
             it.Group = this.listViewMain.Groups[20];
-            it.SubItems.Add(info.Orninal.ToString());
+            it.SubItems.Add(info.Ordinal.ToString());
 
             it = this.listViewMain.Items.Add("Direction");
             it.Group = this.listViewMain.Groups[20];
@@ -843,12 +843,12 @@ namespace DBASampleTool
 
             // The parameter list node is expected directly under the procedure or function node.
             // The procedure flag chooses between procedure and function parameters.
-            string objnamae = this.mainTreeView.SelectedNode.Parent.Text;
-            IList enumParams = this.EnumStoredObjectParams(objnamae, procedure);
+            string objName = this.mainTreeView.SelectedNode.Parent.Text;
+            IList enumParams = this.EnumStoredObjectParams(objName, procedure);
             // Each enumerated entry is cast to string, so the list must hold only parameter names.
             foreach (string p in enumParams)
             {
-                var currParam = this.ReadSPparameterInfo(objnamae, p, procedure);
+                var currParam = this.ReadSPparameterInfo(objName, p, procedure);
                 ListViewItem pItem = this.listViewMain.Items.Add(p);
                 pItem.Group = this.listViewMain.Groups[19];
                 pItem.ImageIndex = 15;

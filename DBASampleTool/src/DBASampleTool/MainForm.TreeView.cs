@@ -263,11 +263,11 @@ namespace DBASampleTool
 						FillParameterNodes(node, false);
 						break;
 					case TypeOfInfo.ClrProcs:
-                        IVistaDBClrProcedureCollection procss = database.GetClrProcedures();
+                        IVistaDBClrProcedureCollection procs = database.GetClrProcedures();
                         // Procedures are matched to their assembly by the parent node's text,
                         // compared in upper case so the match ignores case.
                         string assmname = node.Parent.Text.ToUpper();
-                        foreach (IVistaDBClrProcedureInformation proc in procss)
+                        foreach (IVistaDBClrProcedureInformation proc in procs)
                         {
                             if (proc.AssemblyName.ToUpper().CompareTo(assmname) != 0) continue;
                             TreeNode nodeProc = node.Nodes.Add(KeyProc, proc.Name, 11);

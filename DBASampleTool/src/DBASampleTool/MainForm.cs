@@ -43,7 +43,7 @@ namespace DBASampleTool
 		private const string winWidthKey			= "WindowWidth";
 		private const string winMaximizedKey		= "IsWindowMaximized";
 		private const string autoSaveConfigKey		= "AutoSaveDatabaseAfterClose";
-		private const string autoOpenCofigKey		= "OpenDatabaseWithConfiguration";	
+		private const string autoOpenConfigKey		= "OpenDatabaseWithConfiguration";	
 		private const string maxPathsCountKey		= "MaxPathsCount";
 		private const string lastPathsKey			= "LastPaths";
 

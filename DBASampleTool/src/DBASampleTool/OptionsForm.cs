@@ -39,7 +39,7 @@ namespace DBASampleTool
             NullTextColor = Color.Black;
         }
 
-        public bool OptimistickLock
+        public bool OptimisticLock
         {
             get { return checkOptimistic.Checked; }
             set { checkOptimistic.Checked = value; }
