@@ -100,7 +100,7 @@ namespace DBStructure
 			}
 		}
 
-		#region Type convertion
+		#region Type conversion
 		#region SQL2000
 		/// <summary>
 		/// SQL Server type name to VistaDB code, keyed by upper-case names. The SQL type
@@ -326,13 +326,13 @@ namespace DBStructure
 
 		public ColumnStructure(string columnName, string caption, 
 			int type,  int width, int codePage, bool identity, string seedExpr, string stepExpr, 
-			string defaultValue, string defValueDesciption,	bool useDefaultInUpdate, bool allowNull, 
+			string defaultValue, string defValueDescription,	bool useDefaultInUpdate, bool allowNull, 
 			string description, bool readOnly, bool compressed, bool encrypted, bool hidden) : 
 			this(columnName, caption,  width, codePage, identity, stepExpr, seedExpr, defaultValue,
 			useDefaultInUpdate, allowNull, description, readOnly, compressed, encrypted, hidden)
 		{
 			this.type = type;
-            defValDescription = defValueDesciption;
+            defValDescription = defValueDescription;
 		}
 
 		public ColumnStructure(string columnName, string caption, 
@@ -500,7 +500,7 @@ namespace DBStructure
 			sb.Append(' ');
 			// Enum.GetName returns null for a code that is not a VistaDBType member, so an
 			// unmapped code throws here.
-			sb.Append(Enum.GetName(typeof(VistaDB.VistaDBType), type).ToString().ToUpper());
+			sb.Append(Enum.GetName(typeof(VistaDB.VistaDBType), type).ToUpper());
 			// Codes below Text (Char, NChar, VarChar, NVarChar) take a width, for example "[Name]
 			// NVARCHAR (50)".
 			if(type < vdbTypes["Text"])
