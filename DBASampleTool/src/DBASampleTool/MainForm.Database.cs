@@ -886,7 +886,7 @@ namespace DBASampleTool
             CreateDatabase();
         }
 
-        private void toolStripButton2_Click(object sender, EventArgs e)
+        private void toolStripButtonOpen_Click(object sender, EventArgs e)
         {
             this.OpenDatabase(true);
         }
@@ -1030,7 +1030,7 @@ namespace DBASampleTool
             }
         }
 
-        private void toolStripButton4_Click(object sender, EventArgs e)
+        private void toolStripButtonSaveConfig_Click(object sender, EventArgs e)
         {
             SaveDBConfiguration(false);
         }

@@ -349,7 +349,7 @@ namespace DBASampleTool
 			this.cmDelRecords.Size = new System.Drawing.Size(202, 22);
 			this.cmDelRecords.Text = "Delete all records";
 			this.cmDelRecords.Visible = false;
-			this.cmDelRecords.Click += new System.EventHandler(this.toolStripMenuItemDelAll_Click);
+			this.cmDelRecords.Click += new System.EventHandler(this.cmDelRecords_Click);
 			// 
 			// cmDropTbl
 			// 
@@ -433,7 +433,7 @@ namespace DBASampleTool
 			this.cmDropIdx.Size = new System.Drawing.Size(202, 22);
 			this.cmDropIdx.Text = "Drop Index";
 			this.cmDropIdx.Visible = false;
-			this.cmDropIdx.Click += new System.EventHandler(this.toolStripMenuItemdelIndex_Click);
+			this.cmDropIdx.Click += new System.EventHandler(this.cmDropIdx_Click);
 			// 
 			// cmSep4
 			// 
@@ -467,7 +467,7 @@ namespace DBASampleTool
 			this.cmDropConstr.Size = new System.Drawing.Size(202, 22);
 			this.cmDropConstr.Text = "Drop Constraint";
 			this.cmDropConstr.Visible = false;
-			this.cmDropConstr.Click += new System.EventHandler(this.toolStripMenuItemDelConstr_Click);
+			this.cmDropConstr.Click += new System.EventHandler(this.cmDropConstr_Click);
 			// 
 			// cmSep5
 			// 
@@ -483,7 +483,7 @@ namespace DBASampleTool
 			this.cmCreateFK.Size = new System.Drawing.Size(202, 22);
 			this.cmCreateFK.Text = "Create Foreign Key";
 			this.cmCreateFK.Visible = false;
-			this.cmCreateFK.Click += new System.EventHandler(this.manageForeignKeysToolStripMenuItem_Click);
+			this.cmCreateFK.Click += new System.EventHandler(this.cmCreateFK_Click);
 			// 
 			// cmAlterFK
 			// 
@@ -501,7 +501,7 @@ namespace DBASampleTool
 			this.cmDropFK.Size = new System.Drawing.Size(202, 22);
 			this.cmDropFK.Text = "Drop Foreign Key";
 			this.cmDropFK.Visible = false;
-			this.cmDropFK.Click += new System.EventHandler(this.deleteForeignKeyToolStripMenuItem_Click);
+			this.cmDropFK.Click += new System.EventHandler(this.cmDropFK_Click);
 			// 
 			// cmSep6
 			// 
@@ -1088,7 +1088,7 @@ namespace DBASampleTool
 			this.CreateConstraintsToolStripMenuItem.Name = "CreateConstraintsToolStripMenuItem";
 			this.CreateConstraintsToolStripMenuItem.Size = new System.Drawing.Size(208, 22);
 			this.CreateConstraintsToolStripMenuItem.Text = "Create Constraint";
-			this.CreateConstraintsToolStripMenuItem.Click += new System.EventHandler(this.manageConstraintsToolStripMenuItem_Click);
+			this.CreateConstraintsToolStripMenuItem.Click += new System.EventHandler(this.CreateConstraintsToolStripMenuItem_Click);
 			// 
 			// deleteConstraintToolStripMenuItem
 			// 

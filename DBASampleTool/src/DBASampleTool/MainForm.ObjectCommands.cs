@@ -18,7 +18,7 @@ namespace DBASampleTool
 	public partial class MainForm : Form
 	{
 		#region menu clicks
-		#region context menu for TableID
+		#region Table menu
 		private void createNewIndexToolStripMenuItem_Click(object sender, EventArgs e)
 		{
 			CreateIndex();
@@ -28,7 +28,7 @@ namespace DBASampleTool
 			DropIndex();
 		}
 
-		private void manageConstraintsToolStripMenuItem_Click(object sender, EventArgs e)
+		private void CreateConstraintsToolStripMenuItem_Click(object sender, EventArgs e)
 		{
 			CreateConstraint();
 		}
@@ -46,13 +46,13 @@ namespace DBASampleTool
 			DropFK();
 		}
 		#endregion
-		#region table tool strip
+		#region table context menu
 		
 		private void cmCreateIdx_Click(object sender, EventArgs e)
 		{
 			CreateIndex();
 		}
-		private void toolStripMenuItemdelIndex_Click(object sender, EventArgs e)
+		private void cmDropIdx_Click(object sender, EventArgs e)
 		{
 			DropIndex();
 		}
@@ -61,16 +61,16 @@ namespace DBASampleTool
 		{
 			CreateConstraint();
 		}
-		private void toolStripMenuItemDelConstr_Click(object sender, EventArgs e)
+		private void cmDropConstr_Click(object sender, EventArgs e)
 		{
 			DropConstraint();
 		}
 
-		private void manageForeignKeysToolStripMenuItem_Click(object sender, EventArgs e)
+		private void cmCreateFK_Click(object sender, EventArgs e)
 		{
 			CreateFK();
 		}
-		private void deleteForeignKeyToolStripMenuItem_Click(object sender, EventArgs e)
+		private void cmDropFK_Click(object sender, EventArgs e)
 		{
 			DropFK();
 		}
@@ -78,7 +78,7 @@ namespace DBASampleTool
 		{
 			DeleteAllRecords();
 		}
-		private void toolStripMenuItemDelAll_Click(object sender, EventArgs e)
+		private void cmDelRecords_Click(object sender, EventArgs e)
 		{
 			DeleteAllRecords();
 		}
