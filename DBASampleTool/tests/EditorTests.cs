@@ -397,7 +397,7 @@ namespace DBASampleTool.Tests
                     NewDatabase(f, dir, null);
                     string about = null;
                     d.Expect(Dialogs.With<AboutForm>(a => about = a.Info));
-                    Ui.Call(f, "aboutToolStripMenuItem1_Click", null, EventArgs.Empty);
+                    Ui.Call(f, "aboutToolStripMenuItem_Click", null, EventArgs.Empty);
                     Assert.Contains("VistaDB Table Editor", about);
                     Assert.Contains("Engine: VistaDB", about);
 

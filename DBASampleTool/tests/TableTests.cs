@@ -143,7 +143,7 @@ namespace DBASampleTool.Tests
                 RunSql(f, "DELETE FROM T; INSERT INTO T (V) VALUES ('x'); INSERT INTO T (V) VALUES ('y')");
                 Assert.Equal("1 row(s) returned", RunSql(f, "SELECT * FROM T WHERE Id = 15 AND V = 'y'"));
                 d.Expect(Dialogs.Answer(DialogResult.Yes));
-                Ui.Call(f, "DropIdentToolStripMenuItem2_Click", null, EventArgs.Empty);
+                Ui.Call(f, "dropIdentityToolStripMenuItem_Click", null, EventArgs.Empty);
                 Assert.DoesNotContain(Rows(f), r => r.StartsWith("Identity"));
 
                 Tree(f).SelectedNode = Node(f, "new.vdb5", "Tables", "T", "Columns", "V");

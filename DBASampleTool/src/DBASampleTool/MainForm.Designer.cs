@@ -149,7 +149,7 @@ namespace DBASampleTool
 			this.optionsToolStripMenuItem = new System.Windows.Forms.ToolStripMenuItem();
 			this.WndtoolStripMenuItem = new System.Windows.Forms.ToolStripMenuItem();
 			this.helpToolStripMenuItem = new System.Windows.Forms.ToolStripMenuItem();
-			this.aboutToolStripMenuItem1 = new System.Windows.Forms.ToolStripMenuItem();
+			this.aboutToolStripMenuItem = new System.Windows.Forms.ToolStripMenuItem();
 			this.toolStripSeparator17 = new System.Windows.Forms.ToolStripSeparator();
 			this.toolStripMain = new System.Windows.Forms.ToolStrip();
 			this.toolStripSeparator15 = new System.Windows.Forms.ToolStripSeparator();
@@ -186,13 +186,13 @@ namespace DBASampleTool
 			this.toolStripButtonStart = new System.Windows.Forms.ToolStripButton();
 			this.toolStripButtonCommit = new System.Windows.Forms.ToolStripButton();
 			this.toolStripButtonRollBack = new System.Windows.Forms.ToolStripButton();
-			this.toolStripLabel1 = new System.Windows.Forms.ToolStripLabel();
+			this.toolStripLabelTransLevelCaption = new System.Windows.Forms.ToolStripLabel();
 			this.toolStripLabelTransLevel = new System.Windows.Forms.ToolStripLabel();
 			this.toolTip1 = new System.Windows.Forms.ToolTip(this.components);
 			this.contextMenuColProp = new System.Windows.Forms.ContextMenuStrip(this.components);
 			this.setIdentityToolStripMenuItem = new System.Windows.Forms.ToolStripMenuItem();
 			this.setDefaultValueToolStripMenuItem = new System.Windows.Forms.ToolStripMenuItem();
-			this.DropIdentToolStripMenuItem2 = new System.Windows.Forms.ToolStripMenuItem();
+			this.dropIdentityToolStripMenuItem = new System.Windows.Forms.ToolStripMenuItem();
 			this.dropDefaultValueToolStripMenuItem = new System.Windows.Forms.ToolStripMenuItem();
 			this.mainSplitContainer.Panel1.SuspendLayout();
 			this.mainSplitContainer.Panel2.SuspendLayout();
@@ -1278,17 +1278,17 @@ namespace DBASampleTool
 			// helpToolStripMenuItem
 			// 
 			this.helpToolStripMenuItem.DropDownItems.AddRange(new System.Windows.Forms.ToolStripItem[] {
-            this.aboutToolStripMenuItem1});
+            this.aboutToolStripMenuItem});
 			this.helpToolStripMenuItem.Name = "helpToolStripMenuItem";
 			this.helpToolStripMenuItem.Size = new System.Drawing.Size(44, 20);
 			this.helpToolStripMenuItem.Text = "&Help";
 			// 
-			// aboutToolStripMenuItem1
+			// aboutToolStripMenuItem
 			// 
-			this.aboutToolStripMenuItem1.Name = "aboutToolStripMenuItem1";
-			this.aboutToolStripMenuItem1.Size = new System.Drawing.Size(107, 22);
-			this.aboutToolStripMenuItem1.Text = "About";
-			this.aboutToolStripMenuItem1.Click += new System.EventHandler(this.aboutToolStripMenuItem1_Click);
+			this.aboutToolStripMenuItem.Name = "aboutToolStripMenuItem";
+			this.aboutToolStripMenuItem.Size = new System.Drawing.Size(107, 22);
+			this.aboutToolStripMenuItem.Text = "About";
+			this.aboutToolStripMenuItem.Click += new System.EventHandler(this.aboutToolStripMenuItem_Click);
 			// 
 			// toolStripSeparator17
 			// 
@@ -1333,7 +1333,7 @@ namespace DBASampleTool
             this.toolStripButtonStart,
             this.toolStripButtonCommit,
             this.toolStripButtonRollBack,
-            this.toolStripLabel1,
+            this.toolStripLabelTransLevelCaption,
             this.toolStripLabelTransLevel});
 			this.toolStripMain.Location = new System.Drawing.Point(0, 24);
 			this.toolStripMain.Name = "toolStripMain";
@@ -1651,12 +1651,12 @@ namespace DBASampleTool
 			this.toolStripButtonRollBack.Text = "Rollback Transaction";
 			this.toolStripButtonRollBack.Click += new System.EventHandler(this.toolStripButtonRollBack_Click);
 			// 
-			// toolStripLabel1
+			// toolStripLabelTransLevelCaption
 			// 
-			this.toolStripLabel1.Name = "toolStripLabel1";
-			this.toolStripLabel1.Size = new System.Drawing.Size(102, 15);
-			this.toolStripLabel1.Text = "Transaction Level:";
-			this.toolStripLabel1.Visible = false;
+			this.toolStripLabelTransLevelCaption.Name = "toolStripLabelTransLevelCaption";
+			this.toolStripLabelTransLevelCaption.Size = new System.Drawing.Size(102, 15);
+			this.toolStripLabelTransLevelCaption.Text = "Transaction Level:";
+			this.toolStripLabelTransLevelCaption.Visible = false;
 			// 
 			// toolStripLabelTransLevel
 			// 
@@ -1670,7 +1670,7 @@ namespace DBASampleTool
 			this.contextMenuColProp.Items.AddRange(new System.Windows.Forms.ToolStripItem[] {
             this.setIdentityToolStripMenuItem,
             this.setDefaultValueToolStripMenuItem,
-            this.DropIdentToolStripMenuItem2,
+            this.dropIdentityToolStripMenuItem,
             this.dropDefaultValueToolStripMenuItem});
 			this.contextMenuColProp.Name = "contextMenuColProp";
 			this.contextMenuColProp.Size = new System.Drawing.Size(174, 92);
@@ -1689,12 +1689,12 @@ namespace DBASampleTool
 			this.setDefaultValueToolStripMenuItem.Text = "Set Default Value";
 			this.setDefaultValueToolStripMenuItem.Click += new System.EventHandler(this.setDefaultValueToolStripMenuItem_Click);
 			// 
-			// DropIdentToolStripMenuItem2
+			// dropIdentityToolStripMenuItem
 			// 
-			this.DropIdentToolStripMenuItem2.Name = "DropIdentToolStripMenuItem2";
-			this.DropIdentToolStripMenuItem2.Size = new System.Drawing.Size(173, 22);
-			this.DropIdentToolStripMenuItem2.Text = "Drop Identity";
-			this.DropIdentToolStripMenuItem2.Click += new System.EventHandler(this.DropIdentToolStripMenuItem2_Click);
+			this.dropIdentityToolStripMenuItem.Name = "dropIdentityToolStripMenuItem";
+			this.dropIdentityToolStripMenuItem.Size = new System.Drawing.Size(173, 22);
+			this.dropIdentityToolStripMenuItem.Text = "Drop Identity";
+			this.dropIdentityToolStripMenuItem.Click += new System.EventHandler(this.dropIdentityToolStripMenuItem_Click);
 			// 
 			// dropDefaultValueToolStripMenuItem
 			// 

@@ -279,7 +279,7 @@ namespace DBASampleTool
         private void cmDropUdf_Click(object sender, EventArgs e)   { DropStoredObject(mainTreeView.SelectedNode.Text, false); }
         private void cmDropSp_Click(object sender, EventArgs e)    { DropStoredObject(mainTreeView.SelectedNode.Text, true);  }
 
-        private void aboutToolStripMenuItem1_Click(object sender, EventArgs e)
+        private void aboutToolStripMenuItem_Click(object sender, EventArgs e)
         {
             using (AboutForm aboutForm = new AboutForm(engine.GetType()))
             {

@@ -89,7 +89,7 @@ namespace DBASampleTool
 			if ((currentTableSchema != null) && (mainTreeView.SelectedNode != null))
 				SetIdentity(currentTableSchema.Name, mainTreeView.SelectedNode.Text);
 		}
-		private void DropIdentToolStripMenuItem2_Click(object sender, EventArgs e)
+		private void dropIdentityToolStripMenuItem_Click(object sender, EventArgs e)
 		{
 			if ((currentTableSchema != null) && (mainTreeView.SelectedNode != null))
 				DropIdentity(currentTableSchema.Name, mainTreeView.SelectedNode.Text);

@@ -384,7 +384,7 @@ namespace DBASampleTool
                 // cannot get a default, and dropping the identity is allowed only when one exists.
                 if (identInfo != null)
                 {
-                    this.DropIdentToolStripMenuItem2.Enabled = true;
+                    this.dropIdentityToolStripMenuItem.Enabled = true;
                     this.setDefaultValueToolStripMenuItem.Enabled = false;
                     var it = this.listViewMain.Items.Add("Identity Seed Value");
                     it.Group = this.listViewMain.Groups[3];
@@ -395,7 +395,7 @@ namespace DBASampleTool
                 }
                 else
                 {
-                    this.DropIdentToolStripMenuItem2.Enabled = false;
+                    this.dropIdentityToolStripMenuItem.Enabled = false;
                     this.setDefaultValueToolStripMenuItem.Enabled = true;
                 }
                 if (defValueInfo != null)

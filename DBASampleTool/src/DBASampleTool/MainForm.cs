@@ -266,7 +266,7 @@ namespace DBASampleTool
 		private ContextMenuStrip contextMenuColProp;
 		private ToolStripMenuItem setIdentityToolStripMenuItem;
 		private ToolStripMenuItem setDefaultValueToolStripMenuItem;
-		private ToolStripMenuItem DropIdentToolStripMenuItem2;
+		private ToolStripMenuItem dropIdentityToolStripMenuItem;
 		private ToolStripMenuItem dropDefaultValueToolStripMenuItem;
 		private ToolStripMenuItem viewToolStripMenuItem;
 		private ToolStripMenuItem createNewVIewToolStripMenuItem;
@@ -318,7 +318,7 @@ namespace DBASampleTool
 		private ToolStripButton toolStripButtonStart;
 		private ToolStripButton toolStripButtonCommit;
 		private ToolStripButton toolStripButtonRollBack;
-		private ToolStripLabel toolStripLabel1;
+		private ToolStripLabel toolStripLabelTransLevelCaption;
 		private ToolStripLabel toolStripLabelTransLevel;
 		private ToolStripSeparator cmSep10;
 		private ToolStripMenuItem cmRefresh;
@@ -338,7 +338,7 @@ namespace DBASampleTool
 		private ToolStripMenuItem cmCreateUdf;
 		private ToolStripMenuItem cmAlterUdf;
 		private ToolStripMenuItem cmDropUdf;
-		private ToolStripMenuItem aboutToolStripMenuItem1;
+		private ToolStripMenuItem aboutToolStripMenuItem;
 		#endregion
 
 		#region Constructors
