@@ -170,8 +170,7 @@ namespace DBASampleTool
             if ((mainTreeView.SelectedNode == null) || 
                 (mainTreeView.SelectedNode.Name != KeyTrigger))
                 return;
-            string trigName = mainTreeView.SelectedNode.Text;
-            DropTrigger(trigName);
+            DropTrigger(mainTreeView.SelectedNode.Text);
         }
 
         private void listViewMain_BeforeLabelEdit(object sender, LabelEditEventArgs e)

@@ -703,8 +703,7 @@ namespace DBASampleTool
 			CreateTableForm tableForm = CreateChildForm(TypeOfInfo.Table, true) as CreateTableForm;
 			if (tableForm == null)
 				return;
-			string columnName = mainTreeView.SelectedNode.Text;
-			tableForm.SelectColumn(columnName);
+			tableForm.SelectColumn(mainTreeView.SelectedNode.Text);
 		}
 		
 		private Form CreateChildForm(TypeOfInfo formType, bool alter)
@@ -791,9 +790,8 @@ namespace DBASampleTool
 							// table that already has that name.
 							IVistaDBTableSchema tableSchema = alter ? LoadTableSchema(parentTableName, true) : database.NewTable("NewTable" + (database.GetTableNames().Count + 1).ToString());
 							currentTableSchema = currentScheme;
-							CreateTableForm tableForm = new CreateTableForm(CreateTable, AlterTable,
+							childForm = new CreateTableForm(CreateTable, AlterTable,
 								CloseChildForm, database, tableSchema, IsDbEncrypted, alter);
-							childForm = tableForm;
 							childForm.ShowInTaskbar = true;
 						}
 						break;
@@ -847,16 +845,14 @@ namespace DBASampleTool
 					case TypeOfInfo.Assembly:
 						{
 							menuImage = imageListDBIcons.Images[10];	// AssemblyImgIndex 
-							CreateAsmForm createAsm = new CreateAsmForm(this);
-							childForm = createAsm;
+							childForm = new CreateAsmForm(this);
 							childForm.ShowInTaskbar = true;
 						}
 						break;
 					case TypeOfInfo.ClrProc:
 						{
 							menuImage = imageListDBIcons.Images[11];	// ClrProcedureImgIndex
-							CreateCLRProcForm createProc = new CreateCLRProcForm(this);
-							childForm = createProc;
+							childForm = new CreateCLRProcForm(this);
 							childForm.ShowInTaskbar = true;
 						}
 						break;

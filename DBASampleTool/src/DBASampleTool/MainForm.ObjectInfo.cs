@@ -775,8 +775,7 @@ namespace DBASampleTool
                 }
                 foreach (IVistaDBClrProcedureInformation clrProc in clrProcs)
                 {
-                    var pr = GetCLRFromHostedName(clrProc.FullHostedName);
-                    var newItem = this.listViewMain.Items.Add(pr, 11);
+                    var newItem = this.listViewMain.Items.Add(GetCLRFromHostedName(clrProc.FullHostedName), 11);
                     newItem.Group = this.listViewMain.Groups[12];
                     newItem.ImageIndex = 11;
                     // Only procedures registered in the database for this assembly are checked.

@@ -60,8 +60,7 @@ namespace DBASampleTool
 				{
 					case TypeOfInfo.Tables:
                         List<string> tables = new List<string>(database.GetTableNames());
-                        ArrayList arrayList = new ArrayList(tables);
-						foreach (string table in arrayList)
+						foreach (string table in tables)
 						{
                             LoadTableSchema(table, true);
                             // LoadTableSchema is expected to set currentTableSchema. A null result

@@ -529,9 +529,9 @@ namespace DBASampleTool
 								constrEdit.ConstrName = constrName;
 								constrEdit.ConstrDescription = item.SubItems[2].Text;
 								constrEdit.ConstrExpression = item.SubItems[1].Text;
-								constrEdit.AddIns = ((item.SubItems[3].Text == "Yes") ? true : false);
-								constrEdit.AffUpd = ((item.SubItems[4].Text == "Yes") ? true : false);
-								constrEdit.AffDef = ((item.SubItems[5].Text == "Yes") ? true : false);
+								constrEdit.AddIns = item.SubItems[3].Text == "Yes";
+								constrEdit.AffUpd = item.SubItems[4].Text == "Yes";
+								constrEdit.AffDef = item.SubItems[5].Text == "Yes";
 								if (constrEdit.ShowDialog() == DialogResult.Cancel)
 									return;
 
