@@ -811,13 +811,13 @@ namespace DBASampleTool
 							createTrigger.Assemblies = database.GetAssemblies();
 							// If the tree selection's parent is a table or an assembly, the new
 							// trigger form starts with that table or assembly already chosen.
-							TreeNode assemblyNode = mainTreeView.SelectedNode.Parent;
-							if (assemblyNode != null)
+							TreeNode parentNode = mainTreeView.SelectedNode.Parent;
+							if (parentNode != null)
 							{
-								if (assemblyNode.Name == KeyTbl)
-									createTrigger.SetActiveTable(assemblyNode.Text);
-								if (assemblyNode.Name == KeyAss)
-									createTrigger.SetActiveAssembly(assemblyNode.Text);
+								if (parentNode.Name == KeyTbl)
+									createTrigger.SetActiveTable(parentNode.Text);
+								if (parentNode.Name == KeyAss)
+									createTrigger.SetActiveAssembly(parentNode.Text);
 							}
 							childForm = createTrigger;
 							childForm.ShowInTaskbar = true;

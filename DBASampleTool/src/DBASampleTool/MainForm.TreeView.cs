@@ -250,8 +250,8 @@ namespace DBASampleTool
                         FillTreeViewNode(TypeOfInfo.Triggers,nodeClrTriggers);
 						break;
 					case TypeOfInfo.Udfs:
-                        IList list = EnumStoredCode(false);
-                        foreach (string uname in list)
+                        IList udfNames = EnumStoredCode(false);
+                        foreach (string uname in udfNames)
                         {
                             TreeNode udfnode = node.Nodes.Add(KeyUdf, uname, 11);
                             udfnode.SelectedImageIndex = 11;
@@ -301,8 +301,8 @@ namespace DBASampleTool
 
 						break;
 					case TypeOfInfo.StoredProcs:
-                        IList list2 = EnumStoredCode(true);
-						foreach(string uname in list2)
+                        IList procNames = EnumStoredCode(true);
+						foreach(string uname in procNames)
 						{
 							TreeNode spnode = node.Nodes.Add(KeyStoredProc, uname, 11); 
                             spnode.SelectedImageIndex = 11;
