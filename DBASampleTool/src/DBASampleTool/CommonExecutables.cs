@@ -8,7 +8,7 @@ using VistaDB;
 namespace DBASampleTool
 {
     /// <summary>
-    /// Type of column information
+    /// Kind of information a tree node shows
     /// </summary>
     public enum TypeOfInfo
     {

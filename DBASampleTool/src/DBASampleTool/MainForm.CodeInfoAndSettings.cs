@@ -295,7 +295,7 @@ namespace DBASampleTool
             {
                 // tableName is null only on the all-triggers path. There, under a parent node, a
                 // trigger is kept only when its AssemblyName equals the parent node's text exactly
-                // (ordinal CompareTo).
+                // (culture-sensitive CompareTo).
                 if ((tableName == null) && (parentNode != null) && (triggerInformation.AssemblyName.CompareTo(parentNode.Text) != 0))
                     continue;
                 ListViewItem nameItem = this.listViewMain.Items.Add(triggerInformation.Name);

@@ -764,8 +764,8 @@ namespace DBASampleTool
                 Hashtable pHash = new Hashtable();
                 foreach (IVistaDBClrProcedureInformation dbClrProc in dbClrProcs)
                 {
-                    // Keeps only registrations from the selected assembly. CompareTo is an
-                    // ordinal-insensitive culture compare, not a plain equality test.
+                    // Keeps only registrations from the selected assembly. CompareTo is a
+                    // culture-sensitive compare, not an ordinal equality test.
                     if (dbClrProc.AssemblyName.CompareTo(selectedAssemblyName) != 0)
                         continue;
                     // The key joins the assembly name and the hosted name with no separator.

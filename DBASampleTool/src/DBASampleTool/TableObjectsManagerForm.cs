@@ -709,7 +709,7 @@ namespace DBASampleTool
 		}
 
 		/// <summary>
-		/// Modify constraint information
+		/// Modifies the selected index, constraint or foreign key
 		/// </summary>
 		/// <param name="sender"></param>
 		/// <param name="e"></param>
@@ -742,7 +742,7 @@ namespace DBASampleTool
 		}
 
 		/// <summary>
-		/// Add constraint method
+		/// Adds an index, constraint or foreign key
 		/// </summary>
 		/// <param name="sender"></param>
 		/// <param name="e"></param>
@@ -752,7 +752,7 @@ namespace DBASampleTool
 		}
 
 		/// <summary>
-		/// Drop constraint method
+		/// Drops the selected index, constraint or foreign key
 		/// </summary>
 		/// <param name="sender"></param>
 		/// <param name="e"></param>
