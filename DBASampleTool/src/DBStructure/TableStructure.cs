@@ -85,11 +85,11 @@ namespace DBStructure {
 		/// Letters, underscores and whitespace are kept, and digits are kept except in the first
 		/// position. Everything else becomes '_'. Example: "1ab-c" becomes "_ab_c".
 		/// </summary>
-		public static string ValidateObjectName(string idxName) {
+		public static string ValidateObjectName(string objectName) {
 			StringBuilder sb = new StringBuilder();
 
 			bool isFirst = true;
-			foreach (char c in idxName) {
+			foreach (char c in objectName) {
 				if (Char.IsLetter(c) || c == '_' || (!isFirst && Char.IsNumber(c))
 					|| Char.IsWhiteSpace(c))
 					sb.Append(c);

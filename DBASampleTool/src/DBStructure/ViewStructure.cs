@@ -16,10 +16,10 @@ namespace DBStructure
         #endregion
 
         #region Constructor
-        public ViewStructure(string viewName, string sqlState, string description)
+        public ViewStructure(string viewName, string sqlStatement, string description)
         {
             this.viewName = viewName;
-            this.sqlStatement = sqlState;
+            this.sqlStatement = sqlStatement;
             this.description = description;
             this.check = true;
             this.compatible = true;
