@@ -31,26 +31,26 @@ namespace DBASampleTool
                 return;
             }
 
-            using (OpenFileDialog OpenForm = new OpenFileDialog())
+            using (OpenFileDialog openDialog = new OpenFileDialog())
             {
-                OpenForm.Title = "Choose Database to attempt Repair";
-                OpenForm.FileName = string.Empty;
-                OpenForm.Filter = "Database files (*.vdb5)|*.vdb5|All Files (*.*)|*.*";
-                OpenForm.FilterIndex = 0;
-                OpenForm.InitialDirectory = Directory.GetCurrentDirectory();
-                if (OpenForm.ShowDialog() != DialogResult.OK)
+                openDialog.Title = "Choose Database to attempt Repair";
+                openDialog.FileName = string.Empty;
+                openDialog.Filter = "Database files (*.vdb5)|*.vdb5|All Files (*.*)|*.*";
+                openDialog.FilterIndex = 0;
+                openDialog.InitialDirectory = Directory.GetCurrentDirectory();
+                if (openDialog.ShowDialog() != DialogResult.OK)
                 {
                     MessageBox.Show("Canceled without selecting a database.  No pack operation will be performed", WindowTitle);
                     return;
                 }
                 // The extension check is exact and case-sensitive. A file named ".VDB5" is
                 // rejected.
-                if (Path.GetExtension(OpenForm.FileName) != ".vdb5")
+                if (Path.GetExtension(openDialog.FileName) != ".vdb5")
                 {
                     MessageBox.Show("Not a VistaDB database.  No pack operation will be performed", "Error");
                     return;
                 }   
-                fileName = OpenForm.FileName;
+                fileName = openDialog.FileName;
             }
 
             // This loop is only there to find a working password. It ends on a successful open, on
@@ -194,22 +194,22 @@ namespace DBASampleTool
         public bool OpenDatabase(bool showDialog)
         {
             bool firstAttempt, result = false;
-            using (OpenFileDialog OpenForm = new OpenFileDialog())
+            using (OpenFileDialog openDialog = new OpenFileDialog())
             {
-                OpenForm.FileName = string.Empty;
-                OpenForm.Filter = "Database files (*.vdb5)|*.vdb5|All Files (*.*)|*.*";
-                OpenForm.FilterIndex = 0;
-                OpenForm.InitialDirectory = Directory.GetCurrentDirectory();
+                openDialog.FileName = string.Empty;
+                openDialog.Filter = "Database files (*.vdb5)|*.vdb5|All Files (*.*)|*.*";
+                openDialog.FilterIndex = 0;
+                openDialog.InitialDirectory = Directory.GetCurrentDirectory();
 
-                if (showDialog && OpenForm.ShowDialog() != DialogResult.OK)
+                if (showDialog && openDialog.ShowDialog() != DialogResult.OK)
                     return result;
 
                 // A script file picked through "All Files" is not treated as a database.
-                if (Path.GetExtension(OpenForm.FileName) == ".vsql5")
+                if (Path.GetExtension(openDialog.FileName) == ".vsql5")
                     return result;
 
                 if (showDialog)
-                    fileName = OpenForm.FileName;
+                    fileName = openDialog.FileName;
 
                 ClearDatabase();
 
