@@ -23,7 +23,7 @@ namespace DBASampleTool
     public partial class MainForm : Form
 	{
 
-		#region Constans, Statics area
+		#region Constants, Statics area
 		
 		// Settings keys for register
 		private const string accessModeKey			= "AccessMode";
