@@ -8,7 +8,7 @@ using VistaDB;
 namespace DBASampleTool
 {
     /// <summary>
-    /// Type of column information
+    /// Kind of information a tree node shows
     /// </summary>
     public enum TypeOfInfo
     {
@@ -294,7 +294,7 @@ namespace DBASampleTool
         /// <summary>
         /// Ordinal parameter value
         /// </summary>
-        public int Orninal;
+        public int Ordinal;
         /// <summary>
         /// True if parameter is out parameter
         /// </summary>

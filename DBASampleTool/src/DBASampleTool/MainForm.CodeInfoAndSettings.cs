@@ -52,7 +52,7 @@ namespace DBASampleTool
                     // sets.
                     readerSp.Read();
 
-                    spParameter.Orninal = readerSp.GetInt32(3);
+                    spParameter.Ordinal = readerSp.GetInt32(3);
                     // The stored integer is cast directly to VistaDBType, so it must hold a value
                     // of that enum.
                     spParameter.Type = (VistaDBType)readerSp.GetInt32(5);
@@ -295,7 +295,7 @@ namespace DBASampleTool
             {
                 // tableName is null only on the all-triggers path. There, under a parent node, a
                 // trigger is kept only when its AssemblyName equals the parent node's text exactly
-                // (ordinal CompareTo).
+                // (culture-sensitive CompareTo).
                 if ((tableName == null) && (parentNode != null) && (triggerInformation.AssemblyName.CompareTo(parentNode.Text) != 0))
                     continue;
                 ListViewItem nameItem = this.listViewMain.Items.Add(triggerInformation.Name);
@@ -599,7 +599,7 @@ namespace DBASampleTool
             }
         }
 
-        private void SetOpertaionStatus(string operationName, int opertaionStatus)
+        private void SetOperationStatus(string operationName, int operationStatus)
         {
         }
 
@@ -681,7 +681,7 @@ namespace DBASampleTool
         /// <summary>
         /// Restores the window and user settings. Registry.GetValue returns null for a missing
         /// value. Convert turns null into 0 or false, but ToString on null throws, and any
-        /// exception falls back to SetDefaulttSettins for the rest. Values read before the failure
+        /// exception falls back to SetDefaultSettings for the rest. Values read before the failure
         /// stay applied.
         /// </summary>
         private void LoadSettingsFromRegister()
@@ -706,7 +706,7 @@ namespace DBASampleTool
                 autoOpenDatabase = (autoOpenDbValue == null) || Convert.ToBoolean(autoOpenDbValue);
 
                 object windowMaximizedValue = Microsoft.Win32.Registry.GetValue(Common.baseRegistryPath, winMaximizedKey, null);
-                // Flags are stored as 0 or 1 by SaveSettinsToRegister, so only the string "1"
+                // Flags are stored as 0 or 1 by SaveSettingsToRegister, so only the string "1"
                 // counts as set.
                 if (windowMaximizedValue.ToString() == "1")
                 {
@@ -744,7 +744,7 @@ namespace DBASampleTool
                 else
                     autoSaveConfigFile = false;
 
-                object autoOpenConfigFileValue = Microsoft.Win32.Registry.GetValue(Common.baseRegistryPath, autoOpenCofigKey, null);
+                object autoOpenConfigFileValue = Microsoft.Win32.Registry.GetValue(Common.baseRegistryPath, autoOpenConfigKey, null);
                 if (autoOpenConfigFileValue.ToString() == "1")
                     autoOpenConfigFile = true;
                 else
@@ -767,7 +767,7 @@ namespace DBASampleTool
             }
             catch
             {
-                SetDefaulttSettins();
+                SetDefaultSettings();
             }
         }
 
@@ -850,7 +850,7 @@ namespace DBASampleTool
         /// Writes every setting read by LoadSettingsFromRegister. The key names and value formats
         /// must stay in step with that method.
         /// </summary>
-        private void SaveSettinsToRegister()
+        private void SaveSettingsToRegister()
         {
             Microsoft.Win32.Registry.SetValue(Common.baseRegistryPath, accessModeKey, selAccessItem);
             Microsoft.Win32.Registry.SetValue(Common.baseRegistryPath, nullTextKey, nullText);
@@ -881,7 +881,7 @@ namespace DBASampleTool
             // compares them with "1". autoOpenDatabase is stored as a bool and read back with
             // Convert.ToBoolean.
             Microsoft.Win32.Registry.SetValue(Common.baseRegistryPath, autoSaveConfigKey, Convert.ToInt32(autoSaveConfigFile));
-            Microsoft.Win32.Registry.SetValue(Common.baseRegistryPath, autoOpenCofigKey, Convert.ToInt32(autoOpenConfigFile));
+            Microsoft.Win32.Registry.SetValue(Common.baseRegistryPath, autoOpenConfigKey, Convert.ToInt32(autoOpenConfigFile));
             Microsoft.Win32.Registry.SetValue(Common.baseRegistryPath, maxPathsCountKey, maxPathsCount);
             string[] pathsArray = new string[lastPaths.Count];
             for (int i = 0; i < pathsArray.Length; i++)

@@ -31,26 +31,26 @@ namespace DBASampleTool
                 return;
             }
 
-            using (OpenFileDialog OpenForm = new OpenFileDialog())
+            using (OpenFileDialog openDialog = new OpenFileDialog())
             {
-                OpenForm.Title = "Choose Database to attempt Repair";
-                OpenForm.FileName = string.Empty;
-                OpenForm.Filter = "Database files (*.vdb5)|*.vdb5|All Files (*.*)|*.*";
-                OpenForm.FilterIndex = 0;
-                OpenForm.InitialDirectory = Directory.GetCurrentDirectory();
-                if (OpenForm.ShowDialog() != DialogResult.OK)
+                openDialog.Title = "Choose Database to attempt Repair";
+                openDialog.FileName = string.Empty;
+                openDialog.Filter = "Database files (*.vdb5)|*.vdb5|All Files (*.*)|*.*";
+                openDialog.FilterIndex = 0;
+                openDialog.InitialDirectory = Directory.GetCurrentDirectory();
+                if (openDialog.ShowDialog() != DialogResult.OK)
                 {
                     MessageBox.Show("Canceled without selecting a database.  No pack operation will be performed", WindowTitle);
                     return;
                 }
                 // The extension check is exact and case-sensitive. A file named ".VDB5" is
                 // rejected.
-                if (Path.GetExtension(OpenForm.FileName) != ".vdb5")
+                if (Path.GetExtension(openDialog.FileName) != ".vdb5")
                 {
                     MessageBox.Show("Not a VistaDB database.  No pack operation will be performed", "Error");
                     return;
                 }   
-                fileName = OpenForm.FileName;
+                fileName = openDialog.FileName;
             }
 
             // This loop is only there to find a working password. It ends on a successful open, on
@@ -176,7 +176,7 @@ namespace DBASampleTool
             }
         }
 
-        public void SetDDAConnectionParamethres(string dbName, string pwd, VistaDBDatabaseOpenMode mode, bool isolatedStorage)
+        public void SetDDAConnectionParameters(string dbName, string pwd, VistaDBDatabaseOpenMode mode, bool isolatedStorage)
         {
             fileName = Path.GetFullPath(dbName);
             password = pwd;
@@ -194,22 +194,22 @@ namespace DBASampleTool
         public bool OpenDatabase(bool showDialog)
         {
             bool firstAttempt, result = false;
-            using (OpenFileDialog OpenForm = new OpenFileDialog())
+            using (OpenFileDialog openDialog = new OpenFileDialog())
             {
-                OpenForm.FileName = string.Empty;
-                OpenForm.Filter = "Database files (*.vdb5)|*.vdb5|All Files (*.*)|*.*";
-                OpenForm.FilterIndex = 0;
-                OpenForm.InitialDirectory = Directory.GetCurrentDirectory();
+                openDialog.FileName = string.Empty;
+                openDialog.Filter = "Database files (*.vdb5)|*.vdb5|All Files (*.*)|*.*";
+                openDialog.FilterIndex = 0;
+                openDialog.InitialDirectory = Directory.GetCurrentDirectory();
 
-                if (showDialog && OpenForm.ShowDialog() != DialogResult.OK)
+                if (showDialog && openDialog.ShowDialog() != DialogResult.OK)
                     return result;
 
                 // A script file picked through "All Files" is not treated as a database.
-                if (Path.GetExtension(OpenForm.FileName) == ".vsql5")
+                if (Path.GetExtension(openDialog.FileName) == ".vsql5")
                     return result;
 
                 if (showDialog)
-                    fileName = OpenForm.FileName;
+                    fileName = openDialog.FileName;
 
                 ClearDatabase();
 
@@ -412,7 +412,7 @@ namespace DBASampleTool
         /// adding a new path removes index 4 and inserts at 0. The comparison is an exact,
         /// case-sensitive string match.
         /// </summary>
-        private void UpdateLastPathsArray(string dbFileName, bool successed)
+        private void UpdateLastPathsArray(string dbFileName, bool succeeded)
         {
             try
             {
@@ -429,7 +429,7 @@ namespace DBASampleTool
                     }
                 }
 
-                if (successed)
+                if (succeeded)
                 {
                     if (bExists)
                     {
@@ -878,7 +878,7 @@ namespace DBASampleTool
             // Exit runs before the settings are saved. This order means the saved state reflects
             // the shutdown.
             this.Exit();
-            SaveSettinsToRegister();
+            SaveSettingsToRegister();
         }
 
         private void toolStripButtonNewDatabase_Click(object sender, EventArgs e)
@@ -886,7 +886,7 @@ namespace DBASampleTool
             CreateDatabase();
         }
 
-        private void toolStripButton2_Click(object sender, EventArgs e)
+        private void toolStripButtonOpen_Click(object sender, EventArgs e)
         {
             this.OpenDatabase(true);
         }
@@ -1007,7 +1007,7 @@ namespace DBASampleTool
         {
             using (OptionsForm form = new OptionsForm())
             {
-                form.OptimistickLock = optimisticLock;
+                form.OptimisticLock = optimisticLock;
                 form.NullCellsText = nullText;
                 form.AutoOpenConfig = autoOpenConfigFile;
                 form.AutoSaveConfig = autoSaveConfigFile;
@@ -1019,7 +1019,7 @@ namespace DBASampleTool
                 if (form.ShowDialog() == DialogResult.Cancel)
                     return;
             
-                optimisticLock = form.OptimistickLock;
+                optimisticLock = form.OptimisticLock;
                 nullText = form.NullCellsText;
                 autoOpenConfigFile = form.AutoOpenConfig;
                 autoSaveConfigFile = form.AutoSaveConfig;
@@ -1030,7 +1030,7 @@ namespace DBASampleTool
             }
         }
 
-        private void toolStripButton4_Click(object sender, EventArgs e)
+        private void toolStripButtonSaveConfig_Click(object sender, EventArgs e)
         {
             SaveDBConfiguration(false);
         }

@@ -170,8 +170,7 @@ namespace DBASampleTool
             if ((mainTreeView.SelectedNode == null) || 
                 (mainTreeView.SelectedNode.Name != KeyTrigger))
                 return;
-            string trigName = mainTreeView.SelectedNode.Text;
-            DropTrigger(trigName);
+            DropTrigger(mainTreeView.SelectedNode.Text);
         }
 
         private void listViewMain_BeforeLabelEdit(object sender, LabelEditEventArgs e)
@@ -279,7 +278,7 @@ namespace DBASampleTool
         private void cmDropUdf_Click(object sender, EventArgs e)   { DropStoredObject(mainTreeView.SelectedNode.Text, false); }
         private void cmDropSp_Click(object sender, EventArgs e)    { DropStoredObject(mainTreeView.SelectedNode.Text, true);  }
 
-        private void aboutToolStripMenuItem1_Click(object sender, EventArgs e)
+        private void aboutToolStripMenuItem_Click(object sender, EventArgs e)
         {
             using (AboutForm aboutForm = new AboutForm(engine.GetType()))
             {

@@ -18,7 +18,7 @@ namespace DBASampleTool
 	public partial class MainForm : Form
 	{
 		#region menu clicks
-		#region context menu for TableID
+		#region Table menu
 		private void createNewIndexToolStripMenuItem_Click(object sender, EventArgs e)
 		{
 			CreateIndex();
@@ -28,7 +28,7 @@ namespace DBASampleTool
 			DropIndex();
 		}
 
-		private void manageConstraintsToolStripMenuItem_Click(object sender, EventArgs e)
+		private void CreateConstraintsToolStripMenuItem_Click(object sender, EventArgs e)
 		{
 			CreateConstraint();
 		}
@@ -46,13 +46,13 @@ namespace DBASampleTool
 			DropFK();
 		}
 		#endregion
-		#region table tool strip
+		#region table context menu
 		
 		private void cmCreateIdx_Click(object sender, EventArgs e)
 		{
 			CreateIndex();
 		}
-		private void toolStripMenuItemdelIndex_Click(object sender, EventArgs e)
+		private void cmDropIdx_Click(object sender, EventArgs e)
 		{
 			DropIndex();
 		}
@@ -61,16 +61,16 @@ namespace DBASampleTool
 		{
 			CreateConstraint();
 		}
-		private void toolStripMenuItemDelConstr_Click(object sender, EventArgs e)
+		private void cmDropConstr_Click(object sender, EventArgs e)
 		{
 			DropConstraint();
 		}
 
-		private void manageForeignKeysToolStripMenuItem_Click(object sender, EventArgs e)
+		private void cmCreateFK_Click(object sender, EventArgs e)
 		{
 			CreateFK();
 		}
-		private void deleteForeignKeyToolStripMenuItem_Click(object sender, EventArgs e)
+		private void cmDropFK_Click(object sender, EventArgs e)
 		{
 			DropFK();
 		}
@@ -78,7 +78,7 @@ namespace DBASampleTool
 		{
 			DeleteAllRecords();
 		}
-		private void toolStripMenuItemDelAll_Click(object sender, EventArgs e)
+		private void cmDelRecords_Click(object sender, EventArgs e)
 		{
 			DeleteAllRecords();
 		}
@@ -89,7 +89,7 @@ namespace DBASampleTool
 			if ((currentTableSchema != null) && (mainTreeView.SelectedNode != null))
 				SetIdentity(currentTableSchema.Name, mainTreeView.SelectedNode.Text);
 		}
-		private void DropIdentToolStripMenuItem2_Click(object sender, EventArgs e)
+		private void dropIdentityToolStripMenuItem_Click(object sender, EventArgs e)
 		{
 			if ((currentTableSchema != null) && (mainTreeView.SelectedNode != null))
 				DropIdentity(currentTableSchema.Name, mainTreeView.SelectedNode.Text);
@@ -334,7 +334,7 @@ namespace DBASampleTool
 
 				// The new table node is inserted where the database culture's sort order puts it.
 				// This keeps the tables list in alphabetical order without a full refill.
-				int insertPos = GetAlphaBetickalNodePosition(parentNode.Nodes, name, database.Culture);
+				int insertPos = GetAlphabeticalNodePosition(parentNode.Nodes, name, database.Culture);
 				parentNode.Nodes.Insert(insertPos, tableNode);
 				FillTreeViewNode(TypeOfInfo.Table, tableNode);
 				mainTreeView.SelectedNode = tableNode;
@@ -402,7 +402,7 @@ namespace DBASampleTool
 					TreeNode tableNode = new TreeNode(newTblName, 5, 5);
 					tableNode.Name = KeyTbl;
 
-					int insertPos = GetAlphaBetickalNodePosition(tablesParent.Nodes, newTblName, database.Culture);
+					int insertPos = GetAlphabeticalNodePosition(tablesParent.Nodes, newTblName, database.Culture);
 					tablesParent.Nodes.Insert(insertPos, tableNode);
 					FillTreeViewNode(TypeOfInfo.Table, tableNode);
 					mainTreeView.SelectedNode = tableNode;
@@ -417,7 +417,7 @@ namespace DBASampleTool
 					{
 						tableNode.Text = currentTableSchema.Name;
 						tablesParent.Nodes.Remove(tableNode);
-						int insertPos = GetAlphaBetickalNodePosition(tablesParent.Nodes, tableNode.Text, database.Culture);
+						int insertPos = GetAlphabeticalNodePosition(tablesParent.Nodes, tableNode.Text, database.Culture);
 						tablesParent.Nodes.Insert(insertPos, tableNode);
 						// Removing the selected node selects another one, which loads that table's schema.
 						LoadTableSchema(tableNode.Text, false);
@@ -703,8 +703,7 @@ namespace DBASampleTool
 			CreateTableForm tableForm = CreateChildForm(TypeOfInfo.Table, true) as CreateTableForm;
 			if (tableForm == null)
 				return;
-			string columnName = mainTreeView.SelectedNode.Text;
-			tableForm.SelectColumn(columnName);
+			tableForm.SelectColumn(mainTreeView.SelectedNode.Text);
 		}
 		
 		private Form CreateChildForm(TypeOfInfo formType, bool alter)
@@ -791,9 +790,8 @@ namespace DBASampleTool
 							// table that already has that name.
 							IVistaDBTableSchema tableSchema = alter ? LoadTableSchema(parentTableName, true) : database.NewTable("NewTable" + (database.GetTableNames().Count + 1).ToString());
 							currentTableSchema = currentScheme;
-							CreateTableForm tableForm = new CreateTableForm(CreateTable, AlterTable,
+							childForm = new CreateTableForm(CreateTable, AlterTable,
 								CloseChildForm, database, tableSchema, IsDbEncrypted, alter);
-							childForm = tableForm;
 							childForm.ShowInTaskbar = true;
 						}
 						break;
@@ -813,13 +811,13 @@ namespace DBASampleTool
 							createTrigger.Assemblies = database.GetAssemblies();
 							// If the tree selection's parent is a table or an assembly, the new
 							// trigger form starts with that table or assembly already chosen.
-							TreeNode assemblyNode = mainTreeView.SelectedNode.Parent;
-							if (assemblyNode != null)
+							TreeNode parentNode = mainTreeView.SelectedNode.Parent;
+							if (parentNode != null)
 							{
-								if (assemblyNode.Name == KeyTbl)
-									createTrigger.SetActiveTable(assemblyNode.Text);
-								if (assemblyNode.Name == KeyAss)
-									createTrigger.SetActiveAssembly(assemblyNode.Text);
+								if (parentNode.Name == KeyTbl)
+									createTrigger.SetActiveTable(parentNode.Text);
+								if (parentNode.Name == KeyAss)
+									createTrigger.SetActiveAssembly(parentNode.Text);
 							}
 							childForm = createTrigger;
 							childForm.ShowInTaskbar = true;
@@ -847,16 +845,14 @@ namespace DBASampleTool
 					case TypeOfInfo.Assembly:
 						{
 							menuImage = imageListDBIcons.Images[10];	// AssemblyImgIndex 
-							CreateAsmForm createAsm = new CreateAsmForm(this);
-							childForm = createAsm;
+							childForm = new CreateAsmForm(this);
 							childForm.ShowInTaskbar = true;
 						}
 						break;
 					case TypeOfInfo.ClrProc:
 						{
 							menuImage = imageListDBIcons.Images[11];	// ClrProcedureImgIndex
-							CreateCLRProcForm createProc = new CreateCLRProcForm(this);
-							childForm = createProc;
+							childForm = new CreateCLRProcForm(this);
 							childForm.ShowInTaskbar = true;
 						}
 						break;

@@ -384,7 +384,7 @@ namespace DBASampleTool
                 // cannot get a default, and dropping the identity is allowed only when one exists.
                 if (identInfo != null)
                 {
-                    this.DropIdentToolStripMenuItem2.Enabled = true;
+                    this.dropIdentityToolStripMenuItem.Enabled = true;
                     this.setDefaultValueToolStripMenuItem.Enabled = false;
                     var it = this.listViewMain.Items.Add("Identity Seed Value");
                     it.Group = this.listViewMain.Groups[3];
@@ -395,7 +395,7 @@ namespace DBASampleTool
                 }
                 else
                 {
-                    this.DropIdentToolStripMenuItem2.Enabled = false;
+                    this.dropIdentityToolStripMenuItem.Enabled = false;
                     this.setDefaultValueToolStripMenuItem.Enabled = true;
                 }
                 if (defValueInfo != null)
@@ -764,8 +764,8 @@ namespace DBASampleTool
                 Hashtable pHash = new Hashtable();
                 foreach (IVistaDBClrProcedureInformation dbClrProc in dbClrProcs)
                 {
-                    // Keeps only registrations from the selected assembly. CompareTo is an
-                    // ordinal-insensitive culture compare, not a plain equality test.
+                    // Keeps only registrations from the selected assembly. CompareTo is a
+                    // culture-sensitive compare, not an ordinal equality test.
                     if (dbClrProc.AssemblyName.CompareTo(selectedAssemblyName) != 0)
                         continue;
                     // The key joins the assembly name and the hosted name with no separator.
@@ -775,8 +775,7 @@ namespace DBASampleTool
                 }
                 foreach (IVistaDBClrProcedureInformation clrProc in clrProcs)
                 {
-                    var pr = GetCLRFromHostedName(clrProc.FullHostedName);
-                    var newItem = this.listViewMain.Items.Add(pr, 11);
+                    var newItem = this.listViewMain.Items.Add(GetCLRFromHostedName(clrProc.FullHostedName), 11);
                     newItem.Group = this.listViewMain.Groups[12];
                     newItem.ImageIndex = 11;
                     // Only procedures registered in the database for this assembly are checked.
@@ -806,9 +805,9 @@ namespace DBASampleTool
             }
         }
 
-        private void GetStoredProcParam(bool udpateColumns)
+        private void GetStoredProcParam(bool updateColumns)
         {
-            this.PrepareListView(TypeOfInfo.StoredProcParam, udpateColumns);
+            this.PrepareListView(TypeOfInfo.StoredProcParam, updateColumns);
 
             var pname = this.mainTreeView.SelectedNode.Text;
             // The parameter node is expected two levels below its procedure node, so the
@@ -826,7 +825,7 @@ namespace DBASampleTool
 
             it = this.listViewMain.Items.Add("Ordinal");
             it.Group = this.listViewMain.Groups[20];
-            it.SubItems.Add(info.Orninal.ToString());
+            it.SubItems.Add(info.Ordinal.ToString());
 
             it = this.listViewMain.Items.Add("Direction");
             it.Group = this.listViewMain.Groups[20];
@@ -843,12 +842,12 @@ namespace DBASampleTool
 
             // The parameter list node is expected directly under the procedure or function node.
             // The procedure flag chooses between procedure and function parameters.
-            string objnamae = this.mainTreeView.SelectedNode.Parent.Text;
-            IList enumParams = this.EnumStoredObjectParams(objnamae, procedure);
+            string objName = this.mainTreeView.SelectedNode.Parent.Text;
+            IList enumParams = this.EnumStoredObjectParams(objName, procedure);
             // Each enumerated entry is cast to string, so the list must hold only parameter names.
             foreach (string p in enumParams)
             {
-                var currParam = this.ReadSPparameterInfo(objnamae, p, procedure);
+                var currParam = this.ReadSPparameterInfo(objName, p, procedure);
                 ListViewItem pItem = this.listViewMain.Items.Add(p);
                 pItem.Group = this.listViewMain.Groups[19];
                 pItem.ImageIndex = 15;

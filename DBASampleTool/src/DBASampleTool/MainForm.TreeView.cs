@@ -25,7 +25,7 @@ namespace DBASampleTool
         /// Defaults used when no saved configuration applies. The null font is based on the form's
         /// current Font.
         /// </summary>
-        private void SetDefaulttSettins()
+        private void SetDefaultSettings()
         {
             nullText = "<null>";
             cacheSize = 1;
@@ -60,8 +60,7 @@ namespace DBASampleTool
 				{
 					case TypeOfInfo.Tables:
                         List<string> tables = new List<string>(database.GetTableNames());
-                        ArrayList arrayList = new ArrayList(tables);
-						foreach (string table in arrayList)
+						foreach (string table in tables)
 						{
                             LoadTableSchema(table, true);
                             // LoadTableSchema is expected to set currentTableSchema. A null result
@@ -251,8 +250,8 @@ namespace DBASampleTool
                         FillTreeViewNode(TypeOfInfo.Triggers,nodeClrTriggers);
 						break;
 					case TypeOfInfo.Udfs:
-                        IList list = EnumStoredCode(false);
-                        foreach (string uname in list)
+                        IList udfNames = EnumStoredCode(false);
+                        foreach (string uname in udfNames)
                         {
                             TreeNode udfnode = node.Nodes.Add(KeyUdf, uname, 11);
                             udfnode.SelectedImageIndex = 11;
@@ -263,11 +262,11 @@ namespace DBASampleTool
 						FillParameterNodes(node, false);
 						break;
 					case TypeOfInfo.ClrProcs:
-                        IVistaDBClrProcedureCollection procss = database.GetClrProcedures();
+                        IVistaDBClrProcedureCollection procs = database.GetClrProcedures();
                         // Procedures are matched to their assembly by the parent node's text,
                         // compared in upper case so the match ignores case.
                         string assmname = node.Parent.Text.ToUpper();
-                        foreach (IVistaDBClrProcedureInformation proc in procss)
+                        foreach (IVistaDBClrProcedureInformation proc in procs)
                         {
                             if (proc.AssemblyName.ToUpper().CompareTo(assmname) != 0) continue;
                             TreeNode nodeProc = node.Nodes.Add(KeyProc, proc.Name, 11);
@@ -302,8 +301,8 @@ namespace DBASampleTool
 
 						break;
 					case TypeOfInfo.StoredProcs:
-                        IList list2 = EnumStoredCode(true);
-						foreach(string uname in list2)
+                        IList procNames = EnumStoredCode(true);
+						foreach(string uname in procNames)
 						{
 							TreeNode spnode = node.Nodes.Add(KeyStoredProc, uname, 11); 
                             spnode.SelectedImageIndex = 11;
@@ -409,7 +408,7 @@ namespace DBASampleTool
         /// Returns the index of the first node whose text sorts after nodeText. Equal texts count
         /// as before it, so a new node goes after existing equal ones. An empty collection gives 0.
         /// </summary>
-        private int GetAlphaBetickalNodePosition(TreeNodeCollection nodes, string nodeText, CultureInfo culture)
+        private int GetAlphabeticalNodePosition(TreeNodeCollection nodes, string nodeText, CultureInfo culture)
         {
             int position = 0;
             foreach (TreeNode tn in nodes)

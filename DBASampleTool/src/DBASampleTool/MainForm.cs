@@ -23,7 +23,7 @@ namespace DBASampleTool
     public partial class MainForm : Form
 	{
 
-		#region Constans, Statics area
+		#region Constants, Statics area
 		
 		// Settings keys for register
 		private const string accessModeKey			= "AccessMode";
@@ -43,7 +43,7 @@ namespace DBASampleTool
 		private const string winWidthKey			= "WindowWidth";
 		private const string winMaximizedKey		= "IsWindowMaximized";
 		private const string autoSaveConfigKey		= "AutoSaveDatabaseAfterClose";
-		private const string autoOpenCofigKey		= "OpenDatabaseWithConfiguration";	
+		private const string autoOpenConfigKey		= "OpenDatabaseWithConfiguration";	
 		private const string maxPathsCountKey		= "MaxPathsCount";
 		private const string lastPathsKey			= "LastPaths";
 
@@ -266,7 +266,7 @@ namespace DBASampleTool
 		private ContextMenuStrip contextMenuColProp;
 		private ToolStripMenuItem setIdentityToolStripMenuItem;
 		private ToolStripMenuItem setDefaultValueToolStripMenuItem;
-		private ToolStripMenuItem DropIdentToolStripMenuItem2;
+		private ToolStripMenuItem dropIdentityToolStripMenuItem;
 		private ToolStripMenuItem dropDefaultValueToolStripMenuItem;
 		private ToolStripMenuItem viewToolStripMenuItem;
 		private ToolStripMenuItem createNewVIewToolStripMenuItem;
@@ -318,7 +318,7 @@ namespace DBASampleTool
 		private ToolStripButton toolStripButtonStart;
 		private ToolStripButton toolStripButtonCommit;
 		private ToolStripButton toolStripButtonRollBack;
-		private ToolStripLabel toolStripLabel1;
+		private ToolStripLabel toolStripLabelTransLevelCaption;
 		private ToolStripLabel toolStripLabelTransLevel;
 		private ToolStripSeparator cmSep10;
 		private ToolStripMenuItem cmRefresh;
@@ -338,7 +338,7 @@ namespace DBASampleTool
 		private ToolStripMenuItem cmCreateUdf;
 		private ToolStripMenuItem cmAlterUdf;
 		private ToolStripMenuItem cmDropUdf;
-		private ToolStripMenuItem aboutToolStripMenuItem1;
+		private ToolStripMenuItem aboutToolStripMenuItem;
 		#endregion
 
 		#region Constructors

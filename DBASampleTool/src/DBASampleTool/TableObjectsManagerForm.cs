@@ -42,7 +42,7 @@ namespace DBASampleTool
 
 		private System.ComponentModel.IContainer components = null;
 
-		private ContextMenuStrip contextMenuStrip1;
+		private ContextMenuStrip contextMenuStripObjects;
 		private ToolStripMenuItem addToolStripMenuItem;
 		private ToolStripMenuItem modifyToolStripMenuItem;
 		private ToolStripMenuItem dropToolStripMenuItem;
@@ -529,9 +529,9 @@ namespace DBASampleTool
 								constrEdit.ConstrName = constrName;
 								constrEdit.ConstrDescription = item.SubItems[2].Text;
 								constrEdit.ConstrExpression = item.SubItems[1].Text;
-								constrEdit.AddIns = ((item.SubItems[3].Text == "Yes") ? true : false);
-								constrEdit.AffUpd = ((item.SubItems[4].Text == "Yes") ? true : false);
-								constrEdit.AffDef = ((item.SubItems[5].Text == "Yes") ? true : false);
+								constrEdit.AddIns = item.SubItems[3].Text == "Yes";
+								constrEdit.AffUpd = item.SubItems[4].Text == "Yes";
+								constrEdit.AffDef = item.SubItems[5].Text == "Yes";
 								if (constrEdit.ShowDialog() == DialogResult.Cancel)
 									return;
 
@@ -709,7 +709,7 @@ namespace DBASampleTool
 		}
 
 		/// <summary>
-		/// Modify constraint information
+		/// Modifies the selected index, constraint or foreign key
 		/// </summary>
 		/// <param name="sender"></param>
 		/// <param name="e"></param>
@@ -742,7 +742,7 @@ namespace DBASampleTool
 		}
 
 		/// <summary>
-		/// Add constraint method
+		/// Adds an index, constraint or foreign key
 		/// </summary>
 		/// <param name="sender"></param>
 		/// <param name="e"></param>
@@ -752,7 +752,7 @@ namespace DBASampleTool
 		}
 
 		/// <summary>
-		/// Drop constraint method
+		/// Drops the selected index, constraint or foreign key
 		/// </summary>
 		/// <param name="sender"></param>
 		/// <param name="e"></param>
@@ -817,14 +817,14 @@ namespace DBASampleTool
 			System.Windows.Forms.ListViewGroup listViewGroup2 = new System.Windows.Forms.ListViewGroup("Constraints Information:", System.Windows.Forms.HorizontalAlignment.Left);
 			System.Windows.Forms.ListViewGroup listViewGroup3 = new System.Windows.Forms.ListViewGroup("Relationships Information:", System.Windows.Forms.HorizontalAlignment.Left);
 			this.listViewObjects = new System.Windows.Forms.ListView();
-			this.contextMenuStrip1 = new System.Windows.Forms.ContextMenuStrip(this.components);
+			this.contextMenuStripObjects = new System.Windows.Forms.ContextMenuStrip(this.components);
 			this.addToolStripMenuItem = new System.Windows.Forms.ToolStripMenuItem();
 			this.modifyToolStripMenuItem = new System.Windows.Forms.ToolStripMenuItem();
 			this.dropToolStripMenuItem = new System.Windows.Forms.ToolStripMenuItem();
 			this.buttonMod = new System.Windows.Forms.Button();
 			this.buttonDel = new System.Windows.Forms.Button();
 			this.buttonAdd = new System.Windows.Forms.Button();
-			this.contextMenuStrip1.SuspendLayout();
+			this.contextMenuStripObjects.SuspendLayout();
 			this.SuspendLayout();
 			// 
 			// listViewObjects
@@ -832,7 +832,7 @@ namespace DBASampleTool
 			this.listViewObjects.Anchor = ((System.Windows.Forms.AnchorStyles)(((((System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Bottom) 
             | System.Windows.Forms.AnchorStyles.Left) 
             | System.Windows.Forms.AnchorStyles.Right))));
-			this.listViewObjects.ContextMenuStrip = this.contextMenuStrip1;
+			this.listViewObjects.ContextMenuStrip = this.contextMenuStripObjects;
 			this.listViewObjects.FullRowSelect = true;
 			listViewGroup1.Header = "Indexes Information:";
 			listViewGroup1.Name = "listViewGroupIndexes";
@@ -856,14 +856,14 @@ namespace DBASampleTool
 			this.listViewObjects.DoubleClick += new System.EventHandler(this.listViewObjects_DoubleClick);
 			this.listViewObjects.SelectedIndexChanged += new System.EventHandler(this.listViewObjects_SelectedIndexChanged);
 			// 
-			// contextMenuStrip1
+			// contextMenuStripObjects
 			// 
-			this.contextMenuStrip1.Items.AddRange(new System.Windows.Forms.ToolStripItem[] {
+			this.contextMenuStripObjects.Items.AddRange(new System.Windows.Forms.ToolStripItem[] {
             this.addToolStripMenuItem,
             this.modifyToolStripMenuItem,
             this.dropToolStripMenuItem});
-			this.contextMenuStrip1.Name = "contextMenuStrip1";
-			this.contextMenuStrip1.Size = new System.Drawing.Size(121, 70);
+			this.contextMenuStripObjects.Name = "contextMenuStripObjects";
+			this.contextMenuStripObjects.Size = new System.Drawing.Size(121, 70);
 			// 
 			// addToolStripMenuItem
 			// 
@@ -949,7 +949,7 @@ namespace DBASampleTool
 			this.ShowInTaskbar = false;
 			this.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen;
 			this.Text = "Constraints Manager";
-			this.contextMenuStrip1.ResumeLayout(false);
+			this.contextMenuStripObjects.ResumeLayout(false);
 			this.ResumeLayout(false);
 
 		}
