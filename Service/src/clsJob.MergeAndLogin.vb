@@ -165,36 +165,36 @@ MergeDataFiles_Err:
     ''' no CRLF, or when no positive number follows the first line. That first line holds a mass and
     ''' an optional charge, split by a tab or a space.
     ''' </summary>
-    Protected Function reformatDTA(ByRef s As String) As String
+    Protected Function reformatDTA(ByRef strFileName As String) As String
         Dim SB As New StringBuilder
         '   Convert a Sequest file .dta into a Mascot format file .mgf
         Dim dta As String
-        Dim itxt As Integer
-        Dim z As String, sMass As Double, iCharge As Short
-        Dim zza() As String
+        Dim iLineEnd As Integer
+        Dim strLine As String, sMass As Double, iCharge As Short
+        Dim fields() As String
         'Assume this failed
         On Error Resume Next
         reformatDTA = ""
-        dta = SlurpCompleteFile(s)
+        dta = SlurpCompleteFile(strFileName)
         If dta = "" Then Exit Function
-        itxt = InStr(dta, vbCrLf)
-        If IsDBNull(itxt) Then Exit Function
+        iLineEnd = InStr(dta, vbCrLf)
+        If IsDBNull(iLineEnd) Then Exit Function
         ' InStr returns 0 when there is no CRLF, and comparing with Nothing tests for that 0.
-        If itxt = Nothing Then Exit Function
-        z = Left(dta, itxt - 1)
+        If iLineEnd = Nothing Then Exit Function
+        strLine = Left(dta, iLineEnd - 1)
         ' Drops the first line plus its CR and LF. For "1001.0 2" followed by CRLF, InStr gives 9,
         ' so 8 + 2 characters are removed.
-        dta = Right(dta, Len(dta) - itxt - 1)
-        If InStr(z, vbTab) > 0 Then
-            zza = Split(z, vbTab, 2)
+        dta = Right(dta, Len(dta) - iLineEnd - 1)
+        If InStr(strLine, vbTab) > 0 Then
+            fields = Split(strLine, vbTab, 2)
         Else
-            zza = Split(z, " ", 2)
+            fields = Split(strLine, " ", 2)
         End If
-        If Not IsArray(zza) Then Exit Function
-        If UBound(zza) < 0 Then Exit Function
-        sMass = Val(zza(0))
-        If UBound(zza) = 1 Then
-            iCharge = CShort(zza(1))
+        If Not IsArray(fields) Then Exit Function
+        If UBound(fields) < 0 Then Exit Function
+        sMass = Val(fields(0))
+        If UBound(fields) = 1 Then
+            iCharge = CShort(fields(1))
         Else
             iCharge = 0
         End If
@@ -203,9 +203,9 @@ MergeDataFiles_Err:
             ' 1.007276, then divide by the charge. For 1001.0 at charge 2: (1001.0 + 1.007276) / 2
             ' = 501.003638.
             sMass = (sMass + ((iCharge - 1) * 1.007276R)) / iCharge
-            zza(1) = "CHARGE=" & iCharge & "+"
+            fields(1) = "CHARGE=" & iCharge & "+"
         Else
-            zza(1) = ""
+            fields(1) = ""
         End If
 
         ' Output is produced only when the rest starts with a positive number, which means at
@@ -216,10 +216,10 @@ MergeDataFiles_Err:
             'by carraige returns and line fees, CRLF.
             SB.Append(vbCrLf)
             SB.Append("TITLE=")
-            SB.Append(s)
+            SB.Append(strFileName)
             SB.Append(vbCrLf)
-            If zza(1) > "" Then
-                SB.Append(zza(1))
+            If fields(1) > "" Then
+                SB.Append(fields(1))
                 SB.Append(vbCrLf)
             End If
             SB.Append("PEPMASS=")
@@ -240,21 +240,21 @@ MergeDataFiles_Err:
     ''' mass in the first field and a positive charge in the third. Titles carry the path and a
     ''' query number that counts from 1.
     ''' </summary>
-    Protected Sub reformatPKL(ByRef s As String, ByRef objOutTS As System.IO.TextWriter)
+    Protected Sub reformatPKL(ByRef strFileName As String, ByRef objOutTS As System.IO.TextWriter)
         Dim bInPeakList As Boolean
         Dim iPeakListNum As Integer
-        Dim z As String, zza() As String
+        Dim strLine As String, fields() As String
         On Error Resume Next
         bInPeakList = False
         iPeakListNum = 1
-        Using StreamReaderHandle As TextReader = New StreamReader(s)
-            z = StreamReaderHandle.ReadLine()
-            Do While z IsNot Nothing
+        Using StreamReaderHandle As TextReader = New StreamReader(strFileName)
+            strLine = StreamReaderHandle.ReadLine()
+            Do While strLine IsNot Nothing
                 If bInPeakList Then
                     ' Any line whose leading value is not positive, such as a blank line, ends the
                     ' query. A new header is only recognised after such a line.
-                    If Val(z) > 0 Then
-                        objOutTS.WriteLine(z)
+                    If Val(strLine) > 0 Then
+                        objOutTS.WriteLine(strLine)
                     Else
                         bInPeakList = False
                         objOutTS.WriteLine()
@@ -262,26 +262,26 @@ MergeDataFiles_Err:
                         objOutTS.WriteLine()
                     End If
                 Else
-                    If Val(z) > 0 Then
-                        If InStr(z, vbTab) > 0 Then
+                    If Val(strLine) > 0 Then
+                        If InStr(strLine, vbTab) > 0 Then
                             ' The limit of 3 keeps the rest of the line in the third field.
-                            zza = Split(z, vbTab, 3)
+                            fields = Split(strLine, vbTab, 3)
                         Else
-                            zza = Split(z, " ", 3)
+                            fields = Split(strLine, " ", 3)
                         End If
-                        If UBound(zza) > 1 Then
-                            If Val(zza(0)) > 0 And Val(zza(2)) > 0 Then
+                        If UBound(fields) > 1 Then
+                            If Val(fields(0)) > 0 And Val(fields(2)) > 0 Then
                                 objOutTS.WriteLine("BEGIN IONS")
-                                objOutTS.WriteLine("TITLE=" & s & " (query " & iPeakListNum & ")")
-                                objOutTS.WriteLine("CHARGE=" & CStr(CInt(zza(2))) & "+")
-                                objOutTS.WriteLine("PEPMASS=" & zza(0))
+                                objOutTS.WriteLine("TITLE=" & strFileName & " (query " & iPeakListNum & ")")
+                                objOutTS.WriteLine("CHARGE=" & CStr(CInt(fields(2))) & "+")
+                                objOutTS.WriteLine("PEPMASS=" & fields(0))
                                 iPeakListNum = iPeakListNum + 1
                                 bInPeakList = True
                             End If
                         End If
                     End If
                 End If
-                z = StreamReaderHandle.ReadLine()
+                strLine = StreamReaderHandle.ReadLine()
             Loop
             If bInPeakList Then
                 bInPeakList = False
@@ -296,81 +296,81 @@ MergeDataFiles_Err:
     ''' Writes one MGF block per list: section and ignores lines before the first one. PEPMASS is
     ''' the first positive token on the next mode: line.
     ''' </summary>
-    Protected Sub reformatASC(ByRef s As String, ByRef objOutTS As System.IO.TextWriter)
-        Dim z As String, zza() As String, zzb As String, zzc As String
+    Protected Sub reformatASC(ByRef strFileName As String, ByRef objOutTS As System.IO.TextWriter)
+        Dim strLine As String, fields() As String, strFirstValue As String, strSecondValue As String
         Dim i As Short
-        Dim inpL As Boolean
+        Dim bInPeakList As Boolean
         On Error Resume Next
-        Using StreamReaderHandle As TextReader = New StreamReader(s)
-            inpL = False
-            z = StreamReaderHandle.ReadLine()
-            Do While z IsNot Nothing
-                If LCase(Left(z, 5)) = "list:" Then
+        Using StreamReaderHandle As TextReader = New StreamReader(strFileName)
+            bInPeakList = False
+            strLine = StreamReaderHandle.ReadLine()
+            Do While strLine IsNot Nothing
+                If LCase(Left(strLine, 5)) = "list:" Then
                     'We have found the beginning of a peak list.
                     Exit Do
                 End If
-                z = StreamReaderHandle.ReadLine()
+                strLine = StreamReaderHandle.ReadLine()
             Loop
-            Do While z IsNot Nothing
+            Do While strLine IsNot Nothing
                 objOutTS.WriteLine("BEGIN IONS")
-                inpL = True
+                bInPeakList = True
                 'Create a mgf title from the text following list:
-                Dim Title As String = "TITLE=" & Right(z, Len(z) - 6)
+                Dim Title As String = "TITLE=" & Right(strLine, Len(strLine) - 6)
                 objOutTS.WriteLine(Title)
-                z = StreamReaderHandle.ReadLine()
+                strLine = StreamReaderHandle.ReadLine()
                 'Look for the mode line, which holds the precursor mass
-                Do While z IsNot Nothing
-                    If LCase(Left(z, 5)) = "mode:" Then Exit Do
-                    z = StreamReaderHandle.ReadLine()
+                Do While strLine IsNot Nothing
+                    If LCase(Left(strLine, 5)) = "mode:" Then Exit Do
+                    strLine = StreamReaderHandle.ReadLine()
                 Loop
-                If InStr(z, vbTab) > 0 Then
-                    zza = Split(z, vbTab)
+                If InStr(strLine, vbTab) > 0 Then
+                    fields = Split(strLine, vbTab)
                 Else
-                    zza = Split(z, " ")
+                    fields = Split(strLine, " ")
                 End If
-                For i = 0 To UBound(zza)
-                    If Val(zza(i)) > 0 Then
-                        objOutTS.WriteLine("PEPMASS=" & zza(i))
+                For i = 0 To UBound(fields)
+                    If Val(fields(i)) > 0 Then
+                        objOutTS.WriteLine("PEPMASS=" & fields(i))
                         Exit For
                     End If
                 Next
-                z = StreamReaderHandle.ReadLine()
+                strLine = StreamReaderHandle.ReadLine()
                 'Read the peak list until the next list: line
-                Do While z IsNot Nothing
-                    If Val(z) > 0 Then
-                        If InStr(z, vbTab) > 0 Then
-                            zza = Split(z, vbTab)
+                Do While strLine IsNot Nothing
+                    If Val(strLine) > 0 Then
+                        If InStr(strLine, vbTab) > 0 Then
+                            fields = Split(strLine, vbTab)
                         Else
-                            zza = Split(z, " ")
+                            fields = Split(strLine, " ")
                         End If
-                        zzb = ""
-                        zzc = ""
+                        strFirstValue = ""
+                        strSecondValue = ""
                         ' Takes the second and third positive tokens and drops the first, so "1
                         ' 500.2 300" is written as "500.2 300". A line with fewer than three
                         ' positive tokens writes nothing.
-                        For i = 0 To UBound(zza)
-                            If Val(zza(i)) > 0 Then
-                                If zzb = "" Then
-                                    zzb = zza(i)
-                                ElseIf zzc = "" Then
-                                    zzc = zza(i)
+                        For i = 0 To UBound(fields)
+                            If Val(fields(i)) > 0 Then
+                                If strFirstValue = "" Then
+                                    strFirstValue = fields(i)
+                                ElseIf strSecondValue = "" Then
+                                    strSecondValue = fields(i)
                                 Else
-                                    objOutTS.WriteLine(zzc & " " & zza(i))
+                                    objOutTS.WriteLine(strSecondValue & " " & fields(i))
                                     Exit For
                                 End If
                             End If
                         Next
-                    ElseIf LCase(Left(z, 5)) = "list:" Then
+                    ElseIf LCase(Left(strLine, 5)) = "list:" Then
                         objOutTS.WriteLine()
                         objOutTS.WriteLine("END IONS")
                         objOutTS.WriteLine()
-                        inpL = False
+                        bInPeakList = False
                         Exit Do
                     End If
-                    z = StreamReaderHandle.ReadLine()
+                    strLine = StreamReaderHandle.ReadLine()
                 Loop
             Loop
-            If inpL = True Then
+            If bInPeakList = True Then
                 objOutTS.WriteLine()
                 objOutTS.WriteLine("END IONS")
                 objOutTS.WriteLine()
