@@ -10,7 +10,7 @@ Partial Class clsJob
 
     Protected Function MergeDataFiles() As Boolean
         Dim iFilelen As Decimal
-        Dim s As String
+        Dim sMgfQuery As String
         Dim result As Boolean
         Dim InputFormat As String
         Dim InputFilename As String
@@ -97,9 +97,9 @@ Partial Class clsJob
                                         End If
                                     End Using
                                 Case "Sequest (.DTA)"
-                                    s = reformatDTA(InputFilename)
-                                    If s <> "" Then
-                                        .Write(s)
+                                    sMgfQuery = reformatDTA(InputFilename)
+                                    If sMgfQuery <> "" Then
+                                        .Write(sMgfQuery)
                                         .WriteLine()
                                     End If
                                 Case "Finnigan (.ASC)"
@@ -387,7 +387,7 @@ MergeDataFiles_Err:
         Dim RetStr As String = "", sPostCommand As String, iError As Short
         Dim ErrorString As String
         Dim ResArr(), LineArr() As String
-        Dim LineKey As String, LineValue As String, Seperator As String
+        Dim LineKey As String, LineValue As String, Separator As String
         Dim EventString As String
         ' A line is parsed only when it splits into exactly two parts on "=". If the error line
         ' does not, iError keeps -9999 and the call returns False.
@@ -425,14 +425,14 @@ MergeDataFiles_Err:
         ElseIf InStr(RetStr, "error=") = 0 Or InStr(RetStr, "errorstring=") = 0 Or InStr(RetStr, "sessionID=") = 0 Then
             Return True
         ElseIf InStr(RetStr, vbCrLf) <> 0 Then
-            Seperator = vbCrLf
+            Separator = vbCrLf
         Else
-            Seperator = vbLf
+            Separator = vbLf
         End If
 
         ' Splitting on the characters of CRLF cuts at CR and at LF separately. The empty pieces
         ' between them have no "=" and are skipped.
-        ResArr = RetStr.Split(Seperator.ToCharArray)
+        ResArr = RetStr.Split(Separator.ToCharArray)
 
         'parse the response
         For Each Line As String In ResArr
@@ -491,7 +491,7 @@ FunctionFail: EventString = "(MDS1078) " & Err.Number & ": " & Err.Description
     Public Function GetSpoofList(ByRef sURL As String) As Boolean
         Dim RetStr As String
         Dim si As Short, sRows() As String, sFields() As String
-        Dim Seperator As String
+        Dim Separator As String
         Dim EventString As String
 
 
@@ -510,10 +510,10 @@ FunctionFail: EventString = "(MDS1078) " & Err.Number & ": " & Err.Description
 
         If Not GetHttpDocWithLogin(sURL, "get_params.pl?Show=MS_USERS", RetStr) Then Exit Function
 
-        If InStr(RetStr, vbCrLf) <> 0 Then Seperator = vbCrLf _
-        Else Seperator = vbLf
+        If InStr(RetStr, vbCrLf) <> 0 Then Separator = vbCrLf _
+        Else Separator = vbLf
 
-        sRows = Split(RetStr, Seperator)
+        sRows = Split(RetStr, Separator)
 
         ' One empty slot is kept ahead of each new row, and the spare slot is cut off below.
         ReDim spoof_list(0)
