@@ -929,7 +929,6 @@ bad:
     End Sub
     Private Sub DistillerQuantitateUpload()
 
-        Const CR As String = Chr(13) & Chr(10)
         Dim byBuffer As Byte()
 
         Dim separator As String
@@ -953,43 +952,43 @@ bad:
         Dim ms As New System.Text.StringBuilder
         ms.Append("--")
         ms.Append(strBoundary)
-        ms.Append(CR)
+        ms.Append(vbCrLf)
         ms.Append(strContent)
         ms.Append("""task_id""")
-        ms.Append(CR)
-        ms.Append(CR)
+        ms.Append(vbCrLf)
+        ms.Append(vbCrLf)
         ms.Append(mascot_task_id)
-        ms.Append(CR)
+        ms.Append(vbCrLf)
         ms.Append("--")
         ms.Append(strBoundary)
-        ms.Append(CR)
+        ms.Append(vbCrLf)
         ms.Append(strContent)
         ms.Append("""sessionID""")
-        ms.Append(CR)
-        ms.Append(CR)
+        ms.Append(vbCrLf)
+        ms.Append(vbCrLf)
         ms.Append(sessionID)
-        ms.Append(CR)
+        ms.Append(vbCrLf)
         ms.Append("--")
         ms.Append(strBoundary)
-        ms.Append(CR)
+        ms.Append(vbCrLf)
         ms.Append(strContent)
         ms.Append("""distiller_xml""; filename=")
         ms.Append("""")
         ms.Append("fred")
         ms.Append("""")
-        ms.Append(CR)
+        ms.Append(vbCrLf)
         ms.Append("Content-Type: text/xml")
-        ms.Append(CR)
-        ms.Append(CR)
+        ms.Append(vbCrLf)
+        ms.Append(vbCrLf)
         separator = ms.ToString
         ' This closing delimiter is a literal, so it must stay the boundary used in strBoundary
         ' with "--" around it. Otherwise the server cannot find the end of the upload.
         Dim trailer As String = vbCrLf & "-----------------------------gc0p4Jq49782jU35Frq980--" & vbCrLf
 
 
-        Dim e As New System.Text.UTF8Encoding(False)
-        Dim sepenc() As Byte = e.GetBytes(separator)
-        Dim trailenc() As Byte = e.GetBytes(trailer)
+        Dim UTF8Enc As New System.Text.UTF8Encoding(False)
+        Dim sepenc() As Byte = UTF8Enc.GetBytes(separator)
+        Dim trailenc() As Byte = UTF8Enc.GetBytes(trailer)
 
         ' Counts encoded bytes, not characters, since the XML file is sent between the separator
         ' and the trailer. For example, a 300-byte separator, a 10,000-byte file and a 56-byte
