@@ -235,21 +235,21 @@ FilterOutStopMasses_Err:
 
         ' Returns an empty string when the parameter is not found or on error.
         GetSearchParameterValue = ""
-        Dim lngLength As Integer
+        Dim lngEnd As Integer
         Dim lngStart As Integer
 
-        Dim CrLf As String
+        Dim sLineEnd As String
         If InStr(sData, vbCrLf) <> 0 Then
-            CrLf = vbCrLf
+            sLineEnd = vbCrLf
         ElseIf InStr(sData, vbLf) <> 0 Then
-            CrLf = vbLf
+            sLineEnd = vbLf
         Else
-            CrLf = ""
+            sLineEnd = ""
         End If
 
         ' A name matches only at the start of a line, either after a newline or at position 1, and
         ' the match ignores case.
-        lngStart = InStr(1, sData, CrLf & parameterName & "=", CompareMethod.Text)
+        lngStart = InStr(1, sData, sLineEnd & parameterName & "=", CompareMethod.Text)
         If lngStart = 0 Then
             lngStart = InStr(1, sData, parameterName & "=", CompareMethod.Text)
             If lngStart <> 1 Then
@@ -259,14 +259,14 @@ FilterOutStopMasses_Err:
 
         If lngStart > 0 Then
             lngStart = InStr(lngStart, sData, "=", CompareMethod.Text)
-            lngLength = InStr(lngStart, sData, CrLf, CompareMethod.Text)
-            If lngLength = 0 Then
-                lngLength = Len(sData) + 1
+            lngEnd = InStr(lngStart, sData, sLineEnd, CompareMethod.Text)
+            If lngEnd = 0 Then
+                lngEnd = Len(sData) + 1
             End If
             ' InStr positions are 1-based and Substring is 0-based, so starting at the "="
             ' position skips the "=". For "MASS=Average" followed by a newline at 13, the "=" is
             ' at 5 and Substring(5, 13-5-1) gives "Average".
-            Return sData.Substring(lngStart, lngLength - lngStart - 1)
+            Return sData.Substring(lngStart, lngEnd - lngStart - 1)
         End If
 
         'Search in strMimeProto
@@ -282,12 +282,12 @@ FilterOutStopMasses_Err:
             Exit Function
         End If
 
-        lngLength = InStr(lngStart, strMimeProto, vbCrLf, CompareMethod.Text)
-        If lngLength = 0 Then
+        lngEnd = InStr(lngStart, strMimeProto, vbCrLf, CompareMethod.Text)
+        If lngEnd = 0 Then
             Exit Function
         End If
         ' The start is converted back to 0-based, and the value runs up to the next CRLF.
-        Return strMimeProto.Substring(lngStart - 1, lngLength - lngStart)
+        Return strMimeProto.Substring(lngStart - 1, lngEnd - lngStart)
 
 GetSearchParameterValue_Err:
         Dim strErrMessage As String

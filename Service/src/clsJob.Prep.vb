@@ -509,7 +509,7 @@ L0:
         free = FreeFile()
         FileOpen(free, infile, OpenMode.Binary, OpenAccess.Read)
         ' In binary mode InputString reads exactly length characters from the start of the file.
-        str = InputString(free, length) ' Get the entire contents of the .DTA file.
+        str = InputString(free, length) ' Get the entire contents of the file.
         FileClose(free)
         ' Clearing the file number keeps the error path from closing it a second time.
         free = 0
